@@ -80,12 +80,23 @@ Public Class BL_BankSetting
     End Property
 
     Public Function FnKeyFiledValdtion(ByVal strUnqID As String, ByVal XMLStr As String) As String()
-
-
+        Return FnParsed(XMLStr)
     End Function
 
     Public Function FnRecordValdtion(ByVal strUnqID As String, ByVal XMLStr As String) As String()
+        Return FnParsed(XMLStr)
+    End Function
 
+    Private Function FnParsed(ByVal XMLStr As String) As String()
+        Try
+            dsOM = New DataSet
+            objXMLMsg.FuncGetXMLString(XMLStr, ColnEntVar, dsOM, strerrmsg, _ScrXmlSchema)
+            StrRet(0) = "-1"
+            StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsOM, strerrmsg)
+            Return StrRet
+        Catch ex As Exception
+            Throw
+        End Try
     End Function
 
 

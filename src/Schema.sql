@@ -1,0 +1,20 @@
+-- PostgreSQL schema of the tables the DAL reads (PostgreSQL stands in for SQL Server).
+-- ApprvSts 'A' marks an approved record.
+
+-- Common: branches, users, employees, menus, screens, roles, products, operations.
+CREATE TABLE IF NOT EXISTS SAM_tBrMst (BrId varchar(20) PRIMARY KEY, BrName varchar(100));
+CREATE TABLE IF NOT EXISTS SAM_tEmpMst (EmpId varchar(20) PRIMARY KEY, EmpName varchar(100));
+CREATE TABLE IF NOT EXISTS SAM_tRoleMst (RoleId varchar(20) PRIMARY KEY, RoleName varchar(100), ApprvSts char(1) NOT NULL DEFAULT 'P');
+CREATE TABLE IF NOT EXISTS SAM_tUsr_h (UsrId varchar(30) PRIMARY KEY, UsrName varchar(100), BrId varchar(20), EmpId varchar(20), DefRoleId varchar(20), Password varchar(200), ApprvSts char(1) NOT NULL DEFAULT 'P');
+CREATE TABLE IF NOT EXISTS SAM_tMnuMst (MnuId varchar(30) PRIMARY KEY, MnuName varchar(100), ScrId varchar(30), ApprvSts char(1) NOT NULL DEFAULT 'P');
+CREATE TABLE IF NOT EXISTS SAM_tScrMst (ScrId varchar(30) PRIMARY KEY, ScrName varchar(100), ApprvSts char(1) NOT NULL DEFAULT 'P');
+CREATE TABLE IF NOT EXISTS SAM_tUsrBrMnu (UsrId varchar(30), BrId varchar(20), MnuId varchar(30), PRIMARY KEY (UsrId, BrId, MnuId));
+CREATE TABLE IF NOT EXISTS SAM_tBrMnuAcs (UsrBrId varchar(20), BrId varchar(20), MnuId varchar(30), PRIMARY KEY (UsrBrId, BrId, MnuId));
+CREATE TABLE IF NOT EXISTS SAM_tPrdMst (PrdId varchar(20) PRIMARY KEY, PrdName varchar(100));
+CREATE TABLE IF NOT EXISTS SAM_tBOPrdMst (PrdId varchar(20) PRIMARY KEY, PrdName varchar(100));
+CREATE TABLE IF NOT EXISTS SAM_tOprtnTypeMst (OprtnTypeId varchar(20) PRIMARY KEY, OprtnTypeName varchar(100));
+CREATE TABLE IF NOT EXISTS SAM_tBusnsOprtnMst (OprtnId varchar(20) PRIMARY KEY, OprtnName varchar(100), OprtnTypeId varchar(20), ApprvSts char(1) NOT NULL DEFAULT 'P');
+CREATE TABLE IF NOT EXISTS SAM_tGLHeadMst (GLHeadId varchar(20) PRIMARY KEY, GLHeadName varchar(100));
+CREATE TABLE IF NOT EXISTS SAM_tOptnTypeMst (OptnTypeId varchar(20) PRIMARY KEY, OptnTypeName varchar(100));
+CREATE TABLE IF NOT EXISTS SAM_tOptnMst (OptnId varchar(20) PRIMARY KEY, OptnName varchar(100), OptnTypeId varchar(20));
+CREATE TABLE IF NOT EXISTS SAM_tBusnsSetlmntOptns (SetlmntId varchar(20) PRIMARY KEY, SetlmntName varchar(100));
