@@ -274,6 +274,7 @@ Public Class clsBL_UserLeaveBlock
     End Function
     Private Function isValidApprovedUserName(ByVal UniqueId As String, ByVal UserId As String) As Boolean
         Try
+            Return ObjDAl.FuncApprovedUser(UniqueId, UserId)
 
         Catch ex As Exception
             Throw
@@ -283,6 +284,7 @@ Public Class clsBL_UserLeaveBlock
 
 
         Try
+            Return ObjDAl.FuncValidUser(UniqueId, UserId)
 
         Catch ex As Exception
             Throw

@@ -353,6 +353,7 @@ Public Class clsBL_UserLeaveUnBlock
 
     Private Function isValidApprovedUserName(ByVal UniqueId As String, ByVal UserId As String) As Boolean
         Try
+            Return ObjDAl.FuncApprovedUser(UniqueId, UserId)
         Catch ex As Exception
             Throw
         End Try
@@ -360,6 +361,7 @@ Public Class clsBL_UserLeaveUnBlock
 
     Private Function isValidUserName(ByVal UniqueId As String, ByVal UserId As String) As Boolean
         Try
+            Return ObjDAl.FuncValidUser(UniqueId, UserId)
         Catch ex As Exception
             Throw
         End Try
