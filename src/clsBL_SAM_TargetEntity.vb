@@ -135,6 +135,7 @@ Public Class clsBL_SAM_TargetEntity
             If strmode = "M" Or strmode = "V" Then
                 ArrRec = objdal.FnValidCheck(strUnqID, strTargetID)
                 If ArrRec(0) = "" Then
+                    StrMsgParam = clsXMLMessage.FnReadCaption(_ScrXmlCaption, "INS_tTargetEnt", "Month")
                     strerrmsg1 = objTTDepr.FNReadResource("V002", strLang, "MSG")
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", clsXMLMessage.FnAssgnMsgParam(StrMsgParam, strerrmsg1), "")
                     strLclRet(0) = "0"
