@@ -369,7 +369,7 @@ Public Class clsBL_BusOprMaster
             End If
 
 
-            If arrpar(0) = "0" Then
+            If arrpar(0) = "0" Or strarr(0) = "0" Then
                 strarr(0) = "0"
             Else
                 strarr(0) = "-1"
