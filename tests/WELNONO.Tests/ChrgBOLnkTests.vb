@@ -14,6 +14,18 @@ Public Module CheckOutcome
         Return New XElement("Request", New XElement("TBLCONTROL", New XElement(strColumn, New XElement("NewDataSet", rows).ToString()))).ToString()
     End Function
 
+    Public Const ChargeCaptions As String = "<SAM_tChrgBOLnk><PrdID>Product</PrdID></SAM_tChrgBOLnk><SAM_tPrdChrgHdr><PrdChrgID>Product Charge</PrdChrgID></SAM_tPrdChrgHdr>"
+
+    ''' <summary>A charge grid (ChrgDetls_GrdXml, rows PrdID/PrdChrgID) passes known rows and fails the first bad one.</summary>
+    Public Sub AssertChargeGrid(ByVal check As Func(Of String, String()))
+        Dim row = Function(strPrdId As String, strPrdChrgId As String) <ITEMDET><PrdID><%= strPrdId %></PrdID><PrdChrgID><%= strPrdChrgId %></PrdChrgID></ITEMDET>
+        Dim ret As String() = check(Grid("ChrgDetls_GrdXml", row("PPR1", "PPC1")))
+        Assert.Equal("-1", ret(0))
+        Assert.Null(ret(1))
+        AssertOutcome(check(Grid("ChrgDetls_GrdXml", row("PPR1", "PPC1"), row("NOPE_P", "NOPE_P"))), "0", "V031", "Product is not valid.")
+        AssertOutcome(check(Grid("ChrgDetls_GrdXml", row("PPR1", "NOPE_P"))), "0", "V031", "Product Charge is not valid.")
+    End Sub
+
     ''' <summary>The rows and products the charge, rule and sequence screens share.</summary>
     Public Sub AddProductCharges()
         Exec("INSERT INTO SAM_tPrdMst (PrdId, PrdCategory) VALUES ('PPR1', 'D'), ('PPR2', 'L') ON CONFLICT DO NOTHING")
