@@ -14,6 +14,12 @@ Public Module CheckOutcome
         Return New XElement("Request", New XElement("TBLCONTROL", New XElement(strColumn, New XElement("NewDataSet", rows).ToString()))).ToString()
     End Function
 
+    ''' <summary>A check of one id answers V023 with "-1" for the found id and V031 with "0" for the other.</summary>
+    Public Sub AssertCheck(ByVal check As Func(Of String, String, String, String, String()), ByVal strFound As String, ByVal strNotFound As String, ByVal strCaption As String)
+        AssertOutcome(check("uid", strFound, "", "en-US"), "-1", "V023", strCaption & " already exists.")
+        AssertOutcome(check("uid", strNotFound, "", "en-US"), "0", "V031", strCaption & " is not valid.")
+    End Sub
+
     Public Const ChargeCaptions As String = "<SAM_tChrgBOLnk><PrdID>Product</PrdID></SAM_tChrgBOLnk><SAM_tPrdChrgHdr><PrdChrgID>Product Charge</PrdChrgID></SAM_tPrdChrgHdr>"
 
     ''' <summary>A charge grid (ChrgDetls_GrdXml, rows PrdID/PrdChrgID) passes known rows and fails the first bad one.</summary>
@@ -31,6 +37,12 @@ Public Module CheckOutcome
         Exec("INSERT INTO SAM_tPrdMst (PrdId, PrdCategory) VALUES ('PPR1', 'D'), ('PPR2', 'L') ON CONFLICT DO NOTHING")
         Exec("INSERT INTO SAM_tPrdChrgHdr VALUES ('PPC1', 'PPR1') ON CONFLICT DO NOTHING")
         Exec("INSERT INTO SAM_tBusnsOprtnMst (OprtnId, PrdID, ApprvSts) VALUES ('POP2', 'PPR1', 'A') ON CONFLICT DO NOTHING")
+    End Sub
+
+    ''' <summary>Operations PTA1 (approved, approved mapping), PTA2 (pending, pending mapping) and PTA3 (approved, allowed by both).</summary>
+    Public Sub AddTransferMappings()
+        Exec("INSERT INTO SAM_tBusnsOprtnMst (OprtnId, ApprvSts) VALUES ('PTA1', 'A'), ('PTA2', 'P'), ('PTA3', 'A') ON CONFLICT DO NOTHING")
+        Exec("INSERT INTO SAM_tBusnsAcctTrfMapng VALUES ('PTA1', 'PTA3', 'A'), ('PTA2', 'PTA3', 'P') ON CONFLICT DO NOTHING")
     End Sub
 End Module
 

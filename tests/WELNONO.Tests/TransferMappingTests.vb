@@ -7,43 +7,37 @@ Public Class TransferMappingTests
 
     Shared Sub New()
         AddProductCharges()
-        Exec("INSERT INTO SAM_tBusnsOprtnMst (OprtnId, ApprvSts) VALUES ('PTA1', 'A'), ('PTA2', 'P'), ('PTA3', 'A') ON CONFLICT DO NOTHING")
-        Exec("INSERT INTO SAM_tBusnsAcctTrfMapng VALUES ('PTA1', 'PTA3', 'A'), ('PTA2', 'PTA3', 'P') ON CONFLICT DO NOTHING")
-    End Sub
-
-    Private Sub AssertCheck(ByVal check As Func(Of String, String, String, String, String()), ByVal strFound As String, ByVal strNotFound As String)
-        AssertOutcome(check("uid", strFound, "", "en-US"), "-1", "V023", "Operation already exists.")
-        AssertOutcome(check("uid", strNotFound, "", "en-US"), "0", "V031", "Operation is not valid.")
+        AddTransferMappings()
     End Sub
 
     <Fact>
     Public Sub MappedOperationAnswersV023AndUnmappedV031()
-        AssertCheck(AddressOf bl.FnChkOperationID, "PTA2", "PTA3")
+        AssertCheck(AddressOf bl.FnChkOperationID, "PTA2", "PTA3", "Operation")
     End Sub
 
     <Fact>
     Public Sub AllowedOperationAnswersV023AndOtherV031()
-        AssertCheck(AddressOf bl.FnChkComIDExist, "PTA3", "PTA1")
+        AssertCheck(AddressOf bl.FnChkComIDExist, "PTA3", "PTA1", "Operation")
     End Sub
 
     <Fact>
     Public Sub OperationOfTheMasterAnswersV023AndUnknownV031()
-        AssertCheck(AddressOf bl.FnCheckOperationID, "PTA2", "NOPE_P")
+        AssertCheck(AddressOf bl.FnCheckOperationID, "PTA2", "NOPE_P", "Operation")
     End Sub
 
     <Fact>
     Public Sub ApprovedMappingAnswersV023AndPendingV031()
-        AssertCheck(AddressOf bl.FnChkOperationIDExixts, "PTA1", "PTA2")
+        AssertCheck(AddressOf bl.FnChkOperationIDExixts, "PTA1", "PTA2", "Operation")
     End Sub
 
     <Fact>
     Public Sub PendingMappingAnswersV023AndApprovedV031()
-        AssertCheck(Function(u, o, e, l) bl.Fnoperationvalidation(u, o, "", e, l), "PTA2", "PTA1")
+        AssertCheck(Function(u, o, e, l) bl.Fnoperationvalidation(u, o, "", e, l), "PTA2", "PTA1", "Operation")
     End Sub
 
     <Fact>
     Public Sub ApprovedOperationAnswersV023AndPendingV031()
-        AssertCheck(AddressOf bl.FnChkOperationIDValid, "PTA1", "PTA2")
+        AssertCheck(AddressOf bl.FnChkOperationIDValid, "PTA1", "PTA2", "Operation")
     End Sub
 
     Private Function Check(ByVal strOprtnId As String, ByVal strAllowed As String) As String()
