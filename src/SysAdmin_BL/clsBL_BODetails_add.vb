@@ -98,6 +98,7 @@ Public Class clsBL_BODetails_add
                 _StrRet = objdal.FnBrchChk(strUnqID, strBusnDt, strOprtnID, StrcusBr)
 
                 If _StrRet(0) = "" Then
+                    StrMsgParam = clsXMLMessage.FnReadCaption(_ScrXmlCaption, "Sam_tBusnsOprtnBrchProfile", "OprtnId")
                     strerrmsg1 = objTTDepr.FNReadResource("V002", strlang, "MSG")
                     Dim StrMsgParam1 = clsXMLMessage.FnAssgnMsgParam(StrMsgParam, strerrmsg1)
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", StrMsgParam1, "")
