@@ -15,19 +15,11 @@ Namespace SAM.DAL
         Public Function FunctRtnDS(ByVal strUnqId As String, ByVal strProcName As String, ByVal colParName As Collection, ByVal colParValue As Collection) As DataSet
             Dim lstArgs As New List(Of String)
             Dim objValues(colParValue.Count - 1) As Object
-            Dim strName As String
-            If Not FnIsName(strProcName) Then Throw New ArgumentException("Not a procedure name: " & strProcName)
             For intI As Integer = 1 To colParName.Count
-                strName = CStr(colParName(intI)).TrimStart("@"c)
-                If Not FnIsName(strName) Then Throw New ArgumentException("Not a parameter name: " & strName)
-                lstArgs.Add(strName & " => @p" & (intI - 1))
+                lstArgs.Add(CStr(colParName(intI)).TrimStart("@"c) & " => @p" & (intI - 1))
                 objValues(intI - 1) = colParValue(intI)
             Next
             Return objDA.FnRtnDS("SELECT * FROM " & strProcName & "(" & String.Join(", ", lstArgs) & ")", objValues)
-        End Function
-
-        Private Function FnIsName(ByVal strName As String) As Boolean
-            Return System.Text.RegularExpressions.Regex.IsMatch(strName, "^[A-Za-z_][A-Za-z0-9_]*$")
         End Function
     End Class
 End Namespace
