@@ -32,16 +32,6 @@ Public Class ScreenSetupTests
         Return Request("N", <SAM_tBusnsOprtnUIMapng><ScrId><%= strScrId %></ScrId></SAM_tBusnsOprtnUIMapng>, <TBLCONTROL><UIMap_GrdXml><%= grid.ToString() %></UIMap_GrdXml></TBLCONTROL>)
     End Function
 
-    Private Shared Sub Fails(ByVal ret As String(), ByVal ParamArray codes() As String)
-        Assert.Equal("0", ret(0))
-        Assert.Equal(codes, TestDb.Codes(ret(1)))
-    End Sub
-
-    Private Shared Sub Passes(ByVal ret As String())
-        Assert.Equal("-1", ret(0))
-        Assert.Empty(TestDb.Codes(ret(1)))
-    End Sub
-
     <Fact>
     Public Sub ViewingAScreenNeedsAKnownApprovedScreen()
         Passes(Screen.FnViewRecordValidation("uid", Scr("V", "T_SCR1")))

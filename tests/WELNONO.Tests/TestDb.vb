@@ -23,4 +23,15 @@ Public Module TestDb
     Public Function Codes(ByVal strXml As String) As String()
         Return XElement.Parse("<r>" & strXml & "</r>").Descendants("Message").Select(Function(m) m.@Code).ToArray()
     End Function
+
+    ''' <summary>A reply that failed with exactly these message codes.</summary>
+    Public Sub Fails(ByVal ret As String(), ByVal ParamArray strCodes() As String)
+        Assert.Equal("0", ret(0))
+        Assert.Equal(strCodes, Codes(ret(1)))
+    End Sub
+
+    Public Sub Passes(ByVal ret As String())
+        Assert.Equal("-1", ret(0))
+        Assert.Empty(Codes(ret(1)))
+    End Sub
 End Module

@@ -43,16 +43,6 @@ Public Class TimeRestrictionTests
         Return Request("N", <SAM_tScrTimeRstrct_h><Menu_Id><%= strMnuId %></Menu_Id></SAM_tScrTimeRstrct_h>, Grid(slots))
     End Function
 
-    Private Shared Sub Fails(ByVal ret As String(), ByVal ParamArray codes() As String)
-        Assert.Equal("0", ret(0))
-        Assert.Equal(codes, TestDb.Codes(ret(1)))
-    End Sub
-
-    Private Shared Sub Passes(ByVal ret As String())
-        Assert.Equal("-1", ret(0))
-        Assert.Empty(TestDb.Codes(ret(1)))
-    End Sub
-
     <Fact>
     Public Sub UserIdValidityAndRestriction()
         Passes(UT.FnChkValidUsrId("T_usr2", Usr("T_usr2"), "uid"))
