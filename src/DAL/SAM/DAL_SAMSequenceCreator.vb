@@ -5,6 +5,8 @@ Namespace SAM.DAL
     ''' </summary>
     Public Class DAL_SAMSequenceCreator
         Private objDA As New TTDataAccess.FRW.TTDataAccess.DataAccess
+        Private objTrfMapng As New clsDAL_A_CTransferMapping_Add
+        Private objRuleLnk As New clsDAL_FRWBusnsRuleLink_aspx
 
         ''' <summary>True when a sequence is defined for the purpose, approved or not.</summary>
         Public Function IsoperationID(ByVal strUnqId As String, ByVal strPurpose As String) As Boolean
@@ -18,12 +20,12 @@ Namespace SAM.DAL
 
         ''' <summary>True when rules are already linked to the product charge.</summary>
         Public Function IsPrdChrgID(ByVal strUnqId As String, ByVal strCallerTypeId As String) As Boolean
-            Return objDA.FnRecordExists("SELECT 1 FROM FRW_tBRuleLnk WHERE CallerType = 'CHG' AND CallerTypeId = @p0", strCallerTypeId)
+            Return objRuleLnk.IsPrdChrgID(strUnqId, strCallerTypeId)
         End Function
 
         ''' <summary>True when the operation is in the operation master.</summary>
         Public Function Isoperation(ByVal strUnqId As String, ByVal strOprtnId As String) As Boolean
-            Return objDA.FnRecordExists("SELECT 1 FROM SAM_tBusnsOprtnMst WHERE OprtnId = @p0", strOprtnId)
+            Return objTrfMapng.Isoperation(strUnqId, strOprtnId)
         End Function
 
         ''' <summary>True when the location is a branch.</summary>
@@ -32,11 +34,11 @@ Namespace SAM.DAL
         End Function
 
         Public Function FnValidPrdID(ByVal strUnqId As String, ByVal strPrdId As String) As Boolean
-            Return objDA.FnRecordExists("SELECT 1 FROM SAM_tPrdMst WHERE PrdId = @p0", strPrdId)
+            Return objTrfMapng.FnValidPrdID(strUnqId, strPrdId)
         End Function
 
         Public Function FnValidPrdChrgID(ByVal strUnqId As String, ByVal strPrdChrgId As String) As Boolean
-            Return objDA.FnRecordExists("SELECT 1 FROM SAM_tPrdChrgHdr WHERE PrdChrgID = @p0", strPrdChrgId)
+            Return objTrfMapng.FnValidPrdChrgID(strUnqId, strPrdChrgId)
         End Function
     End Class
 End Namespace

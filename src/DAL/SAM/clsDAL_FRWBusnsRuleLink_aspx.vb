@@ -5,6 +5,7 @@ Namespace SAM.DAL
     ''' </summary>
     Public Class clsDAL_FRWBusnsRuleLink_aspx
         Private objDA As New TTDataAccess.FRW.TTDataAccess.DataAccess
+        Private objTrfMapng As New clsDAL_A_CTransferMapping_Add
 
         ''' <summary>True when rules are already linked to the caller.</summary>
         Public Function IsCallerType(ByVal strUnqId As String, ByVal strCallerType As String, ByVal strCallerTypeId As String) As Boolean
@@ -28,11 +29,11 @@ Namespace SAM.DAL
         End Function
 
         Public Function FnValidPrdID(ByVal strUnqId As String, ByVal strPrdId As String) As Boolean
-            Return objDA.FnRecordExists("SELECT 1 FROM SAM_tPrdMst WHERE PrdId = @p0", strPrdId)
+            Return objTrfMapng.FnValidPrdID(strUnqId, strPrdId)
         End Function
 
         Public Function FnValidPrdChrgID(ByVal strUnqId As String, ByVal strPrdChrgId As String) As Boolean
-            Return objDA.FnRecordExists("SELECT 1 FROM SAM_tPrdChrgHdr WHERE PrdChrgID = @p0", strPrdChrgId)
+            Return objTrfMapng.FnValidPrdChrgID(strUnqId, strPrdChrgId)
         End Function
     End Class
 End Namespace

@@ -5,6 +5,8 @@ Namespace SAM.DAL
     ''' </summary>
     Public Class clsDAL_ReportGeneration_Add
         Private objDA As New TTDataAccess.FRW.TTDataAccess.DataAccess
+        Private objTrfMapng As New clsDAL_A_CTransferMapping_Add
+        Private objRuleLnk As New clsDAL_FRWBusnsRuleLink_aspx
 
         ''' <summary>True when the report is already scheduled under the routine.</summary>
         Public Function IsRptCode(ByVal strUnqId As String, ByVal strRoutineRptCode As String, ByVal strRptCode As String) As Boolean
@@ -18,22 +20,22 @@ Namespace SAM.DAL
 
         ''' <summary>True when rules are already linked to the product charge.</summary>
         Public Function IsPrdChrgID(ByVal strUnqId As String, ByVal strCallerTypeId As String) As Boolean
-            Return objDA.FnRecordExists("SELECT 1 FROM FRW_tBRuleLnk WHERE CallerType = 'CHG' AND CallerTypeId = @p0", strCallerTypeId)
+            Return objRuleLnk.IsPrdChrgID(strUnqId, strCallerTypeId)
         End Function
 
         ''' <summary>True when the operation is in the operation master.</summary>
         Public Function Isoperation(ByVal strUnqId As String, ByVal strOprtnId As String) As Boolean
-            Return objDA.FnRecordExists("SELECT 1 FROM SAM_tBusnsOprtnMst WHERE OprtnId = @p0", strOprtnId)
+            Return objTrfMapng.Isoperation(strUnqId, strOprtnId)
         End Function
 
         ''' <summary>True when the operation's transfer mapping is approved.</summary>
         Public Function IsoperationIDExists(ByVal strUnqId As String, ByVal strOprtnId As String) As Boolean
-            Return objDA.FnRecordExists("SELECT 1 FROM SAM_tBusnsAcctTrfMapng WHERE OprtnID = @p0 AND ApprvSts = 'A'", strOprtnId)
+            Return objTrfMapng.IsoperationIDExists(strUnqId, strOprtnId)
         End Function
 
         ''' <summary>True when the operation's transfer mapping awaits approval.</summary>
         Public Function IsOperationCheck(ByVal strUnqId As String, ByVal strOprtnId As String) As Boolean
-            Return objDA.FnRecordExists("SELECT 1 FROM SAM_tBusnsAcctTrfMapng WHERE OprtnID = @p0 AND ApprvSts <> 'A'", strOprtnId)
+            Return objTrfMapng.IsOperationCheck(strUnqId, strOprtnId)
         End Function
 
         ''' <summary>True when the grid's report code is a known report.</summary>
