@@ -51,8 +51,7 @@ CREATE TABLE IF NOT EXISTS SAM_tScrTimeRstrct_h (
 
 CREATE TABLE IF NOT EXISTS SAM_tGeneral (Code varchar(20) PRIMARY KEY, Descr varchar(100));
 CREATE TABLE IF NOT EXISTS INS_tTargetEnt (TargetID varchar(20) PRIMARY KEY, BrId varchar(20) NOT NULL, BusnsDt date NOT NULL, TargetAmt numeric(18,2));
-CREATE TABLE IF NOT EXISTS SAM_tAcctPayOutTypeEnt (PayOutTypeID varchar(20) PRIMARY KEY);
-ALTER TABLE SAM_tAcctPayOutTypeEnt ADD COLUMN IF NOT EXISTS Purpose varchar(20);
+CREATE TABLE IF NOT EXISTS SAM_tAcctPayOutTypeEnt (PayOutTypeID varchar(20) PRIMARY KEY, Purpose varchar(20));
 CREATE TABLE IF NOT EXISTS DEP_tAcctMst (BrID varchar(20), PrdID varchar(20), AcctID varchar(30), PRIMARY KEY (BrID, PrdID, AcctID));
 
 -- Business checks on the rows of a bill's account grid (DataSet XML: BrID, PrdID, AcctID, AMT):
@@ -114,8 +113,6 @@ CREATE TABLE IF NOT EXISTS SAM_tSeqInitial (Purpose varchar(30), Location varcha
 CREATE TABLE IF NOT EXISTS Sam_tBusnsOprtnBrchProfile (OprtngBrid varchar(20), OprtnId varchar(20), PRIMARY KEY (OprtngBrid, OprtnId));
 
 -- Payout types.
-CREATE TABLE IF NOT EXISTS SAM_tAcctPayOutTypeEnt (PayOutTypeID varchar(20) PRIMARY KEY);
-
 CREATE OR REPLACE FUNCTION SAM_sSelPAYENT_ChkDrPrdID(p_PrdID text) RETURNS TABLE (PrdID varchar)
   LANGUAGE sql STABLE AS $$ SELECT p.PrdId FROM SAM_tPrdMst p WHERE p.PrdId = p_PrdID AND p.PrdCategory = 'D' $$;
 CREATE OR REPLACE FUNCTION SAM_sSelPAYENT_ChkDrBOID(p_PrdID text, p_OprtnId text) RETURNS TABLE (OprtnId varchar)

@@ -12,8 +12,8 @@ Public Class TargetTests
         Return New clsBL_SAM_TargetEntity With {.ScrXmlCaption = Captions}.FnKeyFiledValdtion("uid", req.ToString())
     End Function
 
-    Private Shared Function Record(ByVal strBusnsDt As String) As String()
-        Return New clsBL_SAM_TargetEntity With {.ScrXmlCaption = Captions}.FnRecordValdtion("uid", Request("N", <INS_tTargetEnt><BrId>B01</BrId><BusnsDt><%= strBusnsDt %></BusnsDt></INS_tTargetEnt>))
+    Private Shared Function Record(ByVal strBrId As String, ByVal strBusnsDt As String) As String()
+        Return New clsBL_SAM_TargetEntity With {.ScrXmlCaption = Captions}.FnRecordValdtion("uid", Request("M", <INS_tTargetEnt><BrId><%= strBrId %></BrId><BusnsDt><%= strBusnsDt %></BusnsDt></INS_tTargetEnt>))
     End Function
 
     <Fact>
@@ -38,12 +38,11 @@ Public Class TargetTests
     End Sub
 
     <Fact>
-    Public Sub FreeMonthPassesAndTakenMonthOrNoDateFailsWithV002()
-        Dim ret As String() = Record("15/06/2024")
+    Public Sub KnownBranchInTakenMonthPassesAndUnknownBranchOrNoDateFailsWithV002()
+        Dim ret As String() = Record("B01", "20/05/2024")
         Assert.Equal("-1", ret(0))
         Assert.Empty(Codes(ret(1)))
-        For Each strDt As String In {"20/05/2024", "NOPE_B"}
-            ret = Record(strDt)
+        For Each ret In {Record("NOPE_B", "20/05/2024"), Record("B01", "NOPE_B")}
             Assert.Equal("0", ret(0))
             Assert.Equal({"V002"}, Codes(ret(1)))
             Assert.Contains("Business date is not valid.", ret(1))
