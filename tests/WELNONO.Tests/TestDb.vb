@@ -1,3 +1,5 @@
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>Sets up the rows a test needs in the database that src/Schema.sql describes.</summary>
 Public Module TestDb
     Public Sub Exec(ByVal strSql As String, ByVal ParamArray values() As Object)
