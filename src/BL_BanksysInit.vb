@@ -53,10 +53,9 @@ Public Class BL_BanksysInit
             ' Reads the first row of the first table. A missing row or a DBNull BrID throws, and
             ' the Catch rethrows it unchanged.
             Brid = CStr(DSObj.Tables(0).Rows(0).Item("BrID"))
+            strlang = objTHEMEPROCBSGEN.FnRtnEntColValue(colResult, "evUsrBrwLang")
             StrLclRet = objDAL.Fn_sSelBrName(struniqueid, Brid)
             If StrLclRet(0) = "0" Then
-                ' strlang is not set in this method. It holds the language left by an earlier
-                ' FnHlevelvaldtn or FnChkBranch call on this instance.
                 strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V012", "VALIDATION", objttdev.FNReadResource("V012", strlang, "MSG"))
                 StrRet(1) = strerrmsg
                 StrRet(0) = "0"

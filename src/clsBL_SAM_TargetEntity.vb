@@ -110,12 +110,14 @@ Public Class clsBL_SAM_TargetEntity
             strLang = objBSyGen.FnRtnEntColValue(ColnEntVar, "evUsrBrwLang")
             strBrId = dsOM.Tables("SAM_tTargetEnt").Rows(0).Item("BrId")
             ' The branch must be valid for the user's own branch and menu. On failure the method
-            ' returns at once with strLclRet, skipping the mode checks and the reply XML build.
+            ' returns at once with strLclRet, its element 1 the V012 message, skipping the mode
+            ' checks and the reply XML build.
             BlnResult = ObjDALComm.FnIsValidBrId(strUnqID, strBrId, StrUsrBrId, strMnuID)
             If BlnResult = False Then
                 strLclRet(0) = "0"
                 StrMsgParam = objTTDepr.FNReadResource("V012", strLang, "MSG")
                 strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V012", "VALIDATION", StrMsgParam, "")
+                strLclRet(1) = strerrmsg
                 Return strLclRet
             End If
             ' For a new record (N), FnValidCheck returning "1" means the target already exists, so

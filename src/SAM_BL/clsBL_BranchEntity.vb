@@ -43,9 +43,7 @@ Public Class clsBL_BranchEntity
     Dim intResult As Integer
     Dim mode As String
     ''' <summary>
-    ''' Shared by every check on this instance. FnKeyvaldtn reads it without setting it, so its
-    ''' message language is whatever FnHlevelvaldtn or FnChkBranch last read from evUsrBrwLang, or
-    ''' Nothing before either has run.
+    ''' Shared by every check on this instance; each check reads it from evUsrBrwLang.
     ''' </summary>
     Dim strlang As String
     Private _ScrXmlCaption As String
@@ -55,6 +53,7 @@ Public Class clsBL_BranchEntity
             Dim ds As New DataSet
             Dim strresult1(2), strresult(2) As String
             objxml.FuncGetXMLString(strxml, colResult, ds, strerrmsg, ScrXmlSchema)
+            strlang = objWELNONOGEN.FnRtnEntColValue(colResult, "evUsrBrwLang")
             ' Only the first row of the first table is read. A message with no rows throws here,
             ' and the bare Throw below passes the exception on with its stack trace kept.
             Dim strbrid As String = ds.Tables(0).Rows(0)("BrID")

@@ -64,7 +64,7 @@ Public Class clsBL_BODetails_add
             strBusnDt = dsOM.Tables(0).Rows(0)("OprtngBrid")
             strOprtnID = dsOM.Tables(0).Rows(0)("OprtnId")
             ' Mode "N" always returns from this block, with raw message text rather than rebuilt
-            ' XML in element 1. A "1" from FnBrchChk gives V023 with status "-1". Anything else
+            ' XML in element 1. A "1" from FnBrchChk gives V023 with status "0". Anything else
             ' gives V031 with status "0". A failed V012 check shows only as a message here, not in
             ' the status.
             If strmode = "N" Then
@@ -76,7 +76,7 @@ Public Class clsBL_BODetails_add
                     strerrmsg1 = objTTDepr.FNReadResource("V023", strlang, "MSG")
                     StrMsgParam = clsXMLMessage.FnAssgnMsgParam(StrMsgParam, strerrmsg1)
                     strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V023", "VALIDATION", StrMsgParam, "")
-                    StrRet(0) = "-1"
+                    StrRet(0) = "0"
                     StrRet(1) = strerrmsg
                     Return StrRet
                 Else

@@ -25,8 +25,8 @@ Public Class BODetailsTests
     End Function
 
     <Fact>
-    Public Sub NewProfileAnswersV023WhenItExistsAndV031WhenNot()
-        AssertOutcome(Key("N", "PB1", "PBO1"), "-1", "V023", "Operation already exists.")
+    Public Sub NewProfileFailsWithV023WhenItExistsAndV031WhenNot()
+        AssertOutcome(Key("N", "PB1", "PBO1"), "0", "V023", "Operation already exists.")
         AssertOutcome(Key("N", "PB1", "NOPE_P"), "0", "V031", "Operation is not valid.")
         Assert.Equal({"V012", "V031"}, Codes(Key("N", "PB3", "NOPE_P")(1)))
     End Sub

@@ -26,7 +26,7 @@ Public Class TargetTests
 
     <Fact>
     Public Sub OtherBranchFailsExistingNewTargetV023AndUnknownTargetToModifyV002()
-        Assert.Equal("0", Key("N", "B02", "NOPE_B")(0))
+        Fails(Key("N", "B02", "NOPE_B"), "V012")
         Dim ret As String() = Key("N", "B01", "BT1")
         Assert.Equal("0", ret(0))
         Assert.Equal({"V023"}, Codes(ret(1)))
