@@ -1,7 +1,7 @@
 Imports WELNONO.SAM.BL
 
 Public Class BusnsRuleTests
-    Private Const Captions As String = "<ScrCaption><FRW_tBRuleLnk><CallerType>Caller Type</CallerType><CallerTypeId>Caller</CallerTypeId></FRW_tBRuleLnk><SAM_tBRuleLnk><BruleId>Linked Rule</BruleId></SAM_tBRuleLnk>" &
+    Private Const Captions As String = "<ScrCaption><FRW_tBRuleLnk><CallerType>Caller Type</CallerType><CallerTypeId>Caller</CallerTypeId><BruleId>Linked Rule</BruleId></FRW_tBRuleLnk>" &
         "<FRW_tBusnsRulesEnt><BRuleId>Rule</BRuleId></FRW_tBusnsRulesEnt><FRW_BusnssubRules><SubRuleID>Sub Rule</SubRuleID></FRW_BusnssubRules>" & ChargeCaptions & "</ScrCaption>"
     Private ReadOnly link As New BL_FRWBusnsRuleLink_aspx With {.ScrXmlCaption = Captions}
     Private ReadOnly rule As New BL_FRWBusnsRulesEnt With {.ScrXmlCaption = Captions}

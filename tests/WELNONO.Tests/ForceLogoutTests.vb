@@ -9,17 +9,20 @@ Public Class ForceLogoutTests
         Exec("INSERT INTO SAM_tUsrBrMnu VALUES ('fluser2', 'FL1', 'MNU01') ON CONFLICT DO NOTHING")
     End Sub
 
-    Private Function Check(ByVal strBrId As String, ByVal strUsrId As String) As String()
-        Dim bl As New BL_ForceLogout With {.ScrXmlCaption = Captions}
+    Private Function Check(ByVal strBrId As String, ByVal strUsrId As String, Optional ByVal bl As BL_ForceLogout = Nothing) As String()
+        If bl Is Nothing Then bl = New BL_ForceLogout With {.ScrXmlCaption = Captions}
         Return bl.FnIsValidInput("uid", Request("N", <Sam_tBrMst><BrId><%= strBrId %></BrId></Sam_tBrMst>, <Sam_tUsr_h><UsrId><%= strUsrId %></UsrId></Sam_tUsr_h>))
     End Function
 
     <Fact>
-    Public Sub KnownBranchAndUserOfTheBranchPass()
+    Public Sub KnownBranchAndUserOfTheBranchPassAlsoAfterAFailedCheck()
         Dim ret As String() = Check("FL1", "fluser")
         Assert.Equal("-1", ret(0))
         Assert.Empty(Codes(ret(1)))
         Assert.Equal("-1", Check("FL1", "fluser2")(0))
+        Dim bl As New BL_ForceLogout With {.ScrXmlCaption = Captions}
+        Check("NOPE", "fluser", bl)
+        Passes(Check("FL1", "fluser", bl))
     End Sub
 
     <Fact>

@@ -16,9 +16,10 @@ Public Class OprtnLvlsTests
     End Function
 
     <Fact>
-    Public Sub ExistingLevelAnswersOneAndNewLevelMinusOne()
+    Public Sub ExistingLevelAnswersOneNewLevelMinusOneAndARequestWithoutMappingThrows()
         Assert.Equal("1", Level("PB1")(0))
         Assert.Equal("-1", Level("NOPE_P")(0))
+        Assert.ThrowsAny(Of Exception)(Function() bl.FnRecValdtn("uid", Request("N", <SAM_tBusnsOprtnLvls><BrID>PB1</BrID></SAM_tBusnsOprtnLvls>)))
     End Sub
 
     Private Function Defaulters(ByVal ParamArray rows() As XElement) As String()

@@ -1,7 +1,7 @@
 Imports WELNONO.SAM.BL
 
 Public Class SequenceCreatorTests
-    Private Const Captions As String = "<ScrCaption><SAM_tSeqInitial><Purpose>Purpose</Purpose></SAM_tSeqInitial><FRW_tBRuleLnk><CallerTypeId>Caller</CallerTypeId></FRW_tBRuleLnk>" &
+    Private Const Captions As String = "<ScrCaption><SAM_tSeqInitial><Purpose>Purpose</Purpose><Location>Location</Location></SAM_tSeqInitial><FRW_tBRuleLnk><CallerTypeId>Caller</CallerTypeId></FRW_tBRuleLnk>" &
         "<SAM_tBusnsAcctTrfmapng><OprtnID>Operation</OprtnID></SAM_tBusnsAcctTrfmapng>" & ChargeCaptions & "</ScrCaption>"
     Private ReadOnly bl As New BL_SAMSequenceCreator With {.ScrXmlCaption = Captions}
 
@@ -39,7 +39,7 @@ Public Class SequenceCreatorTests
         Assert.Equal("-1", ret(0))
         Assert.Null(ret(1))
         ret = bl.FnGridValidation("uid", "PSQ1", Grid("GRDItems_GrdXml", <ITEMDET><Location>PB1</Location></ITEMDET>, <ITEMDET><Location>NOPE_P</Location></ITEMDET>), "", "en-US")
-        AssertOutcome(ret, "0", "V031", "Purpose is not valid.")
+        AssertOutcome(ret, "0", "V031", "Location is not valid.")
     End Sub
 
     <Fact>

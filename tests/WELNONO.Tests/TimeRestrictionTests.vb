@@ -74,6 +74,7 @@ Public Class TimeRestrictionTests
     Public Sub UserSlotChecks()
         Passes(UT.FnChkTimeExist(Usr("T_usr2", "09:00-12:00", "12:00-14:00")))
         Fails(UT.FnChkTimeExist(Usr("T_usr2", "09:00-12:00", "11:00-13:00")), "V026")
+        Fails(UT.FnChkTimeExist(Usr("T_usr2", "10:00-11:00", "09:00-12:00")), "V026")
         Fails(UT.FnChkTimeExist(Usr("T_usr2", "12:00-09:00")), "P016")
         Fails(UT.FnChkTimeExist(Usr("T_usr2")), "V017")
     End Sub
@@ -113,9 +114,11 @@ Public Class TimeRestrictionTests
     <Fact>
     Public Sub MenuSlotChecks()
         Passes(ST.FnChkValidTime(Mnu("T_MNU2", "09:00-12:00", "11:00-11:00")))
+        Passes(ST.FnChkValidTime(Mnu("T_MNU2")))
         Fails(ST.FnChkValidTime(Mnu("T_MNU2", "09:00-12:00", "12:00-09:00")), "P016")
         Passes(ST.FnChkTimeExist(Mnu("T_MNU2", "09:00-12:00", "12:00-14:00")))
         Fails(ST.FnChkTimeExist(Mnu("T_MNU2", "09:00-12:00", "11:00-13:00")), "V026")
+        Fails(ST.FnChkTimeExist(Mnu("T_MNU2", "09:00-12:00", "09:00-12:00")), "V026")
         Fails(ST.FnChkTimeExist(Mnu("T_MNU2", "12:00-09:00")), "P016")
         Fails(ST.FnChkTimeExist(Mnu("T_MNU2")), "V017")
     End Sub

@@ -177,6 +177,7 @@ Public Class UserAdministrationTests
         Assert.Equal("0", ret(0))
         Assert.Equal({"V002"}, Codes(ret(1)))
         Assert.Contains("Role is not valid.", ret(1))
+        Passes(bl.FnGetApprovedRole("uid", "UR1", "", "en-US"))
     End Sub
 
     <Fact>

@@ -232,7 +232,7 @@ Public Class BL_FRWBusnsRuleLink_aspx
             StrValue = DsCheck.Tables(0).Rows(NRow).Item("BruleId")
 
             If ObjDAL.FnValidHeadCode(UniqueId, StrValue) = False Then
-                ObjScrnName = "SAM_tBRuleLnk"
+                ObjScrnName = "FRW_tBRuleLnk"
                 ObjFldName = "BruleId"
                 ObjFldNameCap = clsXMLMessage.FnReadCaption(_ScrXmlCaption, ObjScrnName, ObjFldName)
                 StrCaption = ObjStr.FNReadResource("V031", strlang, "MSG")

@@ -50,6 +50,7 @@ Namespace SAM.BL
             ' The next lines expect ds to hold Sam_tBrMst and Sam_tUsr_h with at least one row
             ' each. Rows(0) throws on an empty table.
             objxml.FuncGetXMLString(strxml, colnEntVar, ds, strerrmsg, _ScrXmlSchema)
+            StrRet(0) = "-1"
 
             strlang = objTHEMEPROCBSGEN.FnRtnEntColValue(colnEntVar, "evUsrBrwLang")
 

@@ -105,7 +105,7 @@ Public Class BL_SAMSequenceCreator
             Location = CStr(Ds.Tables(0).Rows(index).Item("Location"))
             If Not ObjDAL.FnValidHeadCode(UniqueId, Location) Then
                 Compname = "SAM_tSeqInitial"
-                FldName = "Purpose"
+                FldName = "Location"
                 FldCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, Compname, FldName)
                 StrErrCode = strgen.FNReadResource("V031", strlang, "MSG")
                 FldValue = clsXMLMessage.FnAssgnMsgParam(FldCaption, StrErrCode)

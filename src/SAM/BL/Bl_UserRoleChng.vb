@@ -471,6 +471,9 @@ Public Class BL_UserRoleChng
                     Next
                 Next
             End If
+            adResults.Dispose()
+            adSearcher.Dispose()
+            oDE.Dispose()
             Return bmatch
         Catch ex As Exception
             Err.Raise(Err.Number)

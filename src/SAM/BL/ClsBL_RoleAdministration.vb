@@ -203,6 +203,7 @@ Public Class ClsBL_RoleAdministration
                     strerrmsg = objXMLMsg.FuncAppendMessage(StrErrorMsg, "P019", "PROCESS", ObjTDll.FNReadResource("P019", StrLanguage, "MSG"))
                 Else
                     strRet(0) = "-1"
+                    strerrmsg = StrErrorMsg
                 End If
             End If
             strRet(1) = strerrmsg

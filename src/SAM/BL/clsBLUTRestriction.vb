@@ -500,11 +500,10 @@ Public Class clsBLUTRestriction
                             strFrmDate = CType(CType(strFromDate, Date), String)
                             strToDate = dsxml.Tables("ITEMDET").Rows(jCnt + 1)(iCur + 1)
                             strToDatedt = CType(CType(strToDate, Date), String)
-                            ' A clash is flagged only when the later row's start or end lies
-                            ' strictly inside the earlier row's slot, so touching ends are
-                            ' allowed: 09:00-12:00 against 11:00-13:00 is flagged, against
-                            ' 12:00-14:00 is not.
-                            If (CDate(strinitalFrmDate) < CDate(strFrmDate) And CDate(strinitalToDate) > CDate(strFrmDate)) Or (CDate(strinitalFrmDate) < CDate(strToDatedt) And CDate(strinitalToDate) > CDate(strToDatedt)) Then
+                            ' A clash is flagged when each slot starts before the other ends, so
+                            ' touching ends are allowed: 09:00-12:00 against 11:00-13:00, the
+                            ' same slot or 10:00-11:00 is flagged, against 12:00-14:00 is not.
+                            If CDate(strinitalFrmDate) < CDate(strToDatedt) And CDate(strFrmDate) < CDate(strinitalToDate) Then
                                 strset = "Y"
                             End If
                         Next

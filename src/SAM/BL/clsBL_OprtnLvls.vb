@@ -65,6 +65,7 @@ Public Class clsBL_OprtnLvls
             Return StrRet
         Catch ex As Exception
             Dim strerr As String = Err.Description
+            Throw
         End Try
     End Function
     ''' <summary>
@@ -112,7 +113,7 @@ Public Class clsBL_OprtnLvls
                                 dsgrd.Tables("ITEMDET").Rows(0).Item(intcolcount) = dsval.Tables("ITEMDET").Rows(introwcount).Item(intcolcount)
                             End If
                         Next
-                        If dsgrd.Tables("ITEMDET").Rows.Count > 0 Then
+                        If dsval.Tables("ITEMDET").Rows(introwcount).Item("GrdRecStatus") = "NI" Then
                             strXml = strXml & objthedll.FnXMLInAttrFrmt(dsgrd)
                         End If
                     Next

@@ -97,8 +97,8 @@ Public Class clsBL_STRestriction
             ' end.
             dsxml = objtdll.FnXMLToDS(stritem1, "")
             chkflg = "N"
-            ' If ITEMDET has no rows, nothing is checked and no message is added.
-            For intA = 0 To dsxml.Tables("ITEMDET").Rows.Count - 1
+            ' If the grid has no ITEMDET rows, nothing is checked and no message is added.
+            For intA = 0 To If(dsxml.Tables.Contains("ITEMDET"), dsxml.Tables("ITEMDET").Rows.Count, 0) - 1
                 ' Columns 0 to 13 are read as seven (start, end) pairs: 0 and 1, 2 and 3, and so
                 ' on up to 12 and 13. A value CDate cannot parse throws, and the exception is
                 ' rethrown to the caller.
@@ -189,10 +189,10 @@ Public Class clsBL_STRestriction
                             stritem2 = dsxml.Tables(0).Rows(intB + 1).Item(intC + 1)
 
                             strfrmt4 = CDate(stritem2)
-                            ' Flags when the other row's start or end lies strictly inside this
-                            ' row's period. Periods that only touch, such as 09:00–10:00 and
-                            ' 10:00–11:00, are accepted.
-                            If (strfrmt1 < strfrmt3 And strfrmt2 > strfrmt3) Or (strfrmt1 < strfrmt4 And strfrmt2 > strfrmt4) Then
+                            ' Flags when each period starts before the other ends, so equal or
+                            ' enclosing periods clash. Periods that only touch, such as
+                            ' 09:00–10:00 and 10:00–11:00, are accepted.
+                            If strfrmt1 < strfrmt4 And strfrmt3 < strfrmt2 Then
                                 chkflg = "Y"
                             End If
                         Next

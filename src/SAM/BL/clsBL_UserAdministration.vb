@@ -417,6 +417,10 @@ Public Class clsBL_UserAdministration
             Return result
         Catch ex As Exception
             Err.Raise(Err.Number)
+        Finally
+            If SearchResult IsNot Nothing Then SearchResult.Dispose()
+            If UserSearch IsNot Nothing Then UserSearch.Dispose()
+            If de IsNot Nothing Then de.Dispose()
         End Try
     End Function
 #End Region

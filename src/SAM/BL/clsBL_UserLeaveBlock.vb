@@ -355,6 +355,9 @@ Public Class clsBL_UserLeaveBlock
                     Next
                 Next
             End If
+            dirEntries.Dispose()
+            dirSearcher.Dispose()
+            dirEntry.Dispose()
 
             Return boolUserExists
 

@@ -462,6 +462,9 @@ Public Class clsBL_UserLeaveUnBlock
 
                 Next
             End If
+            results.Dispose()
+            searcher.SearchRoot.Dispose()
+            searcher.Dispose()
 
             Return IsUser
         Catch ex As Exception
