@@ -42,6 +42,7 @@ Namespace BL_NACH
             Catch ex As Exception
                 Dim strerr As String
                 strerr = Err.Description
+                Throw
             End Try
         End Function
 

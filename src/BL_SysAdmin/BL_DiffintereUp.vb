@@ -88,9 +88,8 @@ Namespace BL_SysAdmin
             Catch Excp As Exception
 
 
-                ' After a caught exception the function falls through and returns Nothing, not the
-                ' array.
                 Dim ExcpMsg As String = Err.Description
+                Throw
 
 
             End Try

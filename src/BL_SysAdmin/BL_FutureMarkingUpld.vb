@@ -69,6 +69,7 @@ Namespace BL_SysAdmin
             Catch ex As Exception
                 Dim strerr As String
                 strerr = Err.Description
+                Throw
             End Try
         End Function
 

@@ -72,6 +72,7 @@ Namespace BL_SysAdmin
             Catch ex As Exception
                 Dim strerr As String
                 strerr = Err.Description
+                Throw
             End Try
         End Function
 
@@ -159,6 +160,7 @@ Namespace BL_SysAdmin
             Catch ex As Exception
                 Dim strerr As String
                 strerr = Err.Description
+                Throw
             End Try
         End Function
 
@@ -246,6 +248,7 @@ Namespace BL_SysAdmin
             Catch ex As Exception
                 Dim strerr As String
                 strerr = Err.Description
+                Throw
             End Try
         End Function
 

@@ -105,9 +105,8 @@ Public Class BL_NHBClaim
 
     Catch ex As Exception
 
-      ' After an exception the function reaches its end without Return, so the caller gets Nothing
-      ' instead of an array.
       strError = Err.Description
+      Throw
 
     End Try
 

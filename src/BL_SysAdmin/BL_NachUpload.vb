@@ -105,9 +105,8 @@ Public Class BL_NachUpload
 
     Catch ex As Exception
 
-      ' The exception is caught and the function ends with no Return, so the caller receives
-      ' Nothing instead of an array.
       strError = Err.Description
+      Throw
 
     End Try
 

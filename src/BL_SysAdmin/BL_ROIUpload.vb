@@ -70,6 +70,7 @@ Public Class BL_ROIUpload
             End If
         Catch Err
             ErrDesc = Information.Err.Description
+            Throw
         End Try
     End Function
 

@@ -106,9 +106,8 @@ Public Class BL_ReconUpload_Add
 
     Catch ex As Exception
 
-      ' Any exception is caught here and the function ends without Return, so the caller gets
-      ' Nothing instead of an array.
       strError = Err.Description
+      Throw
 
     End Try
 

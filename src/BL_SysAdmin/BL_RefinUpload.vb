@@ -105,9 +105,8 @@ Public Class BL_RefinUpload
 
     Catch ex As Exception
 
-      ' The exception is caught and no Return follows, so the caller receives Nothing instead of
-      ' an array.
       strError = Err.Description
+      Throw
 
     End Try
 

@@ -48,8 +48,8 @@ Public Class BL_ServiceTax
             Dim objdisp As New DAL_SAMCommon
             Dim strUsrLang As String
             strUsrLang = objbnksysgen.FnRtnEntColValue(ColnEntVar, "evUsrBrwLang")
-            ' The string is converted to a number for this comparison. Non-numeric text throws and
-            ' ends up in the Catch.
+            ' The string is converted to a number for this comparison. Non-numeric text throws, and
+            ' the Catch passes it on.
             If StrLclRet(0) = 1 Then
                 StrRet(1) = StrLclRet(1)
                 intretval = 1
@@ -69,6 +69,7 @@ Public Class BL_ServiceTax
             Return StrRet
         Catch ex As Exception
             strErrDesc = Err.Description
+            Throw
         End Try
     End Function
     Public Property ScrXmlSchema() As String

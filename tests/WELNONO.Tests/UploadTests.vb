@@ -28,9 +28,10 @@ Public Class UploadTests
     End Sub
 
     <Fact>
-    Public Sub NachReversalParsesAndPasses()
+    Public Sub NachReversalPassesParsedRequestAndThrowsOnUnparsableOne()
         Dim bl As New WELNONO.BL_NACH.BL_NACHReversal
         Assert.Equal("-1", bl.FnRecValdtn("uid", Request("N", <NACH_tRev><RefNo>R1</RefNo></NACH_tRev>))(0))
+        Assert.ThrowsAny(Of Exception)(Function() bl.FnRecValdtn("uid", "<Request>"))
     End Sub
 
     <Fact>
