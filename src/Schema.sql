@@ -2,6 +2,7 @@
 -- ApprvSts 'A' marks an approved record.
 
 -- Common: branches, users, employees, menus, screens, roles, products, operations.
+-- Operations carry their product; products carry their category ('D' deposit, 'L' loan).
 CREATE TABLE IF NOT EXISTS SAM_tBrMst (BrId varchar(20) PRIMARY KEY, BrName varchar(100));
 CREATE TABLE IF NOT EXISTS SAM_tEmpMst (EmpId varchar(20) PRIMARY KEY, EmpName varchar(100));
 CREATE TABLE IF NOT EXISTS SAM_tRoleMst (RoleId varchar(20) PRIMARY KEY, RoleName varchar(100), ApprvSts char(1) NOT NULL DEFAULT 'P');
@@ -10,10 +11,10 @@ CREATE TABLE IF NOT EXISTS SAM_tMnuMst (MnuId varchar(30) PRIMARY KEY, MnuName v
 CREATE TABLE IF NOT EXISTS SAM_tScrMst (ScrId varchar(30) PRIMARY KEY, ScrName varchar(100), ApprvSts char(1) NOT NULL DEFAULT 'P');
 CREATE TABLE IF NOT EXISTS SAM_tUsrBrMnu (UsrId varchar(30), BrId varchar(20), MnuId varchar(30), PRIMARY KEY (UsrId, BrId, MnuId));
 CREATE TABLE IF NOT EXISTS SAM_tBrMnuAcs (UsrBrId varchar(20), BrId varchar(20), MnuId varchar(30), PRIMARY KEY (UsrBrId, BrId, MnuId));
-CREATE TABLE IF NOT EXISTS SAM_tPrdMst (PrdId varchar(20) PRIMARY KEY, PrdName varchar(100));
+CREATE TABLE IF NOT EXISTS SAM_tPrdMst (PrdId varchar(20) PRIMARY KEY, PrdName varchar(100), PrdCategory char(1));
 CREATE TABLE IF NOT EXISTS SAM_tBOPrdMst (PrdId varchar(20) PRIMARY KEY, PrdName varchar(100));
 CREATE TABLE IF NOT EXISTS SAM_tOprtnTypeMst (OprtnTypeId varchar(20) PRIMARY KEY, OprtnTypeName varchar(100));
-CREATE TABLE IF NOT EXISTS SAM_tBusnsOprtnMst (OprtnId varchar(20) PRIMARY KEY, OprtnName varchar(100), OprtnTypeId varchar(20), ApprvSts char(1) NOT NULL DEFAULT 'P');
+CREATE TABLE IF NOT EXISTS SAM_tBusnsOprtnMst (OprtnId varchar(20) PRIMARY KEY, OprtnName varchar(100), OprtnTypeId varchar(20), ApprvSts char(1) NOT NULL DEFAULT 'P', PrdID varchar(20));
 CREATE TABLE IF NOT EXISTS SAM_tGLHeadMst (GLHeadId varchar(20) PRIMARY KEY, GLHeadName varchar(100));
 CREATE TABLE IF NOT EXISTS SAM_tOptnTypeMst (OptnTypeId varchar(20) PRIMARY KEY, OptnTypeName varchar(100));
 CREATE TABLE IF NOT EXISTS SAM_tOptnMst (OptnId varchar(20) PRIMARY KEY, OptnName varchar(100), OptnTypeId varchar(20));
@@ -25,7 +26,7 @@ CREATE TABLE IF NOT EXISTS SAM_tUsrRole (UsrId varchar(30), RoleId varchar(20), 
 CREATE TABLE IF NOT EXISTS SAM_tUsrPrvlg (UsrId varchar(30), MnuId varchar(30), ApprvSts char(1) NOT NULL DEFAULT 'P', PRIMARY KEY (UsrId, MnuId));
 CREATE TABLE IF NOT EXISTS SAM_tRolePrvlg (RoleId varchar(20), MnuId varchar(30), ApprvSts char(1) NOT NULL DEFAULT 'P', PRIMARY KEY (RoleId, MnuId));
 
--- Issue 4: user and screen time restrictions. Each row is one slot: a from/to time for each
+-- User and screen time restrictions. Each row is one slot: a from/to time for each
 -- weekday, Monday to Sunday. ApprvSts 'A' marks an approved row.
 
 CREATE TABLE IF NOT EXISTS SAM_tUsrTimeRstrct_h (
@@ -47,7 +48,7 @@ CREATE TABLE IF NOT EXISTS SAM_tScrTimeRstrct_h (
   PRIMARY KEY (Menu_Id, SlNo));
 
 -- Tables behind the branch, bank system init, general code and bill, target, auto-post and
--- account checks (PostgreSQL stands in for SQL Server). Branches are in SAM_tBrMst (Schema.sql).
+-- account checks. Branches are in SAM_tBrMst.
 
 CREATE TABLE IF NOT EXISTS SAM_tGeneral (Code varchar(20) PRIMARY KEY, Descr varchar(100));
 CREATE TABLE IF NOT EXISTS INS_tTargetEnt (TargetID varchar(20) PRIMARY KEY, BrId varchar(20) NOT NULL, BusnsDt date NOT NULL, TargetAmt numeric(18,2));
@@ -76,11 +77,6 @@ RETURNS TABLE ("ERRORNO" varchar, "CTRL" varchar, "VALUE" varchar) LANGUAGE sql 
 $$;
 
 -- Business operations, charges, rules, products, reports, sequences, branch profiles and payout types.
--- ApprvSts 'A' marks an approved record.
-
--- Operations carry their product; products carry their category ('D' deposit, 'L' loan).
-ALTER TABLE SAM_tBusnsOprtnMst ADD COLUMN IF NOT EXISTS PrdID varchar(20);
-ALTER TABLE SAM_tPrdMst ADD COLUMN IF NOT EXISTS PrdCategory char(1);
 
 -- Product charges and the charges linked to business operations.
 CREATE TABLE IF NOT EXISTS SAM_tPrdChrgHdr (PrdChrgID varchar(20) PRIMARY KEY, PrdID varchar(20) NOT NULL);

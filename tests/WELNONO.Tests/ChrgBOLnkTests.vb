@@ -1,6 +1,6 @@
 Imports WELNONO.SAM.BL
 
-''' <summary>Assertions shared by the issue-5 check tests.</summary>
+''' <summary>Assertions shared by the screens' check tests.</summary>
 Public Module CheckOutcome
     ''' <summary>The check's status, its one message code and the message text.</summary>
     Public Sub AssertOutcome(ByVal ret As String(), ByVal strStatus As String, ByVal strCode As String, ByVal strText As String)
