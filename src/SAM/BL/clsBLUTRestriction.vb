@@ -233,11 +233,7 @@ Public Class clsBLUTRestriction
     ''' </summary>
     Public Function FuncSelectDetails(ByVal UniqueId As String, ByVal values As String) As String
         Try
-            Dim str As String
-
-            str = objDAL.FuncSAM_sSelUTRest(UniqueId, values)
-
-            Return str
+            Return objDAL.FuncSAM_sSelUTRest(UniqueId, values)
         Catch
             Throw
         End Try
@@ -401,11 +397,7 @@ Public Class clsBLUTRestriction
 
     Public Function FuncSelectDetailsAHA(ByVal UniqueId As String, ByVal values As String) As String
         Try
-            Dim str As String
-
-            str = objDAL.FuncSAM_sSelUTRestAHA(UniqueId, values)
-
-            Return str
+            Return objDAL.FuncSAM_sSelUTRestAHA(UniqueId, values)
         Catch
             Throw
         End Try
