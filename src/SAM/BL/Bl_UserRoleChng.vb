@@ -85,9 +85,9 @@ Public Class BL_UserRoleChng
             Dim strbranch As String
             Dim DefaultRoleId As String
             Dim ds As New DataSet
-            Dim UserRole As String
+            Dim AvailableRoles As String
+            Dim strColumn As String = ""
             Dim strCaption As String = ""
-            Dim strCaption1 As String = ""
             Dim strValu As String = ""
             Dim strValu1 As String = ""
             Dim strTable As String = ""
@@ -106,7 +106,7 @@ Public Class BL_UserRoleChng
             ' Only the first row of the first table is read. An empty table makes Rows(0) throw,
             ' and a DBNull field makes CType throw.
             strbranch = CType(Me.ds.Tables(0).Rows(0).Item("BrId"), String)
-            UserRole = CType(Me.ds.Tables(0).Rows(0).Item("UsrRoleId_AssignValueAvailable"), String)
+            AvailableRoles = CType(Me.ds.Tables(0).Rows(0).Item("UsrRoleId_AssignValueAvailable"), String)
             DefaultRoleId = CType(Me.ds.Tables(0).Rows(0).Item("DefaultRoleId"), String)
             UsrName = CType(Me.ds.Tables(0).Rows(0).Item("UsrName"), String)
             EmpId = CType(Me.ds.Tables(0).Rows(0).Item("EmpId"), String)
@@ -119,11 +119,11 @@ Public Class BL_UserRoleChng
             If Not isValidBranch(UniqueId, strbranch) Then
                 StrVal(0) = "0"
                 strTable = "Table"
-                strCaption = "BrId"
-                strCaption1 = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(Me._ScrXmlCaption, strTable, strCaption)
+                strColumn = "BrId"
+                strCaption = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(Me._ScrXmlCaption, strTable, strColumn)
 
                 strValu = ObjTDll.FNReadResource("V002", Me.strlang, "MSG")
-                strValu1 = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(strCaption1, strValu)
+                strValu1 = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(strCaption, strValu)
                 strerrmsg = objXMLMsg.FuncAppendMessage(Me.strerrmsg, "V002", "VALIDATION", strValu1, strValCode1)
 
             End If
@@ -131,23 +131,23 @@ Public Class BL_UserRoleChng
             If Not isValidEmpId(UniqueId, EmpId) Then
                 StrVal(0) = "0"
                 strTable = "Table"
-                strCaption = "EmpId"
-                strCaption1 = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(Me._ScrXmlCaption, strTable, strCaption)
+                strColumn = "EmpId"
+                strCaption = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(Me._ScrXmlCaption, strTable, strColumn)
 
                 strValu = ObjTDll.FNReadResource("V002", Me.strlang, "MSG")
-                strValu1 = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(strCaption1, strValu)
+                strValu1 = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(strCaption, strValu)
                 strerrmsg = objXMLMsg.FuncAppendMessage(Me.strerrmsg, "V002", "VALIDATION", strValu1, strValCode1)
 
             End If
 
-            If Not DefaultFoundInRole(DefaultRoleId, UserRole) Then
+            If Not DefaultFoundInRole(DefaultRoleId, AvailableRoles) Then
                 StrVal(0) = "0"
                 strTable = "Table"
-                strCaption = "DefaultRoleId"
-                strCaption1 = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(Me._ScrXmlCaption, strTable, strCaption)
+                strColumn = "DefaultRoleId"
+                strCaption = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(Me._ScrXmlCaption, strTable, strColumn)
 
                 strValu = ObjTDll.FNReadResource("V002", Me.strlang, "MSG")
-                strValu1 = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(strCaption1, strValu)
+                strValu1 = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(strCaption, strValu)
                 strerrmsg = objXMLMsg.FuncAppendMessage(Me.strerrmsg, "V002", "VALIDATION", strValu1, strValCode1)
 
             End If
@@ -175,8 +175,8 @@ Public Class BL_UserRoleChng
         Dim str_table As String
         Dim StrSql As String
         Dim StrRes As String
+        Dim strColumn As String = ""
         Dim strCaption As String = ""
-        Dim strCaption1 As String = ""
         Dim strValu As String = ""
         Dim strValu1 As String = ""
         Dim strTable As String = ""
@@ -197,11 +197,11 @@ Public Class BL_UserRoleChng
             If ValidUserName(UniqueId, UserId) Then
                 StrVal(0) = "0"
                 strTable = "Table"
-                strCaption = "UsrID"
-                strCaption1 = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(Me._ScrXmlCaption, strTable, strCaption)
+                strColumn = "UsrID"
+                strCaption = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(Me._ScrXmlCaption, strTable, strColumn)
 
                 strValu = ObjTDll.FNReadResource("V023", Me.strlang, "MSG")
-                strValu1 = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(strCaption1, strValu)
+                strValu1 = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(strCaption, strValu)
                 strerrmsg = objXMLMsg.FuncAppendMessage(Me.strerrmsg, "V023", "VALIDATION", strValu1, strValCode1)
 
 
@@ -262,8 +262,8 @@ Public Class BL_UserRoleChng
         Dim str_table As String
         Dim StrSql As String
         Dim StrRes As String
+        Dim strColumn As String = ""
         Dim strCaption As String = ""
-        Dim strCaption1 As String = ""
         Dim strValu As String = ""
         Dim strValu1 As String = ""
         Dim strTable As String = ""
@@ -281,11 +281,11 @@ Public Class BL_UserRoleChng
             If isValidUserName(UniqueId, UserId) Then
                 StrVal(0) = "0"
                 strTable = "Table"
-                strCaption = "UsrID"
-                strCaption1 = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(Me._ScrXmlCaption, strTable, strCaption)
+                strColumn = "UsrID"
+                strCaption = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(Me._ScrXmlCaption, strTable, strColumn)
 
                 strValu = ObjTDll.FNReadResource("V023", Me.strlang, "MSG")
-                strValu1 = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(strCaption1, strValu)
+                strValu1 = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(strCaption, strValu)
                 strerrmsg = objXMLMsg.FuncAppendMessage(Me.strerrmsg, "V023", "VALIDATION", strValu1, strValCode1)
             End If
             StrVal(1) = Me.strerrmsg
@@ -415,11 +415,11 @@ Public Class BL_UserRoleChng
         End Try
     End Function
 
-    Private Function isValidEmpId(ByVal UniqueId As String, ByVal BranchId As String) As Boolean
+    Private Function isValidEmpId(ByVal UniqueId As String, ByVal EmpId As String) As Boolean
         Try
             Dim ObjDSet As New DataSet
             Dim bIsNewSet As Boolean = False
-            Return ObjCOmm.FuncChkValidEmpId(UniqueId, BranchId)
+            Return ObjCOmm.FuncChkValidEmpId(UniqueId, EmpId)
         Catch ex As Exception
             Throw
         End Try
