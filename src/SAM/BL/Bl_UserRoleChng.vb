@@ -84,22 +84,19 @@ Public Class BL_UserRoleChng
             Dim bcode As String
             Dim strbranch As String
             Dim DefaultRoleId As String
-            Dim ds As New DataSet
             Dim AvailableRoles As String
             Dim strColumn As String = ""
             Dim strCaption As String = ""
             Dim strValu As String = ""
             Dim strValu1 As String = ""
             Dim strTable As String = ""
-            Dim strTable1 As String = ""
-            Dim strValCode As String = ""
             Dim strValCode1 As String = ""
             Dim UsrName As String
             Dim EmpId As String
 
             ReDim StrVal(3)
 
-            ' Parses into the instance fields ds, strerrmsg and ColnEntVar, not the local ds.
+            ' Parses into the instance fields ds, strerrmsg and ColnEntVar.
             ' Their values stay on the instance after the call.
             objXMLMsg.FuncGetXMLString(StrXML, ColnEntVar, Me.ds, Me.strerrmsg, Me._ScrXmlSchema)
 
@@ -167,7 +164,6 @@ Public Class BL_UserRoleChng
     Function VerifyExistingUser(ByVal StrXML As String, ByVal UniqueId As String) As String()
         Dim StrVal() As String
         Dim UserId As String
-        Dim ds As New DataSet
         Dim str_VCode As String
         Dim str_Dummy As String
         Dim str_Val As String
@@ -180,8 +176,6 @@ Public Class BL_UserRoleChng
         Dim strValu As String = ""
         Dim strValu1 As String = ""
         Dim strTable As String = ""
-        Dim strTable1 As String = ""
-        Dim strValCode As String = ""
         Dim strValCode1 As String = ""
         Try
 
@@ -222,7 +216,6 @@ Public Class BL_UserRoleChng
     Function VerifyExistingApprovedUser(ByVal StrXML As String, ByVal UniqueId As String) As String()
         Dim StrVal() As String
         Dim UserId As String
-        Dim ds As New DataSet
 
         Try
 
@@ -254,7 +247,6 @@ Public Class BL_UserRoleChng
     Function VerifyNewUser(ByVal StrXML As String, ByVal UniqueId As String) As String()
         Dim StrVal() As String
         Dim UserId As String
-        Dim ds As New DataSet
         Dim str_VCode As String
         Dim str_Dummy As String
         Dim str_Val As String
@@ -267,8 +259,6 @@ Public Class BL_UserRoleChng
         Dim strValu As String = ""
         Dim strValu1 As String = ""
         Dim strTable As String = ""
-        Dim strTable1 As String = ""
-        Dim strValCode As String = ""
         Dim strValCode1 As String = ""
 
         Try
@@ -325,7 +315,6 @@ Public Class BL_UserRoleChng
         Try
             Dim ds As New DataSet
             Dim strval() As String
-            Dim str_UserIDs() As String
             Dim str_UserID As String
             Dim str_VCode As String
             Dim str_Dummy As String
@@ -342,7 +331,6 @@ Public Class BL_UserRoleChng
 
             ' Three elements (0 to 2). Only elements 0 and 1 are filled.
             ReDim strval(2)
-            ReDim str_UserIDs(2)
 
             objXMLMsg.FuncGetXMLString(StrXML, ColnEntVar, ds, strerrmsg, Me._ScrXmlSchema)
 
@@ -407,8 +395,6 @@ Public Class BL_UserRoleChng
     End Function
     Private Function isValidBranch(ByVal UniqueId As String, ByVal BranchId As String) As Boolean
         Try
-            Dim ObjDSet As New DataSet
-            Dim bIsNewSet As Boolean = False
             Return ObjCOmm.FuncChkValidBranch(UniqueId, BranchId)
         Catch ex As Exception
             Throw
@@ -417,8 +403,6 @@ Public Class BL_UserRoleChng
 
     Private Function isValidEmpId(ByVal UniqueId As String, ByVal EmpId As String) As Boolean
         Try
-            Dim ObjDSet As New DataSet
-            Dim bIsNewSet As Boolean = False
             Return ObjCOmm.FuncChkValidEmpId(UniqueId, EmpId)
         Catch ex As Exception
             Throw
@@ -432,7 +416,6 @@ Public Class BL_UserRoleChng
     Public Function isValidWindowsUser(ByVal UniqueId As String, ByVal UserName As String) As Boolean
         Try
             Dim oDE As DirectoryEntry
-            Dim oResult As Collection
             Dim oProp As System.DirectoryServices.PropertyCollection
             Dim pcResult As Collection
             Dim v As Integer
@@ -441,14 +424,10 @@ Public Class BL_UserRoleChng
             Dim adSearcher As DirectorySearcher
             Dim adResults As SearchResultCollection
             Dim adResult As SearchResult
-            Dim adpath As String
             Dim objname As Object
             Dim bmatch As Boolean
 
-            adpath = WELNONO.Global_asax.strserver
-
-            oDE = New DirectoryEntry(adpath)
-            oResult = New Collection
+            oDE = New DirectoryEntry(WELNONO.Global_asax.strserver)
             oDE.RefreshCache()
 
             adSearcher = New DirectorySearcher(oDE)
