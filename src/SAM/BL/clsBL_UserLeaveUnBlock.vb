@@ -100,7 +100,7 @@ Public Class clsBL_UserLeaveUnBlock
             Dim RecType As String
             Dim BranchId As String
             Dim DefaultRole As String
-            Dim AvailableRole As String
+            Dim AvailableRoles As String
             Dim EmpId As String
             Dim UserName As String
             Dim Str() As String = New String(3) {}
@@ -112,7 +112,7 @@ Public Class clsBL_UserLeaveUnBlock
             ' Only the first row of the first table is read. An empty table or a missing column
             ' throws, and the handler rethrows it.
             BranchId = ds.Tables(0).Rows(0).Item("BrId")
-            AvailableRole = ds.Tables(0).Rows(0).Item("UsrRoleId_AssignValueAvailable")
+            AvailableRoles = ds.Tables(0).Rows(0).Item("UsrRoleId_AssignValueAvailable")
             DefaultRole = ds.Tables(0).Rows(0).Item("DefaultRoleId")
             UserName = ds.Tables(0).Rows(0).Item("UsrName")
             EmpId = ds.Tables(0).Rows(0).Item("EmpId")
@@ -126,46 +126,46 @@ Public Class clsBL_UserLeaveUnBlock
             If Not isValidBranch(UniqueId, BranchId) Then
 
                 Str(0) = "0"
-                Dim strpara, strNeed, strmsg As String
-                strpara = "Table"
-                strNeed = "BrId"
+                Dim strTable, strColumn, strCaption As String
+                strTable = "Table"
+                strColumn = "BrId"
                 ' The BrId caption is put into the V002 text so the message names the field. The
                 ' EmpId and DefaultRoleId checks below follow the same pattern.
-                strmsg = clsXMLMessage.FnReadCaption(_ScrXmlCaption, strpara, strNeed)
+                strCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTable, strColumn)
                 Dim msgVar As String
                 msgVar = ObjTDll.FNReadResource("V002", strlang, "MSG")
-                Dim TeleSmsEn As String
-                TeleSmsEn = clsXMLMessage.FnAssgnMsgParam(strmsg, msgVar)
-                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", TeleSmsEn)
+                Dim strMsgText As String
+                strMsgText = clsXMLMessage.FnAssgnMsgParam(strCaption, msgVar)
+                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", strMsgText)
             End If
 
             If Not isValidEmpId(UniqueId, EmpId) Then
 
                 Str(0) = "0"
-                Dim strpara, strNeed, strmsg As String
-                strpara = "Table"
-                strNeed = "EmpId"
-                strmsg = clsXMLMessage.FnReadCaption(_ScrXmlCaption, strpara, strNeed)
+                Dim strTable, strColumn, strCaption As String
+                strTable = "Table"
+                strColumn = "EmpId"
+                strCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTable, strColumn)
                 Dim msgVar As String
                 msgVar = ObjTDll.FNReadResource("V002", strlang, "MSG")
-                Dim TeleSmsEn As String
-                TeleSmsEn = clsXMLMessage.FnAssgnMsgParam(strmsg, msgVar)
-                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", TeleSmsEn)
+                Dim strMsgText As String
+                strMsgText = clsXMLMessage.FnAssgnMsgParam(strCaption, msgVar)
+                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", strMsgText)
             End If
 
-            ' AvailableRole holds an XML list of role ids, not a single id.
-            If Not DefaultFoundInRole(DefaultRole, AvailableRole) Then
+            ' AvailableRoles holds an XML list of role ids, not a single id.
+            If Not DefaultFoundInRole(DefaultRole, AvailableRoles) Then
 
                 Str(0) = "0"
-                Dim strpara, strNeed, strmsg As String
-                strpara = "Table"
-                strNeed = "DefaultRoleId"
-                strmsg = clsXMLMessage.FnReadCaption(_ScrXmlCaption, strpara, strNeed)
+                Dim strTable, strColumn, strCaption As String
+                strTable = "Table"
+                strColumn = "DefaultRoleId"
+                strCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTable, strColumn)
                 Dim msgVar As String
                 msgVar = ObjTDll.FNReadResource("V002", strlang, "MSG")
-                Dim TeleSmsEn As String
-                TeleSmsEn = clsXMLMessage.FnAssgnMsgParam(strmsg, msgVar)
-                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", TeleSmsEn)
+                Dim strMsgText As String
+                strMsgText = clsXMLMessage.FnAssgnMsgParam(strCaption, msgVar)
+                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", strMsgText)
             End If
 
             Str(1) = strerrmsg
@@ -245,15 +245,15 @@ Public Class clsBL_UserLeaveUnBlock
 
             If isValidUserName(UniqueId, UserId) Then
                 Str(0) = "0"
-                Dim strpara, strNeed, strmsg As String
-                strpara = "Table"
-                strNeed = "UsrID"
-                strmsg = clsXMLMessage.FnReadCaption(_ScrXmlCaption, strpara, strNeed)
+                Dim strTable, strColumn, strCaption As String
+                strTable = "Table"
+                strColumn = "UsrID"
+                strCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTable, strColumn)
                 Dim msgVar As String
                 msgVar = ObjTDll.FNReadResource("V023", strlang, "MSG")
-                Dim TeleSmsEn As String
-                TeleSmsEn = clsXMLMessage.FnAssgnMsgParam(strmsg, msgVar)
-                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V023", "VALIDATION", TeleSmsEn)
+                Dim strMsgText As String
+                strMsgText = clsXMLMessage.FnAssgnMsgParam(strCaption, msgVar)
+                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V023", "VALIDATION", strMsgText)
             End If
 
             Str(1) = strerrmsg
@@ -385,16 +385,16 @@ Public Class clsBL_UserLeaveUnBlock
         End Try
     End Function
     ''' <summary>
-    ''' VerifyFields passes the employee id through the parameter named BranchId.
+    ''' VerifyFields passes the employee id through the parameter EmpId.
     ''' </summary>
-    Private Function isValidEmpId(ByVal UniqueId As String, ByVal BranchId As String) As Boolean
+    Private Function isValidEmpId(ByVal UniqueId As String, ByVal EmpId As String) As Boolean
         'The validity of the employee id is checked, if it is return true
         'else return false
         Try
             Dim ds As New DataSet
             Dim i As Integer = 0
             isValidEmpId = False
-            isValidEmpId = ObjCOmm.FuncChkValidEmpId(UniqueId, (BranchId))
+            isValidEmpId = ObjCOmm.FuncChkValidEmpId(UniqueId, (EmpId))
 
         Catch ex As Exception
             Throw
