@@ -104,7 +104,6 @@ Public Class clsBL_UserLeaveUnBlock
             Dim EmpId As String
             Dim UserName As String
             Dim Str() As String = New String(3) {}
-            Dim DsDefault As New DataSet
 
             'Retrieve the values from XMl and assign it to local variables
             objXMLMsg.FuncGetXMLString(StrXML, ColnEntVar, ds, strerrmsg, _ScrXmlSchema)
@@ -181,7 +180,6 @@ Public Class clsBL_UserLeaveUnBlock
     Public Function VerifyExistingUser(ByVal StrXML As String, ByVal UniqueId As String) As String()
         Try
             Dim UserId As String
-            Dim DsUser As New DataSet
             Dim Str() As String = New String(3) {}
             'Retrieve the values from XMl and assign it to local variables
 
@@ -205,7 +203,6 @@ Public Class clsBL_UserLeaveUnBlock
     Public Function VerifyExistingApprovedUser(ByVal StrXML As String, ByVal UniqueId As String) As String()
         Try
             Dim UserId As String
-            Dim DsUser As New DataSet
             Dim Str() As String = New String(3) {}
             'Retrieve the values from XMl and assign it to local variables
 
@@ -234,7 +231,6 @@ Public Class clsBL_UserLeaveUnBlock
     Public Function VerifyNewUser(ByVal StrXML As String, ByVal UniqueId As String) As String()
         Try
             Dim UserId As String
-            Dim DsUser As New DataSet
             Dim Str() As String = New String(3) {}
             'Retrieve the values from XMl and assign it to local variables
 
@@ -375,8 +371,6 @@ Public Class clsBL_UserLeaveUnBlock
         'The validity of the branch id in the DMT_TMT_DEFBRANCHES is checked, if it is return true
         'else return false
         Try
-            Dim ds As New DataSet
-            Dim i As Integer = 0
             isValidBranch = False
             isValidBranch = ObjCOmm.FuncChkValidBranch(UniqueId, (BranchId))
 
@@ -391,8 +385,6 @@ Public Class clsBL_UserLeaveUnBlock
         'The validity of the employee id is checked, if it is return true
         'else return false
         Try
-            Dim ds As New DataSet
-            Dim i As Integer = 0
             isValidEmpId = False
             isValidEmpId = ObjCOmm.FuncChkValidEmpId(UniqueId, (EmpId))
 
@@ -412,7 +404,6 @@ Public Class clsBL_UserLeaveUnBlock
         Try
 
             Dim entry As System.DirectoryServices.DirectoryEntry
-            Dim userscoll As Collection
             Dim attribcoll As System.DirectoryServices.PropertyCollection
             Dim attribut As System.DirectoryServices.PropertyValueCollection
             Dim IsUser As Boolean
@@ -424,9 +415,7 @@ Public Class clsBL_UserLeaveUnBlock
             Dim directory As String = WELNONO.Global_asax.strserver
             propertyName = "name"
 
-            ' Crt collection
             entry = New System.DirectoryServices.DirectoryEntry(directory)
-            userscoll = New Collection
 
             ' reference cache
             entry.RefreshCache()
