@@ -95,7 +95,7 @@ Public Class clsBL_UserAdministration
         ' and ColnEntVar untouched.
         Dim ColnEntVar() As Collection
         Dim DS As New DataSet
-        Dim ErrRes, StrXMLNew, strerrmsg1, UserName, FuncRes As String
+        Dim ErrRes, StrXMLNew, strerrmsg1, UserId, FuncRes As String
         Dim ResArry(), FuncArry() As String
         Dim veCode, Status As Integer
 
@@ -112,8 +112,8 @@ Public Class clsBL_UserAdministration
 
             ' Only the first row is read, and a message with no rows in its first table throws
             ' here.
-            UserName = DS.Tables(0).Rows(0).Item("UsrID")
-            DS = ObjTDll.FnXMLToDS(ObjCOmm.FuncUserInfo(UniqueId, UserName), "")
+            UserId = DS.Tables(0).Rows(0).Item("UsrID")
+            DS = ObjTDll.FnXMLToDS(ObjCOmm.FuncUserInfo(UniqueId, UserId), "")
             ' A missing table and an empty table are both treated as "user not found" and give the
             ' same V008 message.
             If DS.Tables.Count > 0 Then
@@ -185,16 +185,16 @@ Public Class clsBL_UserAdministration
     End Function
 #End Region
 
-#Region "Private Function isValidEmpId(ByVal UniqueId as String,ByVal BranchId as String) As Boolean"
+#Region "Private Function isValidEmpId(ByVal UniqueId as String,ByVal EmpId as String) As Boolean"
     'PURPOSE      :   Checks Whether the Employee Id Exists
     '               
     'Input        :   UniqueId of the form on which the event happened and the employee id
     'Return type  :   Boolean
-    Private Function isValidEmpId(ByVal UniqueId As String, ByVal BranchId As String) As Boolean
+    Private Function isValidEmpId(ByVal UniqueId As String, ByVal EmpId As String) As Boolean
         Try
             Dim DS As New DataSet
             Dim Result As Boolean = False
-            Return ObjCOmm.FuncChkValidEmpId(UniqueId, BranchId)
+            Return ObjCOmm.FuncChkValidEmpId(UniqueId, EmpId)
         Catch ex As Exception
             Throw
         End Try
@@ -210,7 +210,7 @@ Public Class clsBL_UserAdministration
     'Return       :   String array
     Public Function VerifyNewUser(ByVal StrXML As String, ByVal UniqueId As String) As String()
         Dim ResArry() As String
-        Dim UsrID, ErrMsg, ValueList, Caption, CapColumnNm, CapTableNm As String
+        Dim UsrID, ErrMsg, MsgText, Caption, CapColumnNm, CapTableNm As String
         Try
             ' When the user id is not yet taken, slot 0 stays Nothing rather than "-1". Only the
             ' failure case writes "0".
@@ -231,8 +231,8 @@ Public Class clsBL_UserAdministration
                 ErrMsg = ObjTDll.FNReadResource("V023", strlang, "MSG")
                 ' The V023 text is filled with the screen caption of UsrID, so the message names
                 ' the field as the screen labels it.
-                ValueList = objXMLMsg.FnAssgnMsgParam(Caption, ErrMsg)
-                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V023", "VALIDATION", ValueList, "")
+                MsgText = objXMLMsg.FnAssgnMsgParam(Caption, ErrMsg)
+                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V023", "VALIDATION", MsgText, "")
             End If
             ResArry(1) = strerrmsg
             Return ResArry
@@ -307,7 +307,7 @@ Public Class clsBL_UserAdministration
         Dim VeCode, DefaultRole, Mode, EmpId As String
         Dim BrId, AvailableRoles As String
         Dim ResArry() As String
-        Dim ErrMsg, ValueList, Caption, CapColumnNm, CapTableNm As String
+        Dim ErrMsg, MsgText, Caption, CapColumnNm, CapTableNm As String
         Try
             ResArry = New String(3) {}
             Dim DS1 As New DataSet
@@ -329,10 +329,9 @@ Public Class clsBL_UserAdministration
                 CapColumnNm = "BrId"
                 Caption = objXMLMsg.FnReadCaption(_ScrXmlCaption, CapTableNm, CapColumnNm)
                 ErrMsg = ObjTDll.FNReadResource("V002", strlang, "MSG")
-                ValueList = objXMLMsg.FnAssgnMsgParam(Caption, ErrMsg)
-                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", ValueList, "")
+                MsgText = objXMLMsg.FnAssgnMsgParam(Caption, ErrMsg)
+                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", MsgText, "")
             End If
-            ' EmpId goes in as the second argument, whose parameter is named BranchId.
             If Not isValidEmpId(UniqueId, EmpId) Then
                 ResArry(0) = "0"
                 CapTableNm = "Table"
@@ -341,8 +340,8 @@ Public Class clsBL_UserAdministration
                 ' V002 is reused for branch, employee and default role. Only the caption from
                 ' ScrXmlCaption tells the three messages apart.
                 ErrMsg = ObjTDll.FNReadResource("V002", strlang, "MSG")
-                ValueList = objXMLMsg.FnAssgnMsgParam(Caption, ErrMsg)
-                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", ValueList, "")
+                MsgText = objXMLMsg.FnAssgnMsgParam(Caption, ErrMsg)
+                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", MsgText, "")
             End If
             ' AvailableRoles is itself XML; DefaultFoundInRole turns it into a DataSet before
             ' comparing.
@@ -352,8 +351,8 @@ Public Class clsBL_UserAdministration
                 CapColumnNm = "DefaultRoleId"
                 Caption = objXMLMsg.FnReadCaption(_ScrXmlCaption, CapTableNm, CapColumnNm)
                 ErrMsg = ObjTDll.FNReadResource("V002", strlang, "MSG")
-                ValueList = objXMLMsg.FnAssgnMsgParam(Caption, ErrMsg)
-                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", ValueList, "")
+                MsgText = objXMLMsg.FnAssgnMsgParam(Caption, ErrMsg)
+                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", MsgText, "")
             End If
             ResArry(1) = strerrmsg
             Return ResArry
@@ -375,9 +374,9 @@ Public Class clsBL_UserAdministration
         Dim tbl As Collection
         Dim result As Boolean
         Dim i As Integer
-        Dim sName As DirectoryEntry
+        Dim UserEntry As DirectoryEntry
         Dim UserSearch As DirectorySearcher
-        Dim SearchResult As SearchResultCollection
+        Dim SearchResults As SearchResultCollection
         Dim entryPath As String
         Dim oResult As SearchResult
         Dim Item As Object
@@ -394,20 +393,20 @@ Public Class clsBL_UserAdministration
             UserSearch.Filter = "(&(objectClass=user))"
             UserSearch.SearchScope = System.DirectoryServices.SearchScope.Subtree
 
-            SearchResult = UserSearch.FindAll
+            SearchResults = UserSearch.FindAll
             result = False
-            If SearchResult.Count <> 0 Then
-                For Each oResult In SearchResult
-                    sName = oResult.GetDirectoryEntry()
+            If SearchResults.Count <> 0 Then
+                For Each oResult In SearchResults
+                    UserEntry = oResult.GetDirectoryEntry()
                     ' The inner loop runs once per value of "name", but every pass makes the same
                     ' test, so it can only set result to True again. Accounts with no "name" value
                     ' are never tested.
-                    For Each Item In sName.Properties("name")
+                    For Each Item In UserEntry.Properties("name")
                         ' Only accounts whose primarygroupid equals 513 can match.
-                        If sName.Properties("primarygroupid").Value = 513 Then
+                        If UserEntry.Properties("primarygroupid").Value = 513 Then
                             ' The account name is compared ignoring case. No results, or no
                             ' matching account, leaves result False.
-                            If UCase(sName.Properties("samaccountname").Value) = UCase(UserName) Then
+                            If UCase(UserEntry.Properties("samaccountname").Value) = UCase(UserName) Then
                                 result = True
                             End If
                         End If
@@ -418,7 +417,7 @@ Public Class clsBL_UserAdministration
         Catch ex As Exception
             Err.Raise(Err.Number)
         Finally
-            If SearchResult IsNot Nothing Then SearchResult.Dispose()
+            If SearchResults IsNot Nothing Then SearchResults.Dispose()
             If UserSearch IsNot Nothing Then UserSearch.Dispose()
             If de IsNot Nothing Then de.Dispose()
         End Try
