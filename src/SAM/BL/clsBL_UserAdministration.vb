@@ -96,13 +96,12 @@ Public Class clsBL_UserAdministration
         Dim ColnEntVar() As Collection
         Dim DS As New DataSet
         Dim ErrRes, StrXMLNew, strerrmsg1, UserId, FuncRes As String
-        Dim ResArry(), FuncArry() As String
+        Dim FuncArry() As String
         Dim veCode, Status As Integer
 
         Try
             ' Slots 0 and 1 are filled. Slot 0 is "-1" when the user record is found and "0" when
             ' it is not.
-            ResArry = New String(2) {}
             FuncArry = New String(2) {}
             objXMLMsg.FuncGetXMLString(StrXML, ColnEntVar, DS, strerrmsg, _ScrXmlSchema)
             strscreen = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evMnuId")
@@ -176,8 +175,6 @@ Public Class clsBL_UserAdministration
     'Return type  :   Boolean
     Private Function isValidBranch(ByVal UniqueId As String, ByVal BranchId As String) As Boolean
         Try
-            Dim DS As New DataSet
-            Dim Result As Boolean = False
             Return ObjCOmm.FuncChkValidBranch(UniqueId, BranchId)
         Catch ex As Exception
             Throw
@@ -192,8 +189,6 @@ Public Class clsBL_UserAdministration
     'Return type  :   Boolean
     Private Function isValidEmpId(ByVal UniqueId As String, ByVal EmpId As String) As Boolean
         Try
-            Dim DS As New DataSet
-            Dim Result As Boolean = False
             Return ObjCOmm.FuncChkValidEmpId(UniqueId, EmpId)
         Catch ex As Exception
             Throw
@@ -215,7 +210,6 @@ Public Class clsBL_UserAdministration
             ' When the user id is not yet taken, slot 0 stays Nothing rather than "-1". Only the
             ' failure case writes "0".
             ResArry = New String(3) {}
-            Dim DS1 As New DataSet
             objXMLMsg.FuncGetXMLString(StrXML, ColnEntVar, ds, strerrmsg, _ScrXmlSchema)
             UsrID = ds.Tables(0).Rows(0).Item("UsrId")
             strlang = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evUsrBrwLang")
@@ -252,7 +246,6 @@ Public Class clsBL_UserAdministration
         Dim UsrID As String
         Try
             ResArry = New String(3) {}
-            Dim DS1 As New DataSet
             objXMLMsg.FuncGetXMLString(StrXML, ColnEntVar, ds, strerrmsg, _ScrXmlSchema)
             UsrID = ds.Tables(0).Rows(0).Item("UsrId")
             strlang = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evUsrBrwLang")
@@ -280,7 +273,6 @@ Public Class clsBL_UserAdministration
         Dim UsrID As String
         Try
             ResArry = New String(3) {}
-            Dim DS1 As New DataSet
             objXMLMsg.FuncGetXMLString(StrXML, ColnEntVar, ds, strerrmsg, _ScrXmlSchema)
             UsrID = ds.Tables(0).Rows(0).Item("UsrId")
             strlang = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evUsrBrwLang")
@@ -310,7 +302,6 @@ Public Class clsBL_UserAdministration
         Dim ErrMsg, MsgText, Caption, CapColumnNm, CapTableNm As String
         Try
             ResArry = New String(3) {}
-            Dim DS1 As New DataSet
             Dim UsrName As String
 
             objXMLMsg.FuncGetXMLString(StrXML, ColnEntVar, ds, strerrmsg, _ScrXmlSchema)
@@ -369,7 +360,6 @@ Public Class clsBL_UserAdministration
 
     Public Function isValidWindowsUser(ByVal UniqueId As String, ByVal UserName As String) As Boolean
         Dim de As DirectoryEntry
-        Dim coll As Collection
         Dim props As PropertyCollection
         Dim tbl As Collection
         Dim result As Boolean
@@ -377,14 +367,11 @@ Public Class clsBL_UserAdministration
         Dim UserEntry As DirectoryEntry
         Dim UserSearch As DirectorySearcher
         Dim SearchResults As SearchResultCollection
-        Dim entryPath As String
         Dim oResult As SearchResult
         Dim Item As Object
 
         Try
-            entryPath = Global_asax.strserver
-            de = New DirectoryEntry(entryPath)
-            coll = New Collection
+            de = New DirectoryEntry(Global_asax.strserver)
             ' The search starts at the directory root in Global_asax.strserver and walks the whole
             ' subtree of user objects. Every result is scanned, with no early exit once a match is
             ' found.
