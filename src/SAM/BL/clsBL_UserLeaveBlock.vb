@@ -67,16 +67,16 @@ Public Class clsBL_UserLeaveBlock
     Public Function VerifyFields(ByVal StrXML As String, ByVal UniqueId As String) As String()
 
         Dim BrnchId As String
-        Dim UsrsTateRoleIdAvailableValue As String
+        Dim AvailableRoles As String
         Dim DefltRoleId As String
         Dim Emp_Id As String
         Dim ValidationResult(3) As String
-        Dim KeyFldCaption As String
+        Dim MsgText As String
         Dim ErrDesc As String
         Dim FldCaption As String
-        Dim ParamError As String
-        Dim ParamerrDesc As String
-        Dim ParamKeyFldCaption As String
+        Dim Caption As String
+        Dim CapTableNm As String
+        Dim CapColumnNm As String
         Dim UsrName As String
         Try
             Dim FieldsDS As New DataSet
@@ -84,7 +84,7 @@ Public Class clsBL_UserLeaveBlock
             objXMLMsg.FuncGetXMLString(StrXML, ColnEntVar, ds, strerrmsg, _ScrXmlSchema)
             strlang = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evUsrBrwLang")
             BrnchId = ds.Tables(0).Rows(0)("BrId")
-            UsrsTateRoleIdAvailableValue = ds.Tables(0).Rows(0)("UsrRoleId_AssignValueAvailable")
+            AvailableRoles = ds.Tables(0).Rows(0)("UsrRoleId_AssignValueAvailable")
             DefltRoleId = ds.Tables(0).Rows(0)("DefaultRoleId")
             UsrName = ds.Tables(0).Rows(0)("UsrName")
             Emp_Id = ds.Tables(0).Rows(0)("EmpId")
@@ -94,39 +94,39 @@ Public Class clsBL_UserLeaveBlock
 
             If Not isValidBranch(UniqueId, BrnchId) Then
                 ValidationResult(0) = "0"
-                ParamerrDesc = "Table"
-                ParamKeyFldCaption = "BrId"
-                ParamError = FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, ParamerrDesc, ParamKeyFldCaption)
+                CapTableNm = "Table"
+                CapColumnNm = "BrId"
+                Caption = FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, CapTableNm, CapColumnNm)
 
                 ErrDesc = ObjTDll.FNReadResource("V002", strlang, "MSG")
-                KeyFldCaption = FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(ParamError, ErrDesc)
-                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", KeyFldCaption, "")
+                MsgText = FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(Caption, ErrDesc)
+                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", MsgText, "")
 
             End If
 
 
             If Not isValidEmpId(UniqueId, Emp_Id) Then
                 ValidationResult(0) = "0"
-                ParamerrDesc = "Table"
-                ParamKeyFldCaption = "EmpId"
-                ParamError = FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, ParamerrDesc, ParamKeyFldCaption)
+                CapTableNm = "Table"
+                CapColumnNm = "EmpId"
+                Caption = FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, CapTableNm, CapColumnNm)
 
                 ErrDesc = ObjTDll.FNReadResource("V002", strlang, "MSG")
-                KeyFldCaption = FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(ParamError, ErrDesc)
-                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", KeyFldCaption, "")
+                MsgText = FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(Caption, ErrDesc)
+                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", MsgText, "")
 
             End If
 
-            If Not DefaultFoundInRole(DefltRoleId, UsrsTateRoleIdAvailableValue) Then
+            If Not DefaultFoundInRole(DefltRoleId, AvailableRoles) Then
                 ValidationResult(0) = "0"
 
-                ParamerrDesc = "Table"
-                ParamKeyFldCaption = "DefaultRoleId"
-                ParamError = FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, ParamerrDesc, ParamKeyFldCaption)
+                CapTableNm = "Table"
+                CapColumnNm = "DefaultRoleId"
+                Caption = FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, CapTableNm, CapColumnNm)
 
                 ErrDesc = ObjTDll.FNReadResource("V002", strlang, "MSG")
-                KeyFldCaption = FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(ParamError, ErrDesc)
-                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", KeyFldCaption, "")
+                MsgText = FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(Caption, ErrDesc)
+                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", MsgText, "")
 
             End If
 
@@ -190,8 +190,8 @@ Public Class clsBL_UserLeaveBlock
     Public Function VerifyNewUser(ByVal StrXML As String, ByVal UniqueId As String) As String()
         Dim ValidationResult(3) As String
         Dim VDS As New DataSet
-        Dim FLDUsrId, KeyFldCaption, ErrDesc, FldCaption As String
-        Dim ParamError, ParamerrDesc, ParamKeyFldCaption As String
+        Dim FLDUsrId, MsgText, ErrDesc, FldCaption As String
+        Dim Caption, CapTableNm, CapColumnNm As String
 
         Try
             objXMLMsg.FuncGetXMLString(StrXML, ColnEntVar, ds, strerrmsg, _ScrXmlSchema)
@@ -201,13 +201,13 @@ Public Class clsBL_UserLeaveBlock
 
             If isValidUserName(UniqueId, FLDUsrId) Then
                 ValidationResult(0) = "0"
-                ParamerrDesc = "Table"
-                ParamKeyFldCaption = "UsrID"
-                ParamError = FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, ParamerrDesc, ParamKeyFldCaption)
+                CapTableNm = "Table"
+                CapColumnNm = "UsrID"
+                Caption = FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, CapTableNm, CapColumnNm)
 
                 ErrDesc = ObjTDll.FNReadResource("V023", strlang, "MSG")
-                KeyFldCaption = FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(ParamError, ErrDesc)
-                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V023", "VALIDATION", KeyFldCaption, "")
+                MsgText = FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(Caption, ErrDesc)
+                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V023", "VALIDATION", MsgText, "")
 
             End If
 
@@ -306,11 +306,11 @@ Public Class clsBL_UserLeaveBlock
 #End Region
 
 #Region "isValidEmpId"
-    Private Function isValidEmpId(ByVal UniqueId As String, ByVal BranchId As String) As Boolean
+    Private Function isValidEmpId(ByVal UniqueId As String, ByVal EmpId As String) As Boolean
         Try
             Dim ds As New DataSet
             Dim boolBrnchExist As Boolean = False
-            isValidEmpId = ObjCOmm.FuncChkValidEmpId(UniqueId, BranchId)
+            isValidEmpId = ObjCOmm.FuncChkValidEmpId(UniqueId, EmpId)
             Return isValidEmpId
 
         Catch ex As Exception
