@@ -79,7 +79,6 @@ Public Class clsBL_UserLeaveBlock
         Dim CapColumnNm As String
         Dim UsrName As String
         Try
-            Dim FieldsDS As New DataSet
 
             objXMLMsg.FuncGetXMLString(StrXML, ColnEntVar, ds, strerrmsg, _ScrXmlSchema)
             strlang = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evUsrBrwLang")
@@ -140,7 +139,6 @@ Public Class clsBL_UserLeaveBlock
 
     Public Function VerifyExistingUser(ByVal StrXML As String, ByVal UniqueId As String) As String()
         Dim ValidationResult(3) As String
-        Dim VDS As New DataSet
         Dim FLDUsrId As String
 
         Try
@@ -163,7 +161,6 @@ Public Class clsBL_UserLeaveBlock
     End Function
     Public Function VerifyExistingApprovedUser(ByVal StrXML As String, ByVal UniqueId As String) As String()
         Dim ValidationResult(3) As String
-        Dim VDS As New DataSet
         Dim FLDUsrId As String
 
 
@@ -189,7 +186,6 @@ Public Class clsBL_UserLeaveBlock
 
     Public Function VerifyNewUser(ByVal StrXML As String, ByVal UniqueId As String) As String()
         Dim ValidationResult(3) As String
-        Dim VDS As New DataSet
         Dim FLDUsrId, MsgText, ErrDesc, FldCaption As String
         Dim Caption, CapTableNm, CapColumnNm As String
 
@@ -294,10 +290,7 @@ Public Class clsBL_UserLeaveBlock
 #Region "isValidBranch"
     Private Function isValidBranch(ByVal UniqueId As String, ByVal BranchId As String) As Boolean
         Try
-            Dim ds As New DataSet
-            Dim boolBrnchExist As Boolean = False
-            isValidBranch = ObjCOmm.FuncChkValidBranch(UniqueId, BranchId)
-            Return isValidBranch
+            Return ObjCOmm.FuncChkValidBranch(UniqueId, BranchId)
 
         Catch ex As Exception
             Throw
@@ -308,10 +301,7 @@ Public Class clsBL_UserLeaveBlock
 #Region "isValidEmpId"
     Private Function isValidEmpId(ByVal UniqueId As String, ByVal EmpId As String) As Boolean
         Try
-            Dim ds As New DataSet
-            Dim boolBrnchExist As Boolean = False
-            isValidEmpId = ObjCOmm.FuncChkValidEmpId(UniqueId, EmpId)
-            Return isValidEmpId
+            Return ObjCOmm.FuncChkValidEmpId(UniqueId, EmpId)
 
         Catch ex As Exception
             Throw
@@ -322,19 +312,15 @@ Public Class clsBL_UserLeaveBlock
 #Region "Validate Windows User"
     Public Function isValidWindowsUser(ByVal UniqueId As String, ByVal UserName As String) As Boolean
         Dim dirEntry As DirectoryEntry
-        Dim lstResults As Collection
         Dim lstResult As SearchResult
         Dim prptCls As DirectoryServices.PropertyCollection
 
 
         Dim collectionOfProperty As Collection
         Dim boolUserExists, displayname As Boolean
-        Dim server As String
 
         Try
-            server = Global_asax.strserver
-            dirEntry = New DirectoryEntry(server)
-            lstResults = New Collection
+            dirEntry = New DirectoryEntry(Global_asax.strserver)
             dirEntry.RefreshCache()
             Dim dirSearcher As DirectorySearcher
             dirSearcher = New DirectorySearcher(dirEntry)
@@ -399,9 +385,7 @@ Public Class clsBL_UserLeaveBlock
     End Function
     Public Function EncryptPassword(ByVal XmlString As String) As String
 
-        Dim EncryptStr As String
-        EncryptStr = SetTagValue(XmlString, "Password", ObjTDll.Encrypt(GetTagValue(XmlString, "Password")))
-        Return EncryptStr
+        Return SetTagValue(XmlString, "Password", ObjTDll.Encrypt(GetTagValue(XmlString, "Password")))
 
     End Function
 #End Region
