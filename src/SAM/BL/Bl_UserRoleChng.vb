@@ -84,29 +84,26 @@ Public Class BL_UserRoleChng
             Dim bcode As String
             Dim strbranch As String
             Dim DefaultRoleId As String
-            Dim ds As New DataSet
-            Dim UserRole As String
+            Dim AvailableRoles As String
+            Dim strColumn As String = ""
             Dim strCaption As String = ""
-            Dim strCaption1 As String = ""
             Dim strValu As String = ""
             Dim strValu1 As String = ""
             Dim strTable As String = ""
-            Dim strTable1 As String = ""
-            Dim strValCode As String = ""
             Dim strValCode1 As String = ""
             Dim UsrName As String
             Dim EmpId As String
 
             ReDim StrVal(3)
 
-            ' Parses into the instance fields ds, strerrmsg and ColnEntVar, not the local ds.
+            ' Parses into the instance fields ds, strerrmsg and ColnEntVar.
             ' Their values stay on the instance after the call.
             objXMLMsg.FuncGetXMLString(StrXML, ColnEntVar, Me.ds, Me.strerrmsg, Me._ScrXmlSchema)
 
             ' Only the first row of the first table is read. An empty table makes Rows(0) throw,
             ' and a DBNull field makes CType throw.
             strbranch = CType(Me.ds.Tables(0).Rows(0).Item("BrId"), String)
-            UserRole = CType(Me.ds.Tables(0).Rows(0).Item("UsrRoleId_AssignValueAvailable"), String)
+            AvailableRoles = CType(Me.ds.Tables(0).Rows(0).Item("UsrRoleId_AssignValueAvailable"), String)
             DefaultRoleId = CType(Me.ds.Tables(0).Rows(0).Item("DefaultRoleId"), String)
             UsrName = CType(Me.ds.Tables(0).Rows(0).Item("UsrName"), String)
             EmpId = CType(Me.ds.Tables(0).Rows(0).Item("EmpId"), String)
@@ -119,11 +116,11 @@ Public Class BL_UserRoleChng
             If Not isValidBranch(UniqueId, strbranch) Then
                 StrVal(0) = "0"
                 strTable = "Table"
-                strCaption = "BrId"
-                strCaption1 = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(Me._ScrXmlCaption, strTable, strCaption)
+                strColumn = "BrId"
+                strCaption = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(Me._ScrXmlCaption, strTable, strColumn)
 
                 strValu = ObjTDll.FNReadResource("V002", Me.strlang, "MSG")
-                strValu1 = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(strCaption1, strValu)
+                strValu1 = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(strCaption, strValu)
                 strerrmsg = objXMLMsg.FuncAppendMessage(Me.strerrmsg, "V002", "VALIDATION", strValu1, strValCode1)
 
             End If
@@ -131,23 +128,23 @@ Public Class BL_UserRoleChng
             If Not isValidEmpId(UniqueId, EmpId) Then
                 StrVal(0) = "0"
                 strTable = "Table"
-                strCaption = "EmpId"
-                strCaption1 = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(Me._ScrXmlCaption, strTable, strCaption)
+                strColumn = "EmpId"
+                strCaption = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(Me._ScrXmlCaption, strTable, strColumn)
 
                 strValu = ObjTDll.FNReadResource("V002", Me.strlang, "MSG")
-                strValu1 = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(strCaption1, strValu)
+                strValu1 = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(strCaption, strValu)
                 strerrmsg = objXMLMsg.FuncAppendMessage(Me.strerrmsg, "V002", "VALIDATION", strValu1, strValCode1)
 
             End If
 
-            If Not DefaultFoundInRole(DefaultRoleId, UserRole) Then
+            If Not DefaultFoundInRole(DefaultRoleId, AvailableRoles) Then
                 StrVal(0) = "0"
                 strTable = "Table"
-                strCaption = "DefaultRoleId"
-                strCaption1 = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(Me._ScrXmlCaption, strTable, strCaption)
+                strColumn = "DefaultRoleId"
+                strCaption = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(Me._ScrXmlCaption, strTable, strColumn)
 
                 strValu = ObjTDll.FNReadResource("V002", Me.strlang, "MSG")
-                strValu1 = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(strCaption1, strValu)
+                strValu1 = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(strCaption, strValu)
                 strerrmsg = objXMLMsg.FuncAppendMessage(Me.strerrmsg, "V002", "VALIDATION", strValu1, strValCode1)
 
             End If
@@ -167,7 +164,6 @@ Public Class BL_UserRoleChng
     Function VerifyExistingUser(ByVal StrXML As String, ByVal UniqueId As String) As String()
         Dim StrVal() As String
         Dim UserId As String
-        Dim ds As New DataSet
         Dim str_VCode As String
         Dim str_Dummy As String
         Dim str_Val As String
@@ -175,13 +171,11 @@ Public Class BL_UserRoleChng
         Dim str_table As String
         Dim StrSql As String
         Dim StrRes As String
+        Dim strColumn As String = ""
         Dim strCaption As String = ""
-        Dim strCaption1 As String = ""
         Dim strValu As String = ""
         Dim strValu1 As String = ""
         Dim strTable As String = ""
-        Dim strTable1 As String = ""
-        Dim strValCode As String = ""
         Dim strValCode1 As String = ""
         Try
 
@@ -197,11 +191,11 @@ Public Class BL_UserRoleChng
             If ValidUserName(UniqueId, UserId) Then
                 StrVal(0) = "0"
                 strTable = "Table"
-                strCaption = "UsrID"
-                strCaption1 = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(Me._ScrXmlCaption, strTable, strCaption)
+                strColumn = "UsrID"
+                strCaption = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(Me._ScrXmlCaption, strTable, strColumn)
 
                 strValu = ObjTDll.FNReadResource("V023", Me.strlang, "MSG")
-                strValu1 = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(strCaption1, strValu)
+                strValu1 = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(strCaption, strValu)
                 strerrmsg = objXMLMsg.FuncAppendMessage(Me.strerrmsg, "V023", "VALIDATION", strValu1, strValCode1)
 
 
@@ -222,7 +216,6 @@ Public Class BL_UserRoleChng
     Function VerifyExistingApprovedUser(ByVal StrXML As String, ByVal UniqueId As String) As String()
         Dim StrVal() As String
         Dim UserId As String
-        Dim ds As New DataSet
 
         Try
 
@@ -254,7 +247,6 @@ Public Class BL_UserRoleChng
     Function VerifyNewUser(ByVal StrXML As String, ByVal UniqueId As String) As String()
         Dim StrVal() As String
         Dim UserId As String
-        Dim ds As New DataSet
         Dim str_VCode As String
         Dim str_Dummy As String
         Dim str_Val As String
@@ -262,13 +254,11 @@ Public Class BL_UserRoleChng
         Dim str_table As String
         Dim StrSql As String
         Dim StrRes As String
+        Dim strColumn As String = ""
         Dim strCaption As String = ""
-        Dim strCaption1 As String = ""
         Dim strValu As String = ""
         Dim strValu1 As String = ""
         Dim strTable As String = ""
-        Dim strTable1 As String = ""
-        Dim strValCode As String = ""
         Dim strValCode1 As String = ""
 
         Try
@@ -281,11 +271,11 @@ Public Class BL_UserRoleChng
             If isValidUserName(UniqueId, UserId) Then
                 StrVal(0) = "0"
                 strTable = "Table"
-                strCaption = "UsrID"
-                strCaption1 = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(Me._ScrXmlCaption, strTable, strCaption)
+                strColumn = "UsrID"
+                strCaption = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(Me._ScrXmlCaption, strTable, strColumn)
 
                 strValu = ObjTDll.FNReadResource("V023", Me.strlang, "MSG")
-                strValu1 = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(strCaption1, strValu)
+                strValu1 = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(strCaption, strValu)
                 strerrmsg = objXMLMsg.FuncAppendMessage(Me.strerrmsg, "V023", "VALIDATION", strValu1, strValCode1)
             End If
             StrVal(1) = Me.strerrmsg
@@ -325,7 +315,6 @@ Public Class BL_UserRoleChng
         Try
             Dim ds As New DataSet
             Dim strval() As String
-            Dim str_UserIDs() As String
             Dim str_UserID As String
             Dim str_VCode As String
             Dim str_Dummy As String
@@ -342,7 +331,6 @@ Public Class BL_UserRoleChng
 
             ' Three elements (0 to 2). Only elements 0 and 1 are filled.
             ReDim strval(2)
-            ReDim str_UserIDs(2)
 
             objXMLMsg.FuncGetXMLString(StrXML, ColnEntVar, ds, strerrmsg, Me._ScrXmlSchema)
 
@@ -407,19 +395,15 @@ Public Class BL_UserRoleChng
     End Function
     Private Function isValidBranch(ByVal UniqueId As String, ByVal BranchId As String) As Boolean
         Try
-            Dim ObjDSet As New DataSet
-            Dim bIsNewSet As Boolean = False
             Return ObjCOmm.FuncChkValidBranch(UniqueId, BranchId)
         Catch ex As Exception
             Throw
         End Try
     End Function
 
-    Private Function isValidEmpId(ByVal UniqueId As String, ByVal BranchId As String) As Boolean
+    Private Function isValidEmpId(ByVal UniqueId As String, ByVal EmpId As String) As Boolean
         Try
-            Dim ObjDSet As New DataSet
-            Dim bIsNewSet As Boolean = False
-            Return ObjCOmm.FuncChkValidEmpId(UniqueId, BranchId)
+            Return ObjCOmm.FuncChkValidEmpId(UniqueId, EmpId)
         Catch ex As Exception
             Throw
         End Try
@@ -432,7 +416,6 @@ Public Class BL_UserRoleChng
     Public Function isValidWindowsUser(ByVal UniqueId As String, ByVal UserName As String) As Boolean
         Try
             Dim oDE As DirectoryEntry
-            Dim oResult As Collection
             Dim oProp As System.DirectoryServices.PropertyCollection
             Dim pcResult As Collection
             Dim v As Integer
@@ -441,14 +424,10 @@ Public Class BL_UserRoleChng
             Dim adSearcher As DirectorySearcher
             Dim adResults As SearchResultCollection
             Dim adResult As SearchResult
-            Dim adpath As String
             Dim objname As Object
             Dim bmatch As Boolean
 
-            adpath = WELNONO.Global_asax.strserver
-
-            oDE = New DirectoryEntry(adpath)
-            oResult = New Collection
+            oDE = New DirectoryEntry(WELNONO.Global_asax.strserver)
             oDE.RefreshCache()
 
             adSearcher = New DirectorySearcher(oDE)

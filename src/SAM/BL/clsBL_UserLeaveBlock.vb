@@ -67,24 +67,23 @@ Public Class clsBL_UserLeaveBlock
     Public Function VerifyFields(ByVal StrXML As String, ByVal UniqueId As String) As String()
 
         Dim BrnchId As String
-        Dim UsrsTateRoleIdAvailableValue As String
+        Dim AvailableRoles As String
         Dim DefltRoleId As String
         Dim Emp_Id As String
         Dim ValidationResult(3) As String
-        Dim KeyFldCaption As String
+        Dim MsgText As String
         Dim ErrDesc As String
         Dim FldCaption As String
-        Dim ParamError As String
-        Dim ParamerrDesc As String
-        Dim ParamKeyFldCaption As String
+        Dim Caption As String
+        Dim CapTableNm As String
+        Dim CapColumnNm As String
         Dim UsrName As String
         Try
-            Dim FieldsDS As New DataSet
 
             objXMLMsg.FuncGetXMLString(StrXML, ColnEntVar, ds, strerrmsg, _ScrXmlSchema)
             strlang = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evUsrBrwLang")
             BrnchId = ds.Tables(0).Rows(0)("BrId")
-            UsrsTateRoleIdAvailableValue = ds.Tables(0).Rows(0)("UsrRoleId_AssignValueAvailable")
+            AvailableRoles = ds.Tables(0).Rows(0)("UsrRoleId_AssignValueAvailable")
             DefltRoleId = ds.Tables(0).Rows(0)("DefaultRoleId")
             UsrName = ds.Tables(0).Rows(0)("UsrName")
             Emp_Id = ds.Tables(0).Rows(0)("EmpId")
@@ -94,39 +93,39 @@ Public Class clsBL_UserLeaveBlock
 
             If Not isValidBranch(UniqueId, BrnchId) Then
                 ValidationResult(0) = "0"
-                ParamerrDesc = "Table"
-                ParamKeyFldCaption = "BrId"
-                ParamError = FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, ParamerrDesc, ParamKeyFldCaption)
+                CapTableNm = "Table"
+                CapColumnNm = "BrId"
+                Caption = FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, CapTableNm, CapColumnNm)
 
                 ErrDesc = ObjTDll.FNReadResource("V002", strlang, "MSG")
-                KeyFldCaption = FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(ParamError, ErrDesc)
-                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", KeyFldCaption, "")
+                MsgText = FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(Caption, ErrDesc)
+                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", MsgText, "")
 
             End If
 
 
             If Not isValidEmpId(UniqueId, Emp_Id) Then
                 ValidationResult(0) = "0"
-                ParamerrDesc = "Table"
-                ParamKeyFldCaption = "EmpId"
-                ParamError = FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, ParamerrDesc, ParamKeyFldCaption)
+                CapTableNm = "Table"
+                CapColumnNm = "EmpId"
+                Caption = FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, CapTableNm, CapColumnNm)
 
                 ErrDesc = ObjTDll.FNReadResource("V002", strlang, "MSG")
-                KeyFldCaption = FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(ParamError, ErrDesc)
-                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", KeyFldCaption, "")
+                MsgText = FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(Caption, ErrDesc)
+                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", MsgText, "")
 
             End If
 
-            If Not DefaultFoundInRole(DefltRoleId, UsrsTateRoleIdAvailableValue) Then
+            If Not DefaultFoundInRole(DefltRoleId, AvailableRoles) Then
                 ValidationResult(0) = "0"
 
-                ParamerrDesc = "Table"
-                ParamKeyFldCaption = "DefaultRoleId"
-                ParamError = FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, ParamerrDesc, ParamKeyFldCaption)
+                CapTableNm = "Table"
+                CapColumnNm = "DefaultRoleId"
+                Caption = FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, CapTableNm, CapColumnNm)
 
                 ErrDesc = ObjTDll.FNReadResource("V002", strlang, "MSG")
-                KeyFldCaption = FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(ParamError, ErrDesc)
-                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", KeyFldCaption, "")
+                MsgText = FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(Caption, ErrDesc)
+                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", MsgText, "")
 
             End If
 
@@ -140,7 +139,6 @@ Public Class clsBL_UserLeaveBlock
 
     Public Function VerifyExistingUser(ByVal StrXML As String, ByVal UniqueId As String) As String()
         Dim ValidationResult(3) As String
-        Dim VDS As New DataSet
         Dim FLDUsrId As String
 
         Try
@@ -163,7 +161,6 @@ Public Class clsBL_UserLeaveBlock
     End Function
     Public Function VerifyExistingApprovedUser(ByVal StrXML As String, ByVal UniqueId As String) As String()
         Dim ValidationResult(3) As String
-        Dim VDS As New DataSet
         Dim FLDUsrId As String
 
 
@@ -189,9 +186,8 @@ Public Class clsBL_UserLeaveBlock
 
     Public Function VerifyNewUser(ByVal StrXML As String, ByVal UniqueId As String) As String()
         Dim ValidationResult(3) As String
-        Dim VDS As New DataSet
-        Dim FLDUsrId, KeyFldCaption, ErrDesc, FldCaption As String
-        Dim ParamError, ParamerrDesc, ParamKeyFldCaption As String
+        Dim FLDUsrId, MsgText, ErrDesc, FldCaption As String
+        Dim Caption, CapTableNm, CapColumnNm As String
 
         Try
             objXMLMsg.FuncGetXMLString(StrXML, ColnEntVar, ds, strerrmsg, _ScrXmlSchema)
@@ -201,13 +197,13 @@ Public Class clsBL_UserLeaveBlock
 
             If isValidUserName(UniqueId, FLDUsrId) Then
                 ValidationResult(0) = "0"
-                ParamerrDesc = "Table"
-                ParamKeyFldCaption = "UsrID"
-                ParamError = FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, ParamerrDesc, ParamKeyFldCaption)
+                CapTableNm = "Table"
+                CapColumnNm = "UsrID"
+                Caption = FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, CapTableNm, CapColumnNm)
 
                 ErrDesc = ObjTDll.FNReadResource("V023", strlang, "MSG")
-                KeyFldCaption = FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(ParamError, ErrDesc)
-                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V023", "VALIDATION", KeyFldCaption, "")
+                MsgText = FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(Caption, ErrDesc)
+                strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V023", "VALIDATION", MsgText, "")
 
             End If
 
@@ -294,10 +290,7 @@ Public Class clsBL_UserLeaveBlock
 #Region "isValidBranch"
     Private Function isValidBranch(ByVal UniqueId As String, ByVal BranchId As String) As Boolean
         Try
-            Dim ds As New DataSet
-            Dim boolBrnchExist As Boolean = False
-            isValidBranch = ObjCOmm.FuncChkValidBranch(UniqueId, BranchId)
-            Return isValidBranch
+            Return ObjCOmm.FuncChkValidBranch(UniqueId, BranchId)
 
         Catch ex As Exception
             Throw
@@ -306,12 +299,9 @@ Public Class clsBL_UserLeaveBlock
 #End Region
 
 #Region "isValidEmpId"
-    Private Function isValidEmpId(ByVal UniqueId As String, ByVal BranchId As String) As Boolean
+    Private Function isValidEmpId(ByVal UniqueId As String, ByVal EmpId As String) As Boolean
         Try
-            Dim ds As New DataSet
-            Dim boolBrnchExist As Boolean = False
-            isValidEmpId = ObjCOmm.FuncChkValidEmpId(UniqueId, BranchId)
-            Return isValidEmpId
+            Return ObjCOmm.FuncChkValidEmpId(UniqueId, EmpId)
 
         Catch ex As Exception
             Throw
@@ -322,19 +312,15 @@ Public Class clsBL_UserLeaveBlock
 #Region "Validate Windows User"
     Public Function isValidWindowsUser(ByVal UniqueId As String, ByVal UserName As String) As Boolean
         Dim dirEntry As DirectoryEntry
-        Dim lstResults As Collection
         Dim lstResult As SearchResult
         Dim prptCls As DirectoryServices.PropertyCollection
 
 
         Dim collectionOfProperty As Collection
         Dim boolUserExists, displayname As Boolean
-        Dim server As String
 
         Try
-            server = Global_asax.strserver
-            dirEntry = New DirectoryEntry(server)
-            lstResults = New Collection
+            dirEntry = New DirectoryEntry(Global_asax.strserver)
             dirEntry.RefreshCache()
             Dim dirSearcher As DirectorySearcher
             dirSearcher = New DirectorySearcher(dirEntry)
@@ -399,9 +385,7 @@ Public Class clsBL_UserLeaveBlock
     End Function
     Public Function EncryptPassword(ByVal XmlString As String) As String
 
-        Dim EncryptStr As String
-        EncryptStr = SetTagValue(XmlString, "Password", ObjTDll.Encrypt(GetTagValue(XmlString, "Password")))
-        Return EncryptStr
+        Return SetTagValue(XmlString, "Password", ObjTDll.Encrypt(GetTagValue(XmlString, "Password")))
 
     End Function
 #End Region
