@@ -40,8 +40,6 @@ Namespace BL_NACH
                 Return StrRet
 
             Catch ex As Exception
-                Dim strerr As String
-                strerr = Err.Description
                 Throw
             End Try
         End Function
