@@ -88,7 +88,6 @@ Namespace BL_SysAdmin
             Catch Excp As Exception
 
 
-                Dim ExcpMsg As String = Err.Description
                 Throw
 
 

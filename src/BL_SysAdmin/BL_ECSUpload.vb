@@ -90,7 +90,6 @@ Namespace BL_SysAdmin
             Catch Excp As Exception
 
 
-                Dim ExcpMsg As String = Err.Description
                 Throw
 
 

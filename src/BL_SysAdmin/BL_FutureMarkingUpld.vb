@@ -67,8 +67,6 @@ Namespace BL_SysAdmin
                 Return StrRet
 
             Catch ex As Exception
-                Dim strerr As String
-                strerr = Err.Description
                 Throw
             End Try
         End Function

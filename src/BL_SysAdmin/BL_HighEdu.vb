@@ -70,8 +70,6 @@ Namespace BL_SysAdmin
                 Return StrRet
 
             Catch ex As Exception
-                Dim strerr As String
-                strerr = Err.Description
                 Throw
             End Try
         End Function
@@ -158,8 +156,6 @@ Namespace BL_SysAdmin
                 Return StrRet
 
             Catch ex As Exception
-                Dim strerr As String
-                strerr = Err.Description
                 Throw
             End Try
         End Function
@@ -246,8 +242,6 @@ Namespace BL_SysAdmin
                 Return StrRet
 
             Catch ex As Exception
-                Dim strerr As String
-                strerr = Err.Description
                 Throw
             End Try
         End Function

@@ -72,7 +72,6 @@ Public Class BL_NHBClaim
   ''' Slot 1 is set only in the "1" case and can hold a previous call's message.
   ''' </summary>
   Public Function FnRecValdtn(ByVal strunqid As String, ByVal Code As String) As String()
-    Dim strError As String
     Try
 
       Dim ObjCCM As DAL_SAMCommon
@@ -105,7 +104,6 @@ Public Class BL_NHBClaim
 
     Catch ex As Exception
 
-      strError = Err.Description
       Throw
 
     End Try

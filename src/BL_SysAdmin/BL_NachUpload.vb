@@ -72,7 +72,6 @@ Public Class BL_NachUpload
   ''' {"1","msg"}. Slot 1 is assigned only in the "1" case, so stale text may remain.
   ''' </summary>
   Public Function FnRecValdtn(ByVal strunqid As String, ByVal Code As String) As String()
-    Dim strError As String
     Try
 
       Dim ObjCCM As DAL_SAMCommon
@@ -105,7 +104,6 @@ Public Class BL_NachUpload
 
     Catch ex As Exception
 
-      strError = Err.Description
       Throw
 
     End Try

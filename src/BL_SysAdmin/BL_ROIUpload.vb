@@ -40,7 +40,6 @@ Public Class BL_ROIUpload
         Dim Retval As Boolean
         Dim StrMsgParam As String
         Dim Err As System.Exception
-        Dim ErrDesc As String
         Dim StrSuccCd As String
         Dim errTyp As String, CaptionFile As String
         Dim fldvalu_c As String
@@ -69,7 +68,6 @@ Public Class BL_ROIUpload
                 Return StrRet
             End If
         Catch Err
-            ErrDesc = Information.Err.Description
             Throw
         End Try
     End Function

@@ -72,7 +72,6 @@ Public Class BL_ReconUpload_Add
   ''' {"1","msg"}. Slot 1 is written only in the "1" case, so it can keep a previous call's text.
   ''' </summary>
   Public Function FnRecValdtn(ByVal strunqid As String, ByVal Code As String) As String()
-    Dim strError As String
     Try
 
       Dim ObjCCM As DAL_SAMCommon
@@ -106,7 +105,6 @@ Public Class BL_ReconUpload_Add
 
     Catch ex As Exception
 
-      strError = Err.Description
       Throw
 
     End Try

@@ -72,7 +72,6 @@ Public Class BL_RefinUpload
   ''' {"1","msg"}. Slot 1 changes only in the "1" case and may keep earlier text.
   ''' </summary>
   Public Function FnRecValdtn(ByVal strunqid As String, ByVal Code As String) As String()
-    Dim strError As String
     Try
 
       Dim ObjCCM As DAL_SAMCommon
@@ -105,7 +104,6 @@ Public Class BL_RefinUpload
 
     Catch ex As Exception
 
-      strError = Err.Description
       Throw
 
     End Try

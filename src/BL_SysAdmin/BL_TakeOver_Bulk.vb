@@ -42,7 +42,6 @@ Public Class BL_TakeOver_Bulk
     ''' otherwise "-1". Element 1 takes StrLclRet(1) only in the "1" case.
     ''' </summary>
     Public Function FnRecValdtn(ByVal strunqid As String, ByVal Code As String) As String()
-        Dim strErrDesc As String
         Try
             dsOM = New DataSet
             Dim objdisp As New DAL_SAMCommon
@@ -68,7 +67,6 @@ Public Class BL_TakeOver_Bulk
             ' earlier value when it is not reassigned.
             Return StrRet
         Catch ex As Exception
-            strErrDesc = Err.Description
             Throw
         End Try
     End Function
