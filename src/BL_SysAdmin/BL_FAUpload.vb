@@ -55,9 +55,8 @@ Namespace BL_SysAdmin
                 dsOM = New DataSet
 
                 Dim DAL As New DAL_SAMCommon
-                Dim strScrCode, strlang As String
+                Dim strlang As String
 
-                strScrCode = objbnksysgen.FnRtnEntColValue(ColnEntVar, "evUsrBrwLang")
 
                 ' The string is compared as a number, so "1" and "1.0" both match. When the test
                 ' fails, StrRet(1) keeps whatever an earlier call left there.

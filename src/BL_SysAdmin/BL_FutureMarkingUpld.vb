@@ -38,9 +38,7 @@ Namespace BL_SysAdmin
 
                 dsOM = New DataSet
                 Dim objDAL As New DAL_SAMCommon
-                Dim strlang As String
 
-                strlang = objbnksysgen.FnRtnEntColValue(ColnEntVar, "evUsrBrwLang")
 
 
                 ' StrLclRet(0) is a String, so comparing it with 1 converts it to a number. "1"

@@ -41,9 +41,7 @@ Namespace BL_SysAdmin
 
                 dsOM = New DataSet
                 Dim objDAL As New DAL_SAMCommon
-                Dim strlang As String
 
-                strlang = objbnksysgen.FnRtnEntColValue(ColnEntVar, "evUsrBrwLang")
 
 
                 ' StrLclRet(0) is a String, so this is a numeric comparison after conversion. "1"
@@ -130,9 +128,7 @@ Namespace BL_SysAdmin
 
                 dsOM = New DataSet
                 Dim objDAL As New DAL_SAMCommon
-                Dim strlang As String
 
-                strlang = objbnksysgen.FnRtnEntColValue(ColnEntVar, "evUsrBrwLang")
 
 
                 ' String against number: VB converts StrLclRet(0) to a number before comparing.
@@ -216,9 +212,7 @@ Namespace BL_SysAdmin
 
                 dsOM = New DataSet
                 Dim objDAL As New DAL_SAMCommon
-                Dim strlang As String
 
-                strlang = objbnksysgen.FnRtnEntColValue(ColnEntVar, "evUsrBrwLang")
 
 
                 ' The comparison is numeric because StrLclRet(0) is converted from String.

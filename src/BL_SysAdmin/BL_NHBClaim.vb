@@ -77,11 +77,9 @@ Public Class BL_NHBClaim
       Dim ObjCCM As DAL_SAMCommon
       Dim blnIsLogicalCur, blnIsTransCur As Boolean
       Dim strLogicalCur, strTransCur, strPrdId, strBrId, strCntrlId, strLedId, strSubLedid As String
-      Dim strLang As String
 
       dsOM = New DataSet
       ObjCCM = New DAL_SAMCommon
-      strLang = objbnksysgen.FnRtnEntColValue(ColnEntVar, "evUsrBrwLang")
 
       ' The string element is compared with the number 1, so the comparison is numeric.
       If StrLclRet(0) = 1 Then

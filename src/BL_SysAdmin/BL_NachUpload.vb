@@ -77,11 +77,9 @@ Public Class BL_NachUpload
       Dim ObjCCM As DAL_SAMCommon
       Dim blnIsLogicalCur As Boolean
       Dim strLogicalCur, strTransCur, strPrdId, strBrId As String
-      Dim strLang As String
 
       dsOM = New DataSet
       ObjCCM = New DAL_SAMCommon
-      strLang = objbnksysgen.FnRtnEntColValue(ColnEntVar, "evUsrBrwLang")
 
       ' A string is compared with the number 1 here, so the test is numeric.
       If StrLclRet(0) = 1 Then

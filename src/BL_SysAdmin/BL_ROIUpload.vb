@@ -42,11 +42,9 @@ Public Class BL_ROIUpload
         Dim Err As System.Exception
         Dim StrSuccCd As String
         Dim errTyp As String, CaptionFile As String
-        Dim fldvalu_c As String
         Try
             dsOM = New DataSet
             Dim objMISGENDAL As New DAL_SAMCommon
-            fldvalu_c = objbnksysgen.FnRtnEntColValue(ColnEntVar, "evUsrBrwLang")
             ' Only a StrLclRet(0) equal to 1 copies StrLclRet(1) into the message slot. Any other
             ' number leaves StrRet(1) as the previous call left it.
             If CDbl(StrLclRet(0)) = 1 Then

@@ -77,11 +77,9 @@ Public Class BL_ReconUpload_Add
       Dim ObjCCM As DAL_SAMCommon
       Dim blnIsLogicalCur, blnIsTransCur As Boolean
       Dim strLogicalCur, strTransCur, strPrdId, strBrId, strCntrlId, strLedId, strSubLedid As String
-      Dim strLang As String
 
       dsOM = New DataSet
       ObjCCM = New DAL_SAMCommon
-      strLang = objbnksysgen.FnRtnEntColValue(ColnEntVar, "evUsrBrwLang")
 
       ' StrLclRet(0) is a string compared with the number 1, so the test is numeric, not textual.
       If StrLclRet(0) = 1 Then

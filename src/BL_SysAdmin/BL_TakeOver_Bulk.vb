@@ -45,8 +45,6 @@ Public Class BL_TakeOver_Bulk
         Try
             dsOM = New DataSet
             Dim objdisp As New DAL_SAMCommon
-            Dim strUsrLang As String
-            strUsrLang = objbnksysgen.FnRtnEntColValue(ColnEntVar, "evUsrBrwLang")
             ' The string is converted to a number for this comparison. Non-numeric text throws, and
             ' the Catch passes it on.
             If StrLclRet(0) = 1 Then
