@@ -47,15 +47,14 @@ Namespace BL_SysAdmin
                     StrRet(1) = StrLclRet(1)
                     intretval = 1
                 Else
-                    ' intretval is an Integer. The literal "-1" is converted, so it holds -1.
-                    intretval = "-1"
+                    intretval = -1
                 End If
 
                 ' With strretval at its initial "-1", StrRet(0) is "1" when StrLclRet(0) was 1 and
                 ' "-1" otherwise.
-                If intretval = "-1" And strretval = "-1" Then
+                If intretval = -1 And strretval = "-1" Then
                     StrRet(0) = "-1"
-                ElseIf intretval = "1" And strretval = "-1" Then
+                ElseIf intretval = 1 And strretval = "-1" Then
                     StrRet(0) = "1"
                 Else
                     StrRet(0) = "0"

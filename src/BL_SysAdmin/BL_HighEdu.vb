@@ -50,15 +50,14 @@ Namespace BL_SysAdmin
                     StrRet(1) = StrLclRet(1)
                     intretval = 1
                 Else
-                    ' The string "-1" is converted into the Integer intretval.
-                    intretval = "-1"
+                    intretval = -1
                 End If
 
                 ' While strretval stays at its initial "-1", only the first two branches decide
                 ' the result.
-                If intretval = "-1" And strretval = "-1" Then
+                If intretval = -1 And strretval = "-1" Then
                     StrRet(0) = "-1"
-                ElseIf intretval = "1" And strretval = "-1" Then
+                ElseIf intretval = 1 And strretval = "-1" Then
                     StrRet(0) = "1"
                 Else
                     StrRet(0) = "0"
@@ -136,13 +135,12 @@ Namespace BL_SysAdmin
                     StrRet(1) = StrLclRet(1)
                     intretval = 1
                 Else
-                    intretval = "-1"
+                    intretval = -1
                 End If
 
-                ' intretval is an Integer, so "1" and "-1" here compare as the numbers 1 and -1.
-                If intretval = "-1" And strretval = "-1" Then
+                If intretval = -1 And strretval = "-1" Then
                     StrRet(0) = "-1"
-                ElseIf intretval = "1" And strretval = "-1" Then
+                ElseIf intretval = 1 And strretval = "-1" Then
                     StrRet(0) = "1"
                 Else
                     StrRet(0) = "0"
@@ -220,13 +218,12 @@ Namespace BL_SysAdmin
                     StrRet(1) = StrLclRet(1)
                     intretval = 1
                 Else
-                    intretval = "-1"
+                    intretval = -1
                 End If
 
-                ' "-1" and "1" are converted to Integer before they are compared with intretval.
-                If intretval = "-1" And strretval = "-1" Then
+                If intretval = -1 And strretval = "-1" Then
                     StrRet(0) = "-1"
-                ElseIf intretval = "1" And strretval = "-1" Then
+                ElseIf intretval = 1 And strretval = "-1" Then
                     StrRet(0) = "1"
                 Else
                     StrRet(0) = "0"

@@ -47,18 +47,18 @@ Public Class BL_ROIUpload
             Dim objMISGENDAL As New DAL_SAMCommon
             ' Only a StrLclRet(0) equal to 1 copies StrLclRet(1) into the message slot. Any other
             ' number leaves StrRet(1) as the previous call left it.
-            If CDbl(StrLclRet(0)) = 1 Then
+            If StrLclRet(0) = 1 Then
                 StrRet(1) = StrLclRet(1)
                 intretval = 1
             Else
-                intretval = CInt("-1")
+                intretval = -1
             End If
             ' strretval keeps its initial "-1" in this class, so the outcome is "1" when
             ' StrLclRet(0) is 1 and "-1" otherwise.
-            If (intretval = CDbl("-1") And strretval = "-1") Then
+            If (intretval = -1 And strretval = "-1") Then
                 StrRet(0) = "-1"
                 Return StrRet
-            ElseIf (intretval = CDbl("1") And strretval = "-1") Then
+            ElseIf (intretval = 1 And strretval = "-1") Then
                 StrRet(0) = "1"
                 Return StrRet
             Else

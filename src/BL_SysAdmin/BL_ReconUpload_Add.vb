@@ -86,14 +86,12 @@ Public Class BL_ReconUpload_Add
         StrRet(1) = StrLclRet(1)
         intretval = 1
       Else
-        ' The string "-1" converts to the Integer -1, and the comparisons below are numeric as
-        ' well.
-        intretval = "-1"
+        intretval = -1
       End If
 
-      If intretval = "-1" And strretval = "-1" Then
+      If intretval = -1 And strretval = "-1" Then
         StrRet(0) = "-1"
-      ElseIf intretval = "1" And strretval = "-1" Then
+      ElseIf intretval = 1 And strretval = "-1" Then
         StrRet(0) = "1"
       Else
         StrRet(0) = "0"

@@ -51,12 +51,12 @@ Public Class BL_TDSOthers
                 StrRet(1) = StrLclRet(1)
                 intretval = 1
             Else
-                intretval = "-1"
+                intretval = -1
             End If
 
-            If intretval = "-1" And strretval = "-1" Then
+            If intretval = -1 And strretval = "-1" Then
                 StrRet(0) = "-1"
-            ElseIf intretval = "1" And strretval = "-1" Then
+            ElseIf intretval = 1 And strretval = "-1" Then
                 StrRet(0) = "1"
             Else
                 StrRet(0) = "0"
