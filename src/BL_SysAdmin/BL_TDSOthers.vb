@@ -70,18 +70,18 @@ Public Class BL_TDSOthers
     End Function
     Public Property ScrXmlSchema() As String
         Set(ByVal Value As String)
-            _ScrXmlSchema = CStr(Value)
+            _ScrXmlSchema = Value
         End Set
         Get
-            ScrXmlSchema = CStr(_ScrXmlSchema)
+            ScrXmlSchema = _ScrXmlSchema
         End Get
     End Property
     Public Property ScrXmlCaption() As String
         Set(Value As String)
-            _ScrXmlCaption = CStr(Value)
+            _ScrXmlCaption = Value
         End Set
         Get
-            ScrXmlCaption = CStr(_ScrXmlCaption)
+            ScrXmlCaption = _ScrXmlCaption
         End Get
     End Property
 
