@@ -87,7 +87,7 @@ Public Class BL_BanksysInit
             Dim StrRet(2) As String
             Dim StrLclRet(2) As String
             Dim ColMsgParam As Collection
-            Dim struserid As String
+            Dim strHLevel As String
             DSObj = New DataSet
             objxml.FuncGetXMLString(strxml, colResult, DSObj, strerrmsg, "")
             ' These class fields persist after the call and are reused by later calls on this
@@ -97,8 +97,8 @@ Public Class BL_BanksysInit
             strcrtddt = objTHEMEPROCBSGEN.FnRtnEntColValue(colResult, "evLogDt")
             strlang = objTHEMEPROCBSGEN.FnRtnEntColValue(colResult, "evUsrBrwLang")
             mode = objTHEMEPROCBSGEN.FnRtnEntColValue(colResult, "evOprtnTag")
-            struserid = CStr(DSObj.Tables(0).Rows(0).Item("HLevel"))
-            StrLclRet = objDAL.Fn_sSelHlevelBr(struniqueid, struserid)
+            strHLevel = CStr(DSObj.Tables(0).Rows(0).Item("HLevel"))
+            StrLclRet = objDAL.Fn_sSelHlevelBr(struniqueid, strHLevel)
             If StrLclRet(0) = "0" Then
                 strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V012", "VALIDATION", objttdev.FNReadResource("V012", strlang, "MSG"))
                 StrRet(1) = strerrmsg
@@ -131,7 +131,7 @@ Public Class BL_BanksysInit
             Dim StrResult As String
             Dim ColMsgParam As Collection
             Dim strCaption, StrMsg, Strmsgparam As String
-            Dim struserid1 As String
+            Dim strBrId As String
             Dim DTObj As DataTable
             DSObj = New DataSet
             objxml.FuncGetXMLString(strxml, colResult, DSObj, strerrmsg, _ScrXmlSchema)
@@ -140,10 +140,10 @@ Public Class BL_BanksysInit
             strcrtddt = objTHEMEPROCBSGEN.FnRtnEntColValue(colResult, "evLogDt")
             strlang = objTHEMEPROCBSGEN.FnRtnEntColValue(colResult, "evUsrBrwLang")
             mode = objTHEMEPROCBSGEN.FnRtnEntColValue(colResult, "evOprtnTag")
-            struserid1 = CStr(DSObj.Tables(0).Rows(0).Item("BrID"))
+            strBrId = CStr(DSObj.Tables(0).Rows(0).Item("BrID"))
             Dim Table As String = "SAM_tBrMst"
             Dim field As String = "BrId"
-            StrLclRet = objDAL.Fn_schkBranch(struniqueid, struserid1)
+            StrLclRet = objDAL.Fn_schkBranch(struniqueid, strBrId)
             If StrLclRet(0) = "0" Then
                 ' The V023 text is built with the caption for SAM_tBrMst.BrId read from
                 ' ScrXmlCaption, so that property must be set before this call.
