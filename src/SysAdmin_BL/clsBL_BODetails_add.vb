@@ -14,7 +14,7 @@ Public Class clsBL_BODetails_add
     Dim DsRes As DataSet
     Dim ColnEntVar() As Collection
     Dim strerrmsg As String
-    Dim strScrID, strOPRTN, strBusnDt As String
+    Dim strMnuId, strOPRTN, strOprtngBrId As String
     Dim StrRet(2), StrLclRet(2), strmode, strerrmsg1 As String
     Dim _ScrXmlCaption As String
     Dim strrec(0), strcust(2), strrelivedt, strOprtnID As String
@@ -46,29 +46,29 @@ Public Class clsBL_BODetails_add
             StrLclRet(0) = "-1"
             dsOM = New DataSet
             objXMLMsg.FuncGetXMLString(XMLStr, ColnEntVar, dsOM, strerrmsg, _ScrXmlSchema)
-            strScrID = objBSyGen.FnRtnEntColValue(ColnEntVar, "evMnuId")
-            ' strBusnDt holds OprtngBrid, the same value as StrcusBr, and both go to the DAL.
-            strBusnDt = dsOM.Tables(0).Rows(0)("OprtngBrid")
+            strMnuId = objBSyGen.FnRtnEntColValue(ColnEntVar, "evMnuId")
+            ' strOprtngBrId holds OprtngBrid, the same value as StrcusBr, and both go to the DAL.
+            strOprtngBrId = dsOM.Tables(0).Rows(0)("OprtngBrid")
 
             strmode = objBSyGen.FnRtnEntColValue(ColnEntVar, "evOprtnTag")
 
             strbrid = objBSyGen.FnRtnEntColValue(ColnEntVar, "evBrId")
             strlang = objBSyGen.FnRtnEntColValue(ColnEntVar, "evUsrBrwLang")
             StrcusBr = dsOM.Tables(0).Rows(0)("OprtngBrid")
-            BlnResult = ObjDALComm.FnIsValidBrId(strUnqID, strBusnDt, strbrid, strScrID)
+            BlnResult = ObjDALComm.FnIsValidBrId(strUnqID, strOprtngBrId, strbrid, strMnuId)
             If BlnResult = False Then
                 StrLclRet(0) = "0"
                 StrMsgParam = objTTDepr.FNReadResource("V012", strlang, "MSG")
                 strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V012", "VALIDATION", StrMsgParam, "")
             End If
-            strBusnDt = dsOM.Tables(0).Rows(0)("OprtngBrid")
+            strOprtngBrId = dsOM.Tables(0).Rows(0)("OprtngBrid")
             strOprtnID = dsOM.Tables(0).Rows(0)("OprtnId")
             ' Mode "N" always returns from this block, with raw message text rather than rebuilt
             ' XML in element 1. A "1" from FnBrchChk gives V023 with status "0". Anything else
             ' gives V031 with status "0". A failed V012 check shows only as a message here, not in
             ' the status.
             If strmode = "N" Then
-                _StrRet = objdal.FnBrchChk(strUnqID, strBusnDt, strOprtnID, StrcusBr)
+                _StrRet = objdal.FnBrchChk(strUnqID, strOprtngBrId, strOprtnID, StrcusBr)
                 If _StrRet(0) = "1" Then
                     StrtblNm = "Sam_tBusnsOprtnBrchProfile"
                     StrFldNm = "OprtnId"
@@ -95,7 +95,7 @@ Public Class clsBL_BODetails_add
             ' both blocks, so only the V012 check decides the status.
             If strmode = "M" Or strmode = "V" Then
 
-                _StrRet = objdal.FnBrchChk(strUnqID, strBusnDt, strOprtnID, StrcusBr)
+                _StrRet = objdal.FnBrchChk(strUnqID, strOprtngBrId, strOprtnID, StrcusBr)
 
                 If _StrRet(0) = "" Then
                     StrMsgParam = clsXMLMessage.FnReadCaption(_ScrXmlCaption, "Sam_tBusnsOprtnBrchProfile", "OprtnId")
@@ -109,7 +109,7 @@ Public Class clsBL_BODetails_add
                 ' This compares a string to a number, so "-1" passes and "0" does not. The lookup
                 ' runs only when neither V012 nor V002 was raised.
                 If StrLclRet(0) <> 0 Then
-                    strrec = objdal.FnBrchChk(strUnqID, strBusnDt, strOprtnID, StrcusBr)
+                    strrec = objdal.FnBrchChk(strUnqID, strOprtngBrId, strOprtnID, StrcusBr)
                     If strrec(0) = "" Then
                         strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V017", "VALIDATION", objTTDepr.FNReadResource("V017", strlang, "MSG"), "")
                         StrLclRet(0) = "0"
