@@ -100,8 +100,7 @@ Public Class clsBL_BODetails_add
                 If _StrRet(0) = "" Then
                     StrMsgParam = clsXMLMessage.FnReadCaption(_ScrXmlCaption, "Sam_tBusnsOprtnBrchProfile", "OprtnId")
                     strerrmsg1 = objTTDepr.FNReadResource("V002", strlang, "MSG")
-                    Dim StrMsgParam1 = clsXMLMessage.FnAssgnMsgParam(StrMsgParam, strerrmsg1)
-                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", StrMsgParam1, "")
+                    strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", clsXMLMessage.FnAssgnMsgParam(StrMsgParam, strerrmsg1), "")
                     StrLclRet(0) = "0"
                 End If
             End If
@@ -148,7 +147,7 @@ Public Class clsBL_BODetails_add
         dsOM = objTTDepr.FnXMLToDS(dsOM.Tables("TBLCONTROL").Rows(0)("BoBrchprofileDetls_GrdXml"), "")
 
         dsOM.Tables(0).TableName = "sam_tbusnssetlmntoptns"
-        Dim HId, StrtblNm, StrFldNm, StrMsgParam2 As String
+        Dim HId, StrtblNm, StrFldNm As String
 
         For i As Integer = 0 To dsOM.Tables(0).Rows.Count - 1
             HId = dsOM.Tables(0).Rows(i)("SetlmntId")
@@ -159,8 +158,7 @@ Public Class clsBL_BODetails_add
                 StrFldNm = "SetlmntId"
                 StrMsgParam = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrtblNm, StrFldNm)
                 strerrmsg1 = objTDll.FNReadResource("V031", strlang, "MSG")
-                StrMsgParam2 = clsXMLMessage.FnAssgnMsgParam(StrMsgParam, strerrmsg1)
-                StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", StrMsgParam2, "")
+                StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", clsXMLMessage.FnAssgnMsgParam(StrMsgParam, strerrmsg1), "")
                 strres(0) = 0
                 strres(1) = StrErrMsg
                 Return strres
