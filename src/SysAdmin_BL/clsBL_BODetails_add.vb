@@ -137,8 +137,7 @@ Public Class clsBL_BODetails_add
         Dim ds As New DataSet
         Dim StrMsgParam, strerrmsg1 As String
         Dim flag As Boolean = True
-        ' The integer -1 is stored as the string "-1".
-        strres(0) = -1
+        strres(0) = "-1"
 
         dsOM = objTTDepr.FnXMLToDS(Xmlstr, "")
 
@@ -159,7 +158,7 @@ Public Class clsBL_BODetails_add
                 StrMsgParam = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrtblNm, StrFldNm)
                 strerrmsg1 = objTDll.FNReadResource("V031", strlang, "MSG")
                 StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", clsXMLMessage.FnAssgnMsgParam(StrMsgParam, strerrmsg1), "")
-                strres(0) = 0
+                strres(0) = "0"
                 strres(1) = StrErrMsg
                 Return strres
             End If
