@@ -60,10 +60,10 @@ Public Class BL_AutoPostDetails
         Try
             DsChkOprtn = ObjDAL.FnChkPurposeExst(strUniqId, strPurpose)
             If DsChkOprtn.Tables(0).Rows.Count = 0 Then
-                Dim strMsgParam, StrFldName, StrMsgTag, strcode As String
-                StrFldName = "SAM_tAcctPayOutTypeent"
-                strcode = "Purpose"
-                StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrFldName, strcode)
+                Dim strMsgParam, StrTblName, StrMsgTag, StrFldName As String
+                StrTblName = "SAM_tAcctPayOutTypeent"
+                StrFldName = "Purpose"
+                StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTblName, StrFldName)
                 strMsgParam = ObjTTdll.FNReadResource("V031", strLang, "MSG")
                 Dim StrMsg As String = clsXMLMessage.FnAssgnMsgParam(StrMsgTag, strMsgParam)
                 strErrMsg = objXmlMsg.FuncAppendMessage(strErrMsg, "V031", "VALIDATION", StrMsg, "")
@@ -86,10 +86,10 @@ Public Class BL_AutoPostDetails
         Try
             DsChkOprtn = ObjDAL.FnChkPurposeExst(strUniqId, strPurpose)
             If DsChkOprtn.Tables(0).Rows.Count <> 0 Then
-                Dim strMsgParam, StrFldName, StrMsgTag, strcode As String
-                StrFldName = "SAM_tAcctPayOutTypeent"
-                strcode = "Purpose"
-                StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrFldName, strcode)
+                Dim strMsgParam, StrTblName, StrMsgTag, StrFldName As String
+                StrTblName = "SAM_tAcctPayOutTypeent"
+                StrFldName = "Purpose"
+                StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTblName, StrFldName)
                 strMsgParam = ObjTTdll.FNReadResource("V023", strLang, "MSG")
                 Dim StrMsg As String = clsXMLMessage.FnAssgnMsgParam(StrMsgTag, strMsgParam)
                 strErrMsg = objXmlMsg.FuncAppendMessage(strErrMsg, "V023", "VALIDATION", StrMsg, "")
