@@ -51,10 +51,10 @@ Public Class BL_GLAutoPostDetails
 
             If DtExist.Tables(0).Rows.Count = 0 Then
                 ' These names pick the caption that is put into the message text.
-                Dim TblOrFldNm As String = "SAM_tAcctPayOutTypeent"
+                Dim TblNm As String = "SAM_tAcctPayOutTypeent"
                 Dim FldNm As String = "Purpose"
                 Dim strMsgParam As String
-                strMsgParam = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(Me._ScrXmlCaption, TblOrFldNm, FldNm)
+                strMsgParam = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(Me._ScrXmlCaption, TblNm, FldNm)
                 Dim strErrMsg1 As String
                 strErrMsg1 = ObjTTdll.FNReadResource("V031", strLang, "MSG")
                 strErrMsg1 = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(strMsgParam, strErrMsg1)
@@ -86,10 +86,10 @@ Public Class BL_GLAutoPostDetails
             ' The condition is <> 0 here, against = 0 in FnChkPurpose. Swapping them swaps
             ' which case is reported.
             If DtExist.Tables(0).Rows.Count <> 0 Then
-                Dim TblOrFldNm As String = "SAM_tAcctPayOutTypeent"
+                Dim TblNm As String = "SAM_tAcctPayOutTypeent"
                 Dim FldNm As String = "Purpose"
                 Dim strMsgParam As String
-                strMsgParam = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(Me._ScrXmlCaption, TblOrFldNm, FldNm)
+                strMsgParam = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(Me._ScrXmlCaption, TblNm, FldNm)
                 Dim strErrMsg1 As String
                 strErrMsg1 = ObjTTdll.FNReadResource("V023", strLang, "MSG")
                 strErrMsg1 = THEMEPROCBSFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(strMsgParam, strErrMsg1)
