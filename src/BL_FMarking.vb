@@ -52,10 +52,10 @@ Public Class BL_FMarking
 
         If (ObjDAL.IsARCAcctID(UniqueId, BrnID, PrdID, AcctID, strOPRTN)) Then
 
-            Dim scrCode, strFiledname, strCaptionTag As String
-            scrCode = "DEP_tDupCertDetl"
+            Dim strTblName, strFiledname, strCaptionTag As String
+            strTblName = "DEP_tDupCertDetl"
             strFiledname = "AcctID"
-            strCaptionTag = FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(Me._ScrXmlCaption, scrCode, strFiledname)
+            strCaptionTag = FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(Me._ScrXmlCaption, strTblName, strFiledname)
 
 
             Dim strVal As String = objStrManip.FNReadResource("V023", strlang, "MSG")
@@ -77,10 +77,10 @@ Public Class BL_FMarking
 
         Else
 
-            Dim scrCode, strFiledname, strCaptionTag As String
-            scrCode = "DEP_tDupCertDetl"
+            Dim strTblName, strFiledname, strCaptionTag As String
+            strTblName = "DEP_tDupCertDetl"
             strFiledname = "AcctID"
-            strCaptionTag = FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(Me._ScrXmlCaption, scrCode, strFiledname)
+            strCaptionTag = FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(Me._ScrXmlCaption, strTblName, strFiledname)
 
 
             Dim strVal As String = objStrManip.FNReadResource("V031", strlang, "MSG")
@@ -112,15 +112,15 @@ Public Class BL_FMarking
         Dim objStrManip As New FRW.TTDeveloper.StrManip
         Dim objxml As New FRW.TTXMLMessage.clsXMLMessage
 
-        Dim scrCode, strFiledname, strCaptionTag As String
+        Dim strTblName, strFiledname, strCaptionTag As String
 
         If ObjDAL.IsBrPrdAcctID(UniqueId, strBrId, strPrdId, strID, intIDCode) = True Then
 
-            scrCode = "DEP_tDupCertDetl"
+            strTblName = "DEP_tDupCertDetl"
             ' 1 or 11 gives BrID, 2 or 22 PrdID, and 3 or 33 AcctID. Any other code yields an
             ' empty field name for the caption lookup.
             strFiledname = IIf(intIDCode = 1 Or intIDCode = 11, "BrID", IIf(intIDCode = 2 Or intIDCode = 22, "PrdID", IIf(intIDCode = 3 Or intIDCode = 33, "AcctID", "")))
-            strCaptionTag = FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(Me._ScrXmlCaption, scrCode, strFiledname)
+            strCaptionTag = FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(Me._ScrXmlCaption, strTblName, strFiledname)
 
 
             Dim strVal As String = objStrManip.FNReadResource("V023", strlang, "MSG")
@@ -133,9 +133,9 @@ Public Class BL_FMarking
 
         Else
 
-            scrCode = "DEP_tDupCertDetl"
+            strTblName = "DEP_tDupCertDetl"
             strFiledname = IIf(intIDCode = 1 Or intIDCode = 11, "BrID", IIf(intIDCode = 2 Or intIDCode = 22, "PrdID", IIf(intIDCode = 3 Or intIDCode = 33, "AcctID", "")))
-            strCaptionTag = FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(Me._ScrXmlCaption, scrCode, strFiledname)
+            strCaptionTag = FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(Me._ScrXmlCaption, strTblName, strFiledname)
 
 
             Dim strVal As String = objStrManip.FNReadResource("V031", strlang, "MSG")
