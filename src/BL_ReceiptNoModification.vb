@@ -53,7 +53,7 @@ Public Class BL_ReceiptNoModification
     Dim strCaptioncurr As String
     Dim strmsgcurr As String
     Dim objError As New WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage
-    Dim ARCAcctId(2) As String
+    Dim StrRet(2) As String
     Dim strTBCaption As String
     Dim strtable As String
 
@@ -70,8 +70,8 @@ Public Class BL_ReceiptNoModification
         strmsgcurr = clsXMLMessage.FnAssgnMsgParam(strCaptioncurr, strValuecurr)
       End If
       StrErrMsg = objError.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", strmsgcurr, "")
-      ARCAcctId(0) = "-1"
-      ARCAcctId(1) = StrErrMsg
+      StrRet(0) = "-1"
+      StrRet(1) = StrErrMsg
     Else
       strtable = "DEP_tDupCertDetl"
       strTBCaption = "AcctID"
@@ -79,17 +79,17 @@ Public Class BL_ReceiptNoModification
       strValuecurr = objManip.FNReadResource("V031", strlang, "MSG")
       strmsgcurr = clsXMLMessage.FnAssgnMsgParam(strCaptioncurr, strValuecurr)
       StrErrMsg = objError.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", strmsgcurr, "")
-      ARCAcctId(0) = "0"
-      ARCAcctId(1) = StrErrMsg
+      StrRet(0) = "0"
+      StrRet(1) = StrErrMsg
     End If
-    Return ARCAcctId
+    Return StrRet
   End Function
   ''' <summary>
   ''' Same contract as FnChkARCAcctID: slot 0 is "-1" with V023 when IsBrPrdAcctID is true,
   ''' otherwise "0" with V031. Slot 1 holds the messages.
   ''' </summary>
   Public Function FnChk_BrdPrdAcct(ByVal UniqueId As String, ByVal strBrId As String, ByVal strPrdId As String, ByVal strID As String, ByVal StrErrMsg As String, ByVal strlang As String, ByVal intIDCode As Integer) As String()
-    Dim StrLinkId(2) As String
+    Dim StrRet(2) As String
     Dim objManip As New WELNONOFRW.FRW.TTDeveloper.StrManip
     Dim strValuecurr As String
     Dim strCaptioncurr As String
@@ -107,8 +107,8 @@ Public Class BL_ReceiptNoModification
       strValuecurr = objManip.FNReadResource("V023", strlang, "MSG")
       strmsgcurr = clsXMLMessage.FnAssgnMsgParam(strCaptioncurr, strValuecurr)
       StrErrMsg = objError.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", strmsgcurr, "")
-      StrLinkId(0) = "-1"
-      StrLinkId(1) = StrErrMsg
+      StrRet(0) = "-1"
+      StrRet(1) = StrErrMsg
     Else
       strtable = "DEP_tDupCertDetl"
       strTBCaption = IIf(intIDCode = 1 Or intIDCode = 11, "BrID", IIf(intIDCode = 2 Or intIDCode = 22, "PrdID", IIf(intIDCode = 3 Or intIDCode = 33, "AcctID", "")))
@@ -116,9 +116,9 @@ Public Class BL_ReceiptNoModification
       strValuecurr = objManip.FNReadResource("V031", strlang, "MSG")
       strmsgcurr = clsXMLMessage.FnAssgnMsgParam(strCaptioncurr, strValuecurr)
       StrErrMsg = objError.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", strmsgcurr, "")
-      StrLinkId(0) = "0"
-      StrLinkId(1) = StrErrMsg
+      StrRet(0) = "0"
+      StrRet(1) = StrErrMsg
     End If
-    Return StrLinkId
+    Return StrRet
   End Function
 End Class
