@@ -171,8 +171,7 @@ Public Class clsBL_SAM_TargetEntity
     Public Function FnRecordValdtion(ByVal strUnqID As String, ByVal XMLStr As String) As String()
         Try
             Dim StrStDt As String, StrBrId As String, StrID As String
-            Dim StrErr As String, StrFldNm As String, StrClntId As String
-            StrErr = ""
+            Dim StrFldNm As String, StrClntId As String
             Dim StrBusDate As String
             Dim StrRetPra(2) As String
             Dim RetStr(0) As String
