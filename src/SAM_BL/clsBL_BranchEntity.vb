@@ -51,27 +51,27 @@ Public Class clsBL_BranchEntity
     Function FnKeyvaldtn(ByVal strxml As String, ByVal struniqueid As String) As String()
         Try
             Dim ds As New DataSet
-            Dim strresult1(2), strresult(2) As String
+            Dim StrRet(2), StrLclRet(2) As String
             objxml.FuncGetXMLString(strxml, colResult, ds, strerrmsg, ScrXmlSchema)
             strlang = objWELNONOGEN.FnRtnEntColValue(colResult, "evUsrBrwLang")
             ' Only the first row of the first table is read. A message with no rows throws here,
             ' and the bare Throw below passes the exception on with its stack trace kept.
             Dim strbrid As String = ds.Tables(0).Rows(0)("BrID")
-            strresult = objDAL.Fn_sSelBrName(struniqueid, strbrid)
-            If strresult(0) = "0" Then
+            StrLclRet = objDAL.Fn_sSelBrName(struniqueid, strbrid)
+            If StrLclRet(0) = "0" Then
                 strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V012", "VALIDATION", objttdev.FNReadResource("V012", strlang, "MSG"), "")
-                strresult1(1) = strerrmsg
-                strresult1(0) = "0"
+                StrRet(1) = strerrmsg
+                StrRet(0) = "0"
             End If
-            If strresult(0) = "0" Then
-                strresult1(0) = "0"
+            If StrLclRet(0) = "0" Then
+                StrRet(0) = "0"
             Else
-                strresult1(0) = "-1"
+                StrRet(0) = "-1"
             End If
             ' This overwrites element 1 set above, so callers always receive the rebuilt XML, not
             ' the bare message text.
-            strresult1(1) = objxml.FuncSetXMLString(colResult, ds, strerrmsg)
-            Return strresult1
+            StrRet(1) = objxml.FuncSetXMLString(colResult, ds, strerrmsg)
+            Return StrRet
         Catch ex As Exception
             Throw
         End Try
@@ -90,7 +90,7 @@ Public Class clsBL_BranchEntity
     Function FnHlevelvaldtn(ByVal struniqueid As String, ByVal strxml As String) As String()
         Try
             Dim ds As New DataSet
-            Dim strresult1(2), strresult(2), strhlevel As String
+            Dim StrLclRet(2), StrRet(2), strhlevel As String
             objxml.FuncGetXMLString(strxml, colResult, ds, strerrmsg, "")
             strscreen = objWELNONOGEN.FnRtnEntColValue(colResult, "evMnuId")
             strcrtdby = objWELNONOGEN.FnRtnEntColValue(colResult, "evUsrId")
@@ -98,19 +98,19 @@ Public Class clsBL_BranchEntity
             strlang = objWELNONOGEN.FnRtnEntColValue(colResult, "evUsrBrwLang")
             mode = objWELNONOGEN.FnRtnEntColValue(colResult, "evOprtnTag")
             strhlevel = ds.Tables(0).Rows(0)("HLevel")
-            strresult1 = objDAL.Fn_sSelHlevelBr(struniqueid, strhlevel)
-            If strresult1(0) = "0" Then
+            StrLclRet = objDAL.Fn_sSelHlevelBr(struniqueid, strhlevel)
+            If StrLclRet(0) = "0" Then
                 strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V012", "VALIDATION", objttdev.FNReadResource("V012", strlang, "MSG"), "")
-                strresult(1) = strerrmsg
-                strresult(0) = "0"
+                StrRet(1) = strerrmsg
+                StrRet(0) = "0"
             End If
-            If strresult1(0) = "0" Then
-                strresult(0) = "0"
+            If StrLclRet(0) = "0" Then
+                StrRet(0) = "0"
             Else
-                strresult(0) = "-1"
+                StrRet(0) = "-1"
             End If
-            strresult(1) = objxml.FuncSetXMLString(colResult, ds, strerrmsg)
-            Return strresult
+            StrRet(1) = objxml.FuncSetXMLString(colResult, ds, strerrmsg)
+            Return StrRet
         Catch ex As Exception
             Throw
         End Try
@@ -128,7 +128,7 @@ Public Class clsBL_BranchEntity
     Function FnChkBranch(ByVal strxml As String, ByVal struniqueid As String) As String()
         Try
             Dim ds As New DataSet
-            Dim strresult1(2), strresult(2), strbrid As String
+            Dim StrRet(2), StrLclRet(2), strbrid As String
             Dim StrFldNm, StrtblNm, StrMsgParam, strerrmsg1 As String
             objxml.FuncGetXMLString(strxml, colResult, ds, strerrmsg, _ScrXmlSchema)
             strscreen = objWELNONOGEN.FnRtnEntColValue(colResult, "evMnuId")
@@ -139,22 +139,22 @@ Public Class clsBL_BranchEntity
             strbrid = ds.Tables(0).Rows(0)("BrID")
             StrtblNm = "SAM_tBrMst"
             StrFldNm = "BrId"
-            strresult = objDAL.Fn_schkBranch(struniqueid, strbrid)
-            If strresult(0) = "0" Then
+            StrLclRet = objDAL.Fn_schkBranch(struniqueid, strbrid)
+            If StrLclRet(0) = "0" Then
                 StrMsgParam = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrtblNm, StrFldNm)
                 strerrmsg1 = objttdev.FNReadResource("V023", strlang, "MSG")
                 StrMsgParam = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, strerrmsg1)
                 strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V023", "VALIDATION", StrMsgParam, "")
-                strresult(1) = strerrmsg
-                strresult1(0) = "0"
+                StrLclRet(1) = strerrmsg
+                StrRet(0) = "0"
             End If
-            If strresult(0) = "0" Then
-                strresult1(0) = "0"
+            If StrLclRet(0) = "0" Then
+                StrRet(0) = "0"
             Else
-                strresult1(0) = "-1"
+                StrRet(0) = "-1"
             End If
-            strresult1(1) = objxml.FuncSetXMLString(colResult, ds, strerrmsg)
-            Return strresult1
+            StrRet(1) = objxml.FuncSetXMLString(colResult, ds, strerrmsg)
+            Return StrRet
         Catch ex As Exception
             Throw
         End Try
