@@ -41,9 +41,7 @@ Namespace BL_SysAdmin
 
                 dsOM = New DataSet
                 Dim objDAL As New DAL_SAMCommon
-                Dim strlang As String
 
-                strlang = objbnksysgen.FnRtnEntColValue(ColnEntVar, "evUsrBrwLang")
 
 
                 ' StrLclRet(0) is a String, so this is a numeric comparison after conversion. "1"
@@ -52,15 +50,14 @@ Namespace BL_SysAdmin
                     StrRet(1) = StrLclRet(1)
                     intretval = 1
                 Else
-                    ' The string "-1" is converted into the Integer intretval.
-                    intretval = "-1"
+                    intretval = -1
                 End If
 
                 ' While strretval stays at its initial "-1", only the first two branches decide
                 ' the result.
-                If intretval = "-1" And strretval = "-1" Then
+                If intretval = -1 And strretval = "-1" Then
                     StrRet(0) = "-1"
-                ElseIf intretval = "1" And strretval = "-1" Then
+                ElseIf intretval = 1 And strretval = "-1" Then
                     StrRet(0) = "1"
                 Else
                     StrRet(0) = "0"
@@ -70,8 +67,6 @@ Namespace BL_SysAdmin
                 Return StrRet
 
             Catch ex As Exception
-                Dim strerr As String
-                strerr = Err.Description
                 Throw
             End Try
         End Function
@@ -132,9 +127,7 @@ Namespace BL_SysAdmin
 
                 dsOM = New DataSet
                 Dim objDAL As New DAL_SAMCommon
-                Dim strlang As String
 
-                strlang = objbnksysgen.FnRtnEntColValue(ColnEntVar, "evUsrBrwLang")
 
 
                 ' String against number: VB converts StrLclRet(0) to a number before comparing.
@@ -142,13 +135,12 @@ Namespace BL_SysAdmin
                     StrRet(1) = StrLclRet(1)
                     intretval = 1
                 Else
-                    intretval = "-1"
+                    intretval = -1
                 End If
 
-                ' intretval is an Integer, so "1" and "-1" here compare as the numbers 1 and -1.
-                If intretval = "-1" And strretval = "-1" Then
+                If intretval = -1 And strretval = "-1" Then
                     StrRet(0) = "-1"
-                ElseIf intretval = "1" And strretval = "-1" Then
+                ElseIf intretval = 1 And strretval = "-1" Then
                     StrRet(0) = "1"
                 Else
                     StrRet(0) = "0"
@@ -158,8 +150,6 @@ Namespace BL_SysAdmin
                 Return StrRet
 
             Catch ex As Exception
-                Dim strerr As String
-                strerr = Err.Description
                 Throw
             End Try
         End Function
@@ -220,9 +210,7 @@ Namespace BL_SysAdmin
 
                 dsOM = New DataSet
                 Dim objDAL As New DAL_SAMCommon
-                Dim strlang As String
 
-                strlang = objbnksysgen.FnRtnEntColValue(ColnEntVar, "evUsrBrwLang")
 
 
                 ' The comparison is numeric because StrLclRet(0) is converted from String.
@@ -230,13 +218,12 @@ Namespace BL_SysAdmin
                     StrRet(1) = StrLclRet(1)
                     intretval = 1
                 Else
-                    intretval = "-1"
+                    intretval = -1
                 End If
 
-                ' "-1" and "1" are converted to Integer before they are compared with intretval.
-                If intretval = "-1" And strretval = "-1" Then
+                If intretval = -1 And strretval = "-1" Then
                     StrRet(0) = "-1"
-                ElseIf intretval = "1" And strretval = "-1" Then
+                ElseIf intretval = 1 And strretval = "-1" Then
                     StrRet(0) = "1"
                 Else
                     StrRet(0) = "0"
@@ -246,8 +233,6 @@ Namespace BL_SysAdmin
                 Return StrRet
 
             Catch ex As Exception
-                Dim strerr As String
-                strerr = Err.Description
                 Throw
             End Try
         End Function

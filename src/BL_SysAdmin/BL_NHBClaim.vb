@@ -72,30 +72,26 @@ Public Class BL_NHBClaim
   ''' Slot 1 is set only in the "1" case and can hold a previous call's message.
   ''' </summary>
   Public Function FnRecValdtn(ByVal strunqid As String, ByVal Code As String) As String()
-    Dim strError As String
     Try
 
       Dim ObjCCM As DAL_SAMCommon
       Dim blnIsLogicalCur, blnIsTransCur As Boolean
       Dim strLogicalCur, strTransCur, strPrdId, strBrId, strCntrlId, strLedId, strSubLedid As String
-      Dim strLang As String
 
       dsOM = New DataSet
       ObjCCM = New DAL_SAMCommon
-      strLang = objbnksysgen.FnRtnEntColValue(ColnEntVar, "evUsrBrwLang")
 
       ' The string element is compared with the number 1, so the comparison is numeric.
       If StrLclRet(0) = 1 Then
         StrRet(1) = StrLclRet(1)
         intretval = 1
       Else
-        ' "-1" is converted to the Integer -1, and the checks below compare numbers.
-        intretval = "-1"
+        intretval = -1
       End If
 
-      If intretval = "-1" And strretval = "-1" Then
+      If intretval = -1 And strretval = "-1" Then
         StrRet(0) = "-1"
-      ElseIf intretval = "1" And strretval = "-1" Then
+      ElseIf intretval = 1 And strretval = "-1" Then
         StrRet(0) = "1"
       Else
         StrRet(0) = "0"
@@ -105,7 +101,6 @@ Public Class BL_NHBClaim
 
     Catch ex As Exception
 
-      strError = Err.Description
       Throw
 
     End Try

@@ -72,30 +72,26 @@ Public Class BL_NachUpload
   ''' {"1","msg"}. Slot 1 is assigned only in the "1" case, so stale text may remain.
   ''' </summary>
   Public Function FnRecValdtn(ByVal strunqid As String, ByVal Code As String) As String()
-    Dim strError As String
     Try
 
       Dim ObjCCM As DAL_SAMCommon
       Dim blnIsLogicalCur As Boolean
       Dim strLogicalCur, strTransCur, strPrdId, strBrId As String
-      Dim strLang As String
 
       dsOM = New DataSet
       ObjCCM = New DAL_SAMCommon
-      strLang = objbnksysgen.FnRtnEntColValue(ColnEntVar, "evUsrBrwLang")
 
       ' A string is compared with the number 1 here, so the test is numeric.
       If StrLclRet(0) = 1 Then
         StrRet(1) = StrLclRet(1)
         intretval = 1
       Else
-        ' The string "-1" becomes the Integer -1, and the following comparisons are numeric.
-        intretval = "-1"
+        intretval = -1
       End If
 
-      If intretval = "-1" And strretval = "-1" Then
+      If intretval = -1 And strretval = "-1" Then
         StrRet(0) = "-1"
-      ElseIf intretval = "1" And strretval = "-1" Then
+      ElseIf intretval = 1 And strretval = "-1" Then
         StrRet(0) = "1"
       Else
         StrRet(0) = "0"
@@ -105,7 +101,6 @@ Public Class BL_NachUpload
 
     Catch ex As Exception
 
-      strError = Err.Description
       Throw
 
     End Try

@@ -72,31 +72,26 @@ Public Class BL_ReconUpload_Add
   ''' {"1","msg"}. Slot 1 is written only in the "1" case, so it can keep a previous call's text.
   ''' </summary>
   Public Function FnRecValdtn(ByVal strunqid As String, ByVal Code As String) As String()
-    Dim strError As String
     Try
 
       Dim ObjCCM As DAL_SAMCommon
       Dim blnIsLogicalCur, blnIsTransCur As Boolean
       Dim strLogicalCur, strTransCur, strPrdId, strBrId, strCntrlId, strLedId, strSubLedid As String
-      Dim strLang As String
 
       dsOM = New DataSet
       ObjCCM = New DAL_SAMCommon
-      strLang = objbnksysgen.FnRtnEntColValue(ColnEntVar, "evUsrBrwLang")
 
       ' StrLclRet(0) is a string compared with the number 1, so the test is numeric, not textual.
       If StrLclRet(0) = 1 Then
         StrRet(1) = StrLclRet(1)
         intretval = 1
       Else
-        ' The string "-1" converts to the Integer -1, and the comparisons below are numeric as
-        ' well.
-        intretval = "-1"
+        intretval = -1
       End If
 
-      If intretval = "-1" And strretval = "-1" Then
+      If intretval = -1 And strretval = "-1" Then
         StrRet(0) = "-1"
-      ElseIf intretval = "1" And strretval = "-1" Then
+      ElseIf intretval = 1 And strretval = "-1" Then
         StrRet(0) = "1"
       Else
         StrRet(0) = "0"
@@ -106,7 +101,6 @@ Public Class BL_ReconUpload_Add
 
     Catch ex As Exception
 
-      strError = Err.Description
       Throw
 
     End Try

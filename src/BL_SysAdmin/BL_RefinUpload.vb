@@ -72,30 +72,26 @@ Public Class BL_RefinUpload
   ''' {"1","msg"}. Slot 1 changes only in the "1" case and may keep earlier text.
   ''' </summary>
   Public Function FnRecValdtn(ByVal strunqid As String, ByVal Code As String) As String()
-    Dim strError As String
     Try
 
       Dim ObjCCM As DAL_SAMCommon
       Dim blnIsLogicalCur, blnIsTransCur As Boolean
       Dim strLogicalCur, strTransCur, strPrdId, strBrId, strCntrlId, strLedId, strSubLedid As String
-      Dim strLang As String
 
       dsOM = New DataSet
       ObjCCM = New DAL_SAMCommon
-      strLang = objbnksysgen.FnRtnEntColValue(ColnEntVar, "evUsrBrwLang")
 
       ' This compares a string element with the number 1, so the match is numeric.
       If StrLclRet(0) = 1 Then
         StrRet(1) = StrLclRet(1)
         intretval = 1
       Else
-        ' The string "-1" is converted to Integer -1, and the tests that follow compare numbers.
-        intretval = "-1"
+        intretval = -1
       End If
 
-      If intretval = "-1" And strretval = "-1" Then
+      If intretval = -1 And strretval = "-1" Then
         StrRet(0) = "-1"
-      ElseIf intretval = "1" And strretval = "-1" Then
+      ElseIf intretval = 1 And strretval = "-1" Then
         StrRet(0) = "1"
       Else
         StrRet(0) = "0"
@@ -105,7 +101,6 @@ Public Class BL_RefinUpload
 
     Catch ex As Exception
 
-      strError = Err.Description
       Throw
 
     End Try

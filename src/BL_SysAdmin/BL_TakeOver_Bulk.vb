@@ -42,24 +42,21 @@ Public Class BL_TakeOver_Bulk
     ''' otherwise "-1". Element 1 takes StrLclRet(1) only in the "1" case.
     ''' </summary>
     Public Function FnRecValdtn(ByVal strunqid As String, ByVal Code As String) As String()
-        Dim strErrDesc As String
         Try
             dsOM = New DataSet
             Dim objdisp As New DAL_SAMCommon
-            Dim strUsrLang As String
-            strUsrLang = objbnksysgen.FnRtnEntColValue(ColnEntVar, "evUsrBrwLang")
             ' The string is converted to a number for this comparison. Non-numeric text throws, and
             ' the Catch passes it on.
             If StrLclRet(0) = 1 Then
                 StrRet(1) = StrLclRet(1)
                 intretval = 1
             Else
-                intretval = "-1"
+                intretval = -1
             End If
 
-            If intretval = "-1" And strretval = "-1" Then
+            If intretval = -1 And strretval = "-1" Then
                 StrRet(0) = "-1"
-            ElseIf intretval = "1" And strretval = "-1" Then
+            ElseIf intretval = 1 And strretval = "-1" Then
                 StrRet(0) = "1"
             Else
                 StrRet(0) = "0"
@@ -68,24 +65,23 @@ Public Class BL_TakeOver_Bulk
             ' earlier value when it is not reassigned.
             Return StrRet
         Catch ex As Exception
-            strErrDesc = Err.Description
             Throw
         End Try
     End Function
     Public Property ScrXmlSchema() As String
         Set(ByVal Value As String)
-            _ScrXmlSchema = CStr(Value)
+            _ScrXmlSchema = Value
         End Set
         Get
-            ScrXmlSchema = CStr(_ScrXmlSchema)
+            ScrXmlSchema = _ScrXmlSchema
         End Get
     End Property
     Public Property ScrXmlCaption() As String
         Set(Value As String)
-            _ScrXmlCaption = CStr(Value)
+            _ScrXmlCaption = Value
         End Set
         Get
-            ScrXmlCaption = CStr(_ScrXmlCaption)
+            ScrXmlCaption = _ScrXmlCaption
         End Get
     End Property
 
