@@ -64,7 +64,6 @@ Public Class clsBL_OprtnLvls
             End If
             Return StrRet
         Catch ex As Exception
-            Dim strerr As String = Err.Description
             Throw
         End Try
     End Function
@@ -169,7 +168,6 @@ Public Class clsBL_OprtnLvls
         Dim dsVal As New DataSet
         Dim ObjDll As New StrManip
         Dim objMsg As New clsXMLMessage
-        Dim Flg As Boolean = True
         StrLclRet(0) = -1
         Try
 
