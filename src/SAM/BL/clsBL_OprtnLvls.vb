@@ -45,10 +45,10 @@ Public Class clsBL_OprtnLvls
             ' Only row 0 is read from each table, with no row-count check. The XML must therefore
             ' carry at least one row in both SAM_tBusnsOprtnLvls and SAM_tBusnsOprtnUIMapng.
             objXMLMsg.FuncGetXMLString(XMLmsg, ColnEntVar, dsOM, strerrmsg, ScrXmlSchema)
-            Dim Strtableval As String = dsOM.Tables("SAM_tBusnsOprtnLvls").Rows(0).Item("BrID")
+            Dim strBrId As String = dsOM.Tables("SAM_tBusnsOprtnLvls").Rows(0).Item("BrID")
             strScreenId = dsOM.Tables("SAM_tBusnsOprtnUIMapng").Rows(0).Item("ScrId")
             strOprtnid = dsOM.Tables("SAM_tBusnsOprtnUIMapng").Rows(0).Item("OprtnId")
-            StrRet = objDAL.FnChkKeyFldExist(strUnqid, Strtableval, strScreenId, strOprtnid)
+            StrRet = objDAL.FnChkKeyFldExist(strUnqid, strBrId, strScreenId, strOprtnid)
             If StrRet(0) = "1" Then
                 StrScrRet = "0"
             Else
@@ -84,7 +84,7 @@ Public Class clsBL_OprtnLvls
             Dim rowDs As DataRow
             Dim dsval, dsgrd, DSTBLDEFAULTERLST1 As New DataSet
             Dim intloop, intcolcount, introwcount As Integer
-            Dim strchkloop As Integer
+            Dim intchkloop As Integer
             objXMLMsg.FuncGetXMLString(XMLstr, ColnEntVar, dsDEFAULTERLST, strerrmsg, ScrXmlSchema)
             Strcustid = dsDEFAULTERLST.Tables(0).Rows(0).Item("CusID")
             tblnm = "LON_tDefaultersList"
@@ -132,15 +132,15 @@ Public Class clsBL_OprtnLvls
                 ' each account to report.
                 If ArrVal(0) = "1" Then
                     DSTBLDEFAULTERLST1 = objthedll.FnXMLToDS(ArrVal(1))
-                    For strchkloop = 0 To DSTBLDEFAULTERLST1.Tables(0).Rows.Count - 1
+                    For intchkloop = 0 To DSTBLDEFAULTERLST1.Tables(0).Rows.Count - 1
                         ' The message text is read in "en-US" here, whatever the user's language.
-                        StrMsg = objXMLMsg.FnGetMsg(DSTBLDEFAULTERLST1.Tables(0).Rows(strchkloop).Item("ERRORNO"), "en-US", DSTBLDEFAULTERLST1.Tables(0).Rows(strchkloop).Item("CTRL"), tblnm, _ScrXmlCaption)
+                        StrMsg = objXMLMsg.FnGetMsg(DSTBLDEFAULTERLST1.Tables(0).Rows(intchkloop).Item("ERRORNO"), "en-US", DSTBLDEFAULTERLST1.Tables(0).Rows(intchkloop).Item("CTRL"), tblnm, _ScrXmlCaption)
 
                         StrMsg = StrMsg & " " & clsXMLMessage.FnReadCaption(ScrXmlCaption, tblnm, "AcctID")
                         ' The final text is the base message, then the AcctID caption, then the
                         ' offending value, separated by spaces.
-                        StrMsg = StrMsg + " " + DSTBLDEFAULTERLST1.Tables(0).Rows(strchkloop).Item("VALUE")
-                        strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, DSTBLDEFAULTERLST1.Tables(0).Rows(strchkloop).Item("ERRORNO"), "VALIDATION", StrMsg)
+                        StrMsg = StrMsg + " " + DSTBLDEFAULTERLST1.Tables(0).Rows(intchkloop).Item("VALUE")
+                        strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, DSTBLDEFAULTERLST1.Tables(0).Rows(intchkloop).Item("ERRORNO"), "VALIDATION", StrMsg)
                     Next
                     ArrVal(0) = "0"
                     ArrVal(1) = strerrmsg
