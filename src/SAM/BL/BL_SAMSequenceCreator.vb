@@ -90,8 +90,6 @@ Public Class BL_SAMSequenceCreator
         Dim strgen As New StrManip
         Dim StrErrCode As String
         Dim FldName, FldValue, Compname, FldCaption As String
-        Dim IsValidItems As Boolean
-        IsValidItems = True
         ' Stays "-1" when every location passes, including an empty grid. Ret(1) is then Nothing.
         Ret(0) = -1
         Ds = strgen.FnXMLToDS(DataXml, "")
@@ -127,9 +125,7 @@ Public Class BL_SAMSequenceCreator
         Dim Ret(2) As String
         Dim strgen As New StrManip
         Dim StrErrCode As String
-        Dim IsValidPrd As Boolean
         Dim FldName, FldValue, Compname, FldCaption As String
-        IsValidPrd = True
         ' Stays "-1" when every row passes, including an empty grid, with Ret(1) left Nothing.
         Ret(0) = -1
         Ds = strgen.FnXMLToDS(DataXml, "")
