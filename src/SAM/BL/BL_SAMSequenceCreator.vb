@@ -24,25 +24,25 @@ Public Class BL_SAMSequenceCreator
         Dim XmlMessage As New clsXMLMessage
         Dim Ret(2) As String
         Dim strgen As New StrManip
-        Dim StrSuccMsg, StrErrCode As String
-        Dim FldName, FldValue, CaptionFile, MethName, Compname, FldCaption As String
+        Dim StrSuccMsg, StrErrText As String
+        Dim FldName, FldMsg, CaptionFile, MethName, Compname, FldCaption As String
         If ObjDAL.IsoperationID(UniqueId, Purpose) Then
             Compname = "SAM_tSeqInitial"
             FldName = "Purpose"
             FldCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, Compname, FldName)
-            StrErrCode = strgen.FNReadResource("V023", strlang, "MSG")
-            FldValue = clsXMLMessage.FnAssgnMsgParam(FldCaption, StrErrCode)
+            StrErrText = strgen.FNReadResource("V023", strlang, "MSG")
+            FldMsg = clsXMLMessage.FnAssgnMsgParam(FldCaption, StrErrText)
             ' StrErrMsg is ByVal, so the caller gets the appended text only through Ret(1).
-            StrErrMsg = XmlMessage.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", FldValue, "")
+            StrErrMsg = XmlMessage.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", FldMsg, "")
             Ret(0) = "-1"
             Ret(1) = StrErrMsg
         Else
             Compname = "SAM_tSeqInitial"
             FldName = "Purpose"
             FldCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, Compname, FldName)
-            StrErrCode = strgen.FNReadResource("V031", strlang, "MSG")
-            FldValue = clsXMLMessage.FnAssgnMsgParam(FldCaption, StrErrCode)
-            StrErrMsg = XmlMessage.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", FldValue, "")
+            StrErrText = strgen.FNReadResource("V031", strlang, "MSG")
+            FldMsg = clsXMLMessage.FnAssgnMsgParam(FldCaption, StrErrText)
+            StrErrMsg = XmlMessage.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", FldMsg, "")
             Ret(0) = "0"
             Ret(1) = StrErrMsg
         End If
@@ -55,24 +55,24 @@ Public Class BL_SAMSequenceCreator
         Dim XmlMessage As New clsXMLMessage
         Dim Ret(2) As String
         Dim strgen As New StrManip
-        Dim StrErrCode As String
-        Dim FldName, FldValue, Compname, FldCaption As String
+        Dim StrErrText As String
+        Dim FldName, FldMsg, Compname, FldCaption As String
         If ObjDAL.IsPrdChrgID(UniqueId, CallerTypeId) Then
             Compname = "FRW_tBRuleLnk"
             FldName = "CallerTypeId"
             FldCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, Compname, FldName)
-            StrErrCode = strgen.FNReadResource("V023", strlang, "MSG")
-            FldValue = clsXMLMessage.FnAssgnMsgParam(FldCaption, StrErrCode)
-            StrErrMsg = XmlMessage.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", FldValue, "")
+            StrErrText = strgen.FNReadResource("V023", strlang, "MSG")
+            FldMsg = clsXMLMessage.FnAssgnMsgParam(FldCaption, StrErrText)
+            StrErrMsg = XmlMessage.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", FldMsg, "")
             Ret(0) = "-1"
             Ret(1) = StrErrMsg
         Else
             Compname = "FRW_tBRuleLnk"
             FldName = "CallerTypeId"
             FldCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, Compname, FldName)
-            StrErrCode = strgen.FNReadResource("V031", strlang, "MSG")
-            FldValue = clsXMLMessage.FnAssgnMsgParam(FldCaption, StrErrCode)
-            StrErrMsg = XmlMessage.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", FldValue, "")
+            StrErrText = strgen.FNReadResource("V031", strlang, "MSG")
+            FldMsg = clsXMLMessage.FnAssgnMsgParam(FldCaption, StrErrText)
+            StrErrMsg = XmlMessage.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", FldMsg, "")
             Ret(0) = "0"
             Ret(1) = StrErrMsg
         End If
@@ -88,8 +88,8 @@ Public Class BL_SAMSequenceCreator
         Dim xmlMessage As New clsXMLMessage
         Dim Ret(2) As String
         Dim strgen As New StrManip
-        Dim StrErrCode As String
-        Dim FldName, FldValue, Compname, FldCaption As String
+        Dim StrErrText As String
+        Dim FldName, FldMsg, Compname, FldCaption As String
         ' Stays "-1" when every location passes, including an empty grid. Ret(1) is then Nothing.
         Ret(0) = -1
         Ds = strgen.FnXMLToDS(DataXml, "")
@@ -105,9 +105,9 @@ Public Class BL_SAMSequenceCreator
                 Compname = "SAM_tSeqInitial"
                 FldName = "Location"
                 FldCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, Compname, FldName)
-                StrErrCode = strgen.FNReadResource("V031", strlang, "MSG")
-                FldValue = clsXMLMessage.FnAssgnMsgParam(FldCaption, StrErrCode)
-                StrErrMsg = xmlMessage.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", FldValue, "")
+                StrErrText = strgen.FNReadResource("V031", strlang, "MSG")
+                FldMsg = clsXMLMessage.FnAssgnMsgParam(FldCaption, StrErrText)
+                StrErrMsg = xmlMessage.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", FldMsg, "")
                 Ret(0) = 0
                 Ret(1) = StrErrMsg
                 ' Stops at the first location FnValidHeadCode rejects, giving at most one message.
@@ -124,8 +124,8 @@ Public Class BL_SAMSequenceCreator
         Dim xmlMessage As New clsXMLMessage
         Dim Ret(2) As String
         Dim strgen As New StrManip
-        Dim StrErrCode As String
-        Dim FldName, FldValue, Compname, FldCaption As String
+        Dim StrErrText As String
+        Dim FldName, FldMsg, Compname, FldCaption As String
         ' Stays "-1" when every row passes, including an empty grid, with Ret(1) left Nothing.
         Ret(0) = -1
         Ds = strgen.FnXMLToDS(DataXml, "")
@@ -144,9 +144,9 @@ Public Class BL_SAMSequenceCreator
                 Compname = "SAM_tChrgBOLnk"
                 FldName = "PrdID"
                 FldCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, Compname, FldName)
-                StrErrCode = strgen.FNReadResource("V031", strlang, "MSG")
-                FldValue = clsXMLMessage.FnAssgnMsgParam(FldCaption, StrErrCode)
-                StrErrMsg = xmlMessage.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", FldValue, "")
+                StrErrText = strgen.FNReadResource("V031", strlang, "MSG")
+                FldMsg = clsXMLMessage.FnAssgnMsgParam(FldCaption, StrErrText)
+                StrErrMsg = xmlMessage.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", FldMsg, "")
                 Ret(0) = 0
                 Ret(1) = StrErrMsg
                 Exit For
@@ -157,9 +157,9 @@ Public Class BL_SAMSequenceCreator
                 Compname = "SAM_tPrdChrgHdr"
                 FldName = "PrdChrgID"
                 FldCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, Compname, FldName)
-                StrErrCode = strgen.FNReadResource("V031", strlang, "MSG")
-                FldValue = clsXMLMessage.FnAssgnMsgParam(FldCaption, StrErrCode)
-                StrErrMsg = xmlMessage.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", FldValue, "")
+                StrErrText = strgen.FNReadResource("V031", strlang, "MSG")
+                FldMsg = clsXMLMessage.FnAssgnMsgParam(FldCaption, StrErrText)
+                StrErrMsg = xmlMessage.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", FldMsg, "")
                 Ret(0) = 0
                 Ret(1) = StrErrMsg
                 Exit For
@@ -180,24 +180,24 @@ Public Class BL_SAMSequenceCreator
         Dim XmlMessage As New clsXMLMessage
         Dim Ret(2) As String
         Dim strgen As New StrManip
-        Dim StrSuccMsg, StrErrCode As String
-        Dim FldName, FldValue, CaptionFile, MethName, Compname, FldCaption As String
+        Dim StrSuccMsg, StrErrText As String
+        Dim FldName, FldMsg, CaptionFile, MethName, Compname, FldCaption As String
         If ObjDAL.Isoperation(UniqueId, OprtnID) Then
             Compname = "SAM_tBusnsAcctTrfmapng"
             FldName = "OprtnID"
             FldCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, Compname, FldName)
-            StrErrCode = strgen.FNReadResource("V023", strlang, "MSG")
-            FldValue = clsXMLMessage.FnAssgnMsgParam(FldCaption, StrErrCode)
-            StrErrMsg = XmlMessage.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", FldValue, "")
+            StrErrText = strgen.FNReadResource("V023", strlang, "MSG")
+            FldMsg = clsXMLMessage.FnAssgnMsgParam(FldCaption, StrErrText)
+            StrErrMsg = XmlMessage.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", FldMsg, "")
             Ret(0) = "-1"
             Ret(1) = StrErrMsg
         Else
             Compname = "SAM_tBusnsAcctTrfmapng"
             FldName = "OprtnID"
             FldCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, Compname, FldName)
-            StrErrCode = strgen.FNReadResource("V031", strlang, "MSG")
-            FldValue = clsXMLMessage.FnAssgnMsgParam(FldCaption, StrErrCode)
-            StrErrMsg = XmlMessage.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", FldValue, "")
+            StrErrText = strgen.FNReadResource("V031", strlang, "MSG")
+            FldMsg = clsXMLMessage.FnAssgnMsgParam(FldCaption, StrErrText)
+            StrErrMsg = XmlMessage.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", FldMsg, "")
             Ret(0) = "0"
             Ret(1) = StrErrMsg
         End If
@@ -213,24 +213,24 @@ Public Class BL_SAMSequenceCreator
         Dim XmlMessage As New clsXMLMessage
         Dim Ret(2) As String
         Dim strgen As New StrManip
-        Dim StrSuccMsg, StrErrCode As String
-        Dim FldName, FldValue, CaptionFile, MethName, Compname, FldCaption As String
+        Dim StrSuccMsg, StrErrText As String
+        Dim FldName, FldMsg, CaptionFile, MethName, Compname, FldCaption As String
         If ObjDAL.IsoperationIDExists(UniqueId, Purpose) Then
             Compname = "SAM_tSeqInitial"
             FldName = "Purpose"
             FldCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, Compname, FldName)
-            StrErrCode = strgen.FNReadResource("V023", strlang, "MSG")
-            FldValue = clsXMLMessage.FnAssgnMsgParam(FldCaption, StrErrCode)
-            StrErrMsg = XmlMessage.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", FldValue, "")
+            StrErrText = strgen.FNReadResource("V023", strlang, "MSG")
+            FldMsg = clsXMLMessage.FnAssgnMsgParam(FldCaption, StrErrText)
+            StrErrMsg = XmlMessage.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", FldMsg, "")
             Ret(0) = "-1"
             Ret(1) = StrErrMsg
         Else
             Compname = "SAM_tSeqInitial"
             FldName = "Purpose"
             FldCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, Compname, FldName)
-            StrErrCode = strgen.FNReadResource("V031", strlang, "MSG")
-            FldValue = clsXMLMessage.FnAssgnMsgParam(FldCaption, StrErrCode)
-            StrErrMsg = XmlMessage.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", FldValue, "")
+            StrErrText = strgen.FNReadResource("V031", strlang, "MSG")
+            FldMsg = clsXMLMessage.FnAssgnMsgParam(FldCaption, StrErrText)
+            StrErrMsg = XmlMessage.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", FldMsg, "")
             Ret(0) = "0"
             Ret(1) = StrErrMsg
         End If
