@@ -117,7 +117,6 @@ Public Class BL_FRWBusnsRulesEnt
         Dim NRow As Integer
         Dim Strfields As String
         Dim DsCheck As New DataSet
-        Dim NErrorFound As Boolean = True
         Dim StrValue As String
         Dim [CType] As String
         Dim TFields As String
@@ -191,7 +190,6 @@ Public Class BL_FRWBusnsRulesEnt
         Dim NRow As Integer
         Dim Strfields As String
         Dim DsCheck As New DataSet
-        Dim NErrorFound As Boolean = True
         Dim StrValue As String
         Dim [CType] As String
         Dim TFields As String
