@@ -40,19 +40,19 @@ Public Class BL_FRWBusnsRulesEnt
         Dim ObjStr As New StrManip
         Dim ObjXMLUt As New clsXMLMessage
         Dim BlnIsProduct As Boolean
-        Dim StrCaption As String
+        Dim StrErrText As String
         Dim ObjScrBRuleId As String
         Dim ObjScrBRuleIdCap As String
-        Dim StrTemp As String
+        Dim StrFldMsg As String
 
         BlnIsProduct = ObjDAL.Isproduct(UniqueId, BRuleId)
         If BlnIsProduct = True Then
             Dim StrTableName As String = "FRW_tBusnsRulesEnt"
             ObjScrBRuleId = "BRuleId"
             ObjScrBRuleIdCap = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTableName, ObjScrBRuleId)
-            StrCaption = ObjStr.FNReadResource("V023", strlang, "MSG")
-            StrTemp = clsXMLMessage.FnAssgnMsgParam(ObjScrBRuleIdCap, StrCaption)
-            StrErrMsg = ObjXMLUt.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", StrTemp)
+            StrErrText = ObjStr.FNReadResource("V023", strlang, "MSG")
+            StrFldMsg = clsXMLMessage.FnAssgnMsgParam(ObjScrBRuleIdCap, StrErrText)
+            StrErrMsg = ObjXMLUt.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", StrFldMsg)
             strArrRet(0) = "-1"
             strArrRet(1) = StrErrMsg
 
@@ -60,9 +60,9 @@ Public Class BL_FRWBusnsRulesEnt
             Dim StrTableName As String = "FRW_tBusnsRulesEnt"
             ObjScrBRuleId = "BRuleId"
             ObjScrBRuleIdCap = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTableName, ObjScrBRuleId)
-            StrCaption = ObjStr.FNReadResource("V031", strlang, "MSG")
-            StrTemp = clsXMLMessage.FnAssgnMsgParam(ObjScrBRuleIdCap, StrCaption)
-            StrErrMsg = ObjXMLUt.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", StrTemp)
+            StrErrText = ObjStr.FNReadResource("V031", strlang, "MSG")
+            StrFldMsg = clsXMLMessage.FnAssgnMsgParam(ObjScrBRuleIdCap, StrErrText)
+            StrErrMsg = ObjXMLUt.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", StrFldMsg)
             strArrRet(0) = "0"
             strArrRet(1) = StrErrMsg
         End If
@@ -76,19 +76,19 @@ Public Class BL_FRWBusnsRulesEnt
         Dim ObjStr As New StrManip
         Dim ObjXMLUt As New clsXMLMessage
         Dim IsBruleID As Boolean
-        Dim StrCaption As String
+        Dim StrErrText As String
         Dim ObjScrBRuleId As String
         Dim ObjScrBRuleIdCap As String
-        Dim StrTemp As String
+        Dim StrFldMsg As String
 
         IsBruleID = ObjDAL.IsBruleID(UniqueId, BRuleId)
         If IsBruleID = True Then
             Dim StrTableName As String = "FRW_tBusnsRulesEnt"
             ObjScrBRuleId = "BRuleId"
             ObjScrBRuleIdCap = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTableName, ObjScrBRuleId)
-            StrCaption = ObjStr.FNReadResource("V023", strlang, "MSG")
-            StrTemp = clsXMLMessage.FnAssgnMsgParam(ObjScrBRuleIdCap, StrCaption)
-            StrErrMsg = ObjXMLUt.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", StrTemp)
+            StrErrText = ObjStr.FNReadResource("V023", strlang, "MSG")
+            StrFldMsg = clsXMLMessage.FnAssgnMsgParam(ObjScrBRuleIdCap, StrErrText)
+            StrErrMsg = ObjXMLUt.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", StrFldMsg)
             strArrRet(0) = "-1"
             strArrRet(1) = StrErrMsg
 
@@ -96,9 +96,9 @@ Public Class BL_FRWBusnsRulesEnt
             Dim StrTableName As String = "FRW_tBusnsRulesEnt"
             ObjScrBRuleId = "BRuleId"
             ObjScrBRuleIdCap = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTableName, ObjScrBRuleId)
-            StrCaption = ObjStr.FNReadResource("V031", strlang, "MSG")
-            StrTemp = clsXMLMessage.FnAssgnMsgParam(ObjScrBRuleIdCap, StrCaption)
-            StrErrMsg = ObjXMLUt.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", StrTemp)
+            StrErrText = ObjStr.FNReadResource("V031", strlang, "MSG")
+            StrFldMsg = clsXMLMessage.FnAssgnMsgParam(ObjScrBRuleIdCap, StrErrText)
+            StrErrMsg = ObjXMLUt.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", StrFldMsg)
             strArrRet(0) = "0"
             strArrRet(1) = StrErrMsg
         End If
@@ -125,8 +125,8 @@ Public Class BL_FRWBusnsRulesEnt
         Dim ObjFldName As String
         Dim ObjScrnNameCap As String
         Dim ObjFldNameCap As String
-        Dim StrCaption As String
-        Dim StrTemp As String
+        Dim StrErrText As String
+        Dim StrFldMsg As String
         Dim StrOptnType As String
         Dim StrSubRuleID As String
         Dim strHeadCode As String
@@ -153,9 +153,9 @@ Public Class BL_FRWBusnsRulesEnt
                 ObjScrnName = "FRW_BusnssubRules"
                 ObjFldName = "SubRuleID"
                 ObjFldNameCap = clsXMLMessage.FnReadCaption(_ScrXmlCaption, ObjScrnName, ObjFldName)
-                StrCaption = ObjStr.FNReadResource("V031", strlang, "MSG")
-                StrTemp = clsXMLMessage.FnAssgnMsgParam(ObjFldNameCap, StrCaption)
-                StrErrMsg = ObjXMLUt.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", StrTemp)
+                StrErrText = ObjStr.FNReadResource("V031", strlang, "MSG")
+                StrFldMsg = clsXMLMessage.FnAssgnMsgParam(ObjFldNameCap, StrErrText)
+                StrErrMsg = ObjXMLUt.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", StrFldMsg)
                 strArrRet(0) = 0
                 strArrRet(1) = StrErrMsg
                 Exit For
@@ -167,9 +167,9 @@ Public Class BL_FRWBusnsRulesEnt
                 ObjScrnName = "FRW_BusnssubRules"
                 ObjFldName = "SubRuleID"
                 ObjFldNameCap = clsXMLMessage.FnReadCaption(_ScrXmlCaption, ObjScrnName, ObjFldName)
-                StrCaption = ObjStr.FNReadResource("V031", strlang, "MSG")
-                StrTemp = clsXMLMessage.FnAssgnMsgParam(ObjFldNameCap, StrCaption)
-                StrErrMsg = ObjXMLUt.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", StrTemp)
+                StrErrText = ObjStr.FNReadResource("V031", strlang, "MSG")
+                StrFldMsg = clsXMLMessage.FnAssgnMsgParam(ObjFldNameCap, StrErrText)
+                StrErrMsg = ObjXMLUt.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", StrFldMsg)
                 strArrRet(0) = 0
                 strArrRet(1) = StrErrMsg
                 Exit For
@@ -198,8 +198,8 @@ Public Class BL_FRWBusnsRulesEnt
         Dim ObjFldName As String
         Dim ObjScrnNameCap As String
         Dim ObjFldNameCap As String
-        Dim StrCaption As String
-        Dim StrTemp As String
+        Dim StrErrText As String
+        Dim StrFldMsg As String
         Dim PrdChrgID As String
 
         strArrRet(0) = -1
@@ -217,9 +217,9 @@ Public Class BL_FRWBusnsRulesEnt
                 ObjScrnName = "FRW_tBusnsRulesEnt"
                 ObjFldName = "BRuleID"
                 ObjFldNameCap = clsXMLMessage.FnReadCaption(_ScrXmlCaption, ObjScrnName, ObjFldName)
-                StrCaption = ObjStr.FNReadResource("V031", strlang, "MSG")
-                StrTemp = clsXMLMessage.FnAssgnMsgParam(ObjFldNameCap, StrCaption)
-                StrErrMsg = ObjXMLUt.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", StrTemp)
+                StrErrText = ObjStr.FNReadResource("V031", strlang, "MSG")
+                StrFldMsg = clsXMLMessage.FnAssgnMsgParam(ObjFldNameCap, StrErrText)
+                StrErrMsg = ObjXMLUt.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", StrFldMsg)
                 strArrRet(0) = 0
                 strArrRet(1) = StrErrMsg
                 Exit For
