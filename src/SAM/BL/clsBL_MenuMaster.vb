@@ -57,15 +57,13 @@ Public Class CLsBL_MenuMaster
             ' The user's browser language selects the resource text for V002.
             StrLang = objTHEMEPROCBSGEN.FnRtnEntColValue(ColnEntVar, "evUsrBrwLang")
             StrArrVal(0) = "-1"
-            Dim strMenuMsg, strScrMsg As String
             If Not isValidMenuId(UniqueId, strMenuId) Then
                 StrArrVal(0) = "0"
                 StrtblNm = "Table"
                 StrFldNm = "HLevel"
                 StrMsgParam = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrtblNm, StrFldNm)
                 StrErrMsg1 = ObjtDll.FNReadResource("V002", StrLang, "MSG")
-                strMenuMsg = clsXMLMessage.FnAssgnMsgParam(StrMsgParam, StrErrMsg1)
-                strerrmsg = ObjXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", strMenuMsg)
+                strerrmsg = ObjXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", clsXMLMessage.FnAssgnMsgParam(StrMsgParam, StrErrMsg1))
             End If
             If Not isValidScreenId(UniqueId, strScrId) Then
                 StrArrVal(0) = "0"
@@ -73,8 +71,7 @@ Public Class CLsBL_MenuMaster
                 StrFldNm = "ScrId"
                 StrMsgParam = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrtblNm, StrFldNm)
                 StrErrMsg1 = ObjtDll.FNReadResource("V002", StrLang, "MSG")
-                strScrMsg = clsXMLMessage.FnAssgnMsgParam(StrMsgParam, StrErrMsg1)
-                strerrmsg = ObjXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", strScrMsg)
+                strerrmsg = ObjXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", clsXMLMessage.FnAssgnMsgParam(StrMsgParam, StrErrMsg1))
             End If
             StrArrVal(1) = strerrmsg
             Return StrArrVal
@@ -101,8 +98,7 @@ Public Class CLsBL_MenuMaster
                 StrFldNm = "MnuId"
                 StrMsgParam = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrtblNm, StrFldNm)
                 StrErrMsg1 = ObjtDll.FNReadResource("V002", StrLang, "MSG")
-                Dim strMsg As String = clsXMLMessage.FnAssgnMsgParam(StrMsgParam, StrErrMsg1)
-                strerrmsg = ObjXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", strMsg)
+                strerrmsg = ObjXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", clsXMLMessage.FnAssgnMsgParam(StrMsgParam, StrErrMsg1))
             End If
             StrArrVal(1) = strerrmsg
             Return StrArrVal
@@ -129,8 +125,7 @@ Public Class CLsBL_MenuMaster
                 StrFldNm = "MnuId"
                 StrMsgParam = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrtblNm, StrFldNm)
                 StrErrMsg1 = ObjtDll.FNReadResource("V002", StrLang, "MSG")
-                Dim strMsg As String = clsXMLMessage.FnAssgnMsgParam(StrMsgParam, StrErrMsg1)
-                strerrmsg = ObjXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", strMsg)
+                strerrmsg = ObjXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", clsXMLMessage.FnAssgnMsgParam(StrMsgParam, StrErrMsg1))
             End If
             StrArrVal(1) = strerrmsg
             Return StrArrVal
@@ -148,7 +143,7 @@ Public Class CLsBL_MenuMaster
         Dim strMenuId As String
         Dim objAccClsDAL As ClsDAL_MenuMaster
         Dim StrArrVal() As String
-        Dim strscreenid, strMsg As String
+        Dim strscreenid As String
         Try
             ReDim StrArrVal(3)
             objAccClsDAL = New ClsDAL_MenuMaster
@@ -164,8 +159,7 @@ Public Class CLsBL_MenuMaster
                 StrFldNm = "MnuId"
                 StrMsgParam = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrtblNm, StrFldNm)
                 StrErrMsg1 = ObjtDll.FNReadResource("V002", StrLang, "MSG")
-                strMsg = clsXMLMessage.FnAssgnMsgParam(StrMsgParam, StrErrMsg1)
-                strerrmsg = ObjXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", strMsg)
+                strerrmsg = ObjXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", clsXMLMessage.FnAssgnMsgParam(StrMsgParam, StrErrMsg1))
             End If
             If isFound = True And objAccClsDAL.FuncApprovedMenuId(UniqueId, strMenuId) = False Then
                 StrArrVal(0) = "0"
