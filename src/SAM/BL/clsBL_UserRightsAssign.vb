@@ -79,9 +79,7 @@ Public Class clsBL_UserRightsAssign
                 StrFldNm = "UserId"
                 StrMsgParam = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrtblNm, StrFldNm)
                 StrErrMsg1 = ObjtDll.FNReadResource("V002", StrLang, "MSG")
-                Dim UserId As String
-                UserId = clsXMLMessage.FnAssgnMsgParam(StrMsgParam, StrErrMsg1)
-                strerrmsg = ObjXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", UserId)
+                strerrmsg = ObjXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", clsXMLMessage.FnAssgnMsgParam(StrMsgParam, StrErrMsg1))
             End If
             If Not isValidMenuId(UniqueId, StrMnuId) Then
                 StrErr(0) = "0"
@@ -89,9 +87,7 @@ Public Class clsBL_UserRightsAssign
                 StrFldNm = "MnuId"
                 StrMsgParam = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrtblNm, StrFldNm)
                 StrErrMsg1 = ObjtDll.FNReadResource("V002", StrLang, "MSG")
-                Dim MnuId As String
-                MnuId = clsXMLMessage.FnAssgnMsgParam(StrMsgParam, StrErrMsg1)
-                strerrmsg = ObjXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", MnuId)
+                strerrmsg = ObjXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", clsXMLMessage.FnAssgnMsgParam(StrMsgParam, StrErrMsg1))
             End If
             StrErr(1) = strerrmsg
             Return StrErr
@@ -126,9 +122,7 @@ Public Class clsBL_UserRightsAssign
                 StrFldNm = "UserId"
                 StrMsgParam = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrtblNm, StrFldNm)
                 StrErrMsg1 = ObjtDll.FNReadResource("V002", StrLang, "MSG")
-                Dim UserId As String
-                UserId = clsXMLMessage.FnAssgnMsgParam(StrMsgParam, StrErrMsg1)
-                strerrmsg = ObjXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", UserId)
+                strerrmsg = ObjXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", clsXMLMessage.FnAssgnMsgParam(StrMsgParam, StrErrMsg1))
             End If
 
             Dim strM As Boolean = isValidMenuId(UniqueId, StrMnuId)
@@ -139,9 +133,7 @@ Public Class clsBL_UserRightsAssign
                 StrFldNm = "MnuId"
                 StrMsgParam = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrtblNm, StrFldNm)
                 StrErrMsg1 = ObjtDll.FNReadResource("V002", StrLang, "MSG")
-                Dim MnuId As String
-                MnuId = clsXMLMessage.FnAssgnMsgParam(StrMsgParam, StrErrMsg1)
-                strerrmsg = ObjXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", MnuId)
+                strerrmsg = ObjXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", clsXMLMessage.FnAssgnMsgParam(StrMsgParam, StrErrMsg1))
             End If
 
             ' And does not short-circuit, so isValidMenuAccessId runs on every call. Only the P019
