@@ -114,9 +114,9 @@ Public Class clsBL_UserRightsAssign
             StrErr(0) = "-1"
 
             ' The results are kept because they decide whether the access failure is reported.
-            Dim strU As Boolean = isValidUserId(UniqueId, StrUserId)
+            Dim blnUserId As Boolean = isValidUserId(UniqueId, StrUserId)
 
-            If Not strU Then
+            If Not blnUserId Then
                 StrErr(0) = "0"
                 StrtblNm = "Table"
                 StrFldNm = "UserId"
@@ -125,9 +125,9 @@ Public Class clsBL_UserRightsAssign
                 strerrmsg = ObjXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", clsXMLMessage.FnAssgnMsgParam(StrMsgParam, StrErrMsg1))
             End If
 
-            Dim strM As Boolean = isValidMenuId(UniqueId, StrMnuId)
+            Dim blnMenuId As Boolean = isValidMenuId(UniqueId, StrMnuId)
 
-            If Not strM Then
+            If Not blnMenuId Then
                 StrErr(0) = "0"
                 StrtblNm = "Table"
                 StrFldNm = "MnuId"
@@ -137,8 +137,8 @@ Public Class clsBL_UserRightsAssign
             End If
 
             ' And does not short-circuit, so isValidMenuAccessId runs on every call. Only the P019
-            ' message depends on strU and strM.
-            If strU And strM And Not isValidMenuAccessId(UniqueId, StrMnuId, StrUserId) Then
+            ' message depends on blnUserId and blnMenuId.
+            If blnUserId And blnMenuId And Not isValidMenuAccessId(UniqueId, StrMnuId, StrUserId) Then
                 StrErr(0) = "0"
                 strerrmsg = ObjXMLMsg.FuncAppendMessage(strerrmsg, "P019", "PROCESS", ObjtDll.FNReadResource("P019", StrLang, "MSG"))
             End If
