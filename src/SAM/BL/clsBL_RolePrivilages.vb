@@ -55,8 +55,6 @@ Public Class clsBL_RolePrivilages
             Dim strMenuID As String
             Dim StrRoleId As String
             Dim StrReturn(3) As String
-            Dim StrMsgParam1 As String
-            Dim StrMsgParam2 As String
 
 
             ObjXMLMsg.FuncGetXMLString(Strxml, ColnEntVar, ds, strerrmsg, _ScrXmlSchema)
@@ -75,8 +73,7 @@ Public Class clsBL_RolePrivilages
                 StrFldNm = "UserRoleId"
                 StrMsgParam = TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrtblNm, StrFldNm)
                 StrErrMsg1 = ObjtDll.FNReadResource("V002", StrLang, "MSG")
-                StrMsgParam1 = TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, StrErrMsg1)
-                strerrmsg = ObjXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", StrMsgParam1)
+                strerrmsg = ObjXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, StrErrMsg1))
             End If
             If Not isValidMenuId(UniqueId, strMenuID) Then
                 StrReturn(0) = "0"
@@ -84,8 +81,7 @@ Public Class clsBL_RolePrivilages
                 StrFldNm = "MnuId"
                 StrMsgParam = TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrtblNm, StrFldNm)
                 StrErrMsg1 = ObjtDll.FNReadResource("V002", StrLang, "MSG")
-                StrMsgParam2 = TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, StrErrMsg1)
-                strerrmsg = ObjXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", StrMsgParam2)
+                strerrmsg = ObjXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, StrErrMsg1))
             End If
             StrReturn(1) = strerrmsg
             Return StrReturn
@@ -104,8 +100,6 @@ Public Class clsBL_RolePrivilages
             Dim StrReturn(3) As String
             Dim blnMenuId As Boolean
             Dim blnRoleID As Boolean
-            Dim StrMsgParam1 As String
-            Dim StrMsgParam2 As String
 
             ObjXMLMsg.FuncGetXMLString(Strxml, ColnEntVar, ds, strerrmsg, _ScrXmlSchema)
             strMenuID = ds.Tables(0).Rows(0).Item("MnuId")
@@ -120,8 +114,7 @@ Public Class clsBL_RolePrivilages
                 StrFldNm = "UserRoleId"
                 StrMsgParam = TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrtblNm, StrFldNm)
                 StrErrMsg1 = ObjtDll.FNReadResource("V002", StrLang, "MSG")
-                StrMsgParam1 = TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, StrErrMsg1)
-                strerrmsg = ObjXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", StrMsgParam1)
+                strerrmsg = ObjXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, StrErrMsg1))
             End If
             blnMenuId = isValidMenuId(UniqueId, strMenuID)
             If Not blnMenuId Then
@@ -130,8 +123,7 @@ Public Class clsBL_RolePrivilages
                 StrFldNm = "MnuId"
                 StrMsgParam = TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrtblNm, StrFldNm)
                 StrErrMsg1 = ObjtDll.FNReadResource("V002", StrLang, "MSG")
-                StrMsgParam2 = TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, StrErrMsg1)
-                strerrmsg = ObjXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", StrMsgParam2)
+                strerrmsg = ObjXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, StrErrMsg1))
             End If
             ' And does not short-circuit, so the access lookup runs even when an id is invalid.
             ' Only the P019 message waits for both ids to be valid, which keeps it from piling
@@ -148,9 +140,7 @@ Public Class clsBL_RolePrivilages
     End Function
     Private Function isValidRoleId(ByVal UniqueId As String, ByVal RoleId As String) As Boolean
         Try
-            Dim Ret As Boolean
-            Ret = objComm.Fn_sIsValidApprovedRoleId(UniqueId, RoleId)
-            If Ret Then
+            If objComm.Fn_sIsValidApprovedRoleId(UniqueId, RoleId) Then
                 Return True
             Else
                 Return False
