@@ -54,8 +54,7 @@ Public Class clsBL_ChrgBOLnk
 
             StrMsgParam = objerr.FnReadCaption(_ScrXmlCaption, StrTblNm, StrFldNm)
             StrMsg = objManip.FNReadResource("V023", strlang, "MSG")
-            Dim StrDesc As String = objerr.FnAssgnMsgParam(StrMsgParam, StrMsg)
-            StrErrMsg = objerr.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", StrDesc, "")
+            StrErrMsg = objerr.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", objerr.FnAssgnMsgParam(StrMsgParam, StrMsg), "")
             ArrPrmt(0) = "-1"
             ArrPrmt(1) = StrErrMsg
         Else
@@ -63,8 +62,7 @@ Public Class clsBL_ChrgBOLnk
             StrFldNm = "PrdID"
             StrMsgParam = objerr.FnReadCaption(_ScrXmlCaption, StrTblNm, StrFldNm)
             StrMsg = objManip.FNReadResource("V031", strlang, "MSG")
-            Dim StrDesc As String = objerr.FnAssgnMsgParam(StrMsgParam, StrMsg)
-            StrErrMsg = objerr.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", StrDesc, "")
+            StrErrMsg = objerr.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", objerr.FnAssgnMsgParam(StrMsgParam, StrMsg), "")
             ArrPrmt(0) = "0"
             ArrPrmt(1) = StrErrMsg
         End If
@@ -90,8 +88,7 @@ Public Class clsBL_ChrgBOLnk
 
             StrMsgParam = objerr.FnReadCaption(_ScrXmlCaption, StrTblNm, StrFldNm)
             StrMsg = objManip.FNReadResource("V023", strlang, "MSG")
-            Dim StrDesc As String = objerr.FnAssgnMsgParam(StrMsgParam, StrMsg)
-            StrErrMsg = objerr.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", StrDesc, "")
+            StrErrMsg = objerr.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", objerr.FnAssgnMsgParam(StrMsgParam, StrMsg), "")
             ArrPrmt(0) = "-1"
             ArrPrmt(1) = StrErrMsg
         Else
@@ -99,8 +96,7 @@ Public Class clsBL_ChrgBOLnk
             StrFldNm = IIf(blnPrdIdChk = True, "PrdID", "PrdChrgID")
             StrMsgParam = objerr.FnReadCaption(_ScrXmlCaption, StrTblNm, StrFldNm)
             StrMsg = objManip.FNReadResource("V031", strlang, "MSG")
-            Dim StrDesc As String = objerr.FnAssgnMsgParam(StrMsgParam, StrMsg)
-            StrErrMsg = objerr.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", StrDesc, "")
+            StrErrMsg = objerr.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", objerr.FnAssgnMsgParam(StrMsgParam, StrMsg), "")
             ArrPrmt(0) = "0"
             ArrPrmt(1) = StrErrMsg
         End If
@@ -123,8 +119,7 @@ Public Class clsBL_ChrgBOLnk
 
             StrMsgParam = objerr.FnReadCaption(_ScrXmlCaption, StrTblNm, StrFldNm)
             StrMsg = objManip.FNReadResource("V023", strlang, "MSG")
-            Dim StrDesc As String = objerr.FnAssgnMsgParam(StrMsgParam, StrMsg)
-            StrErrMsg = objerr.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", StrDesc, "")
+            StrErrMsg = objerr.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", objerr.FnAssgnMsgParam(StrMsgParam, StrMsg), "")
             ArrPrmt(0) = "-1"
             ArrPrmt(1) = StrErrMsg
         Else
@@ -132,8 +127,7 @@ Public Class clsBL_ChrgBOLnk
             StrFldNm = "PrdChrgID"
             StrMsgParam = objerr.FnReadCaption(_ScrXmlCaption, StrTblNm, StrFldNm)
             StrMsg = objManip.FNReadResource("V031", strlang, "MSG")
-            Dim StrDesc As String = objerr.FnAssgnMsgParam(StrMsgParam, StrMsg)
-            StrErrMsg = objerr.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", StrDesc, "")
+            StrErrMsg = objerr.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", objerr.FnAssgnMsgParam(StrMsgParam, StrMsg), "")
             ArrPrmt(0) = "0"
             ArrPrmt(1) = StrErrMsg
         End If
@@ -178,8 +172,7 @@ Public Class clsBL_ChrgBOLnk
                 StrMsgParam = objerr.FnReadCaption(_ScrXmlCaption, StrTblNm, StrFldNm)
                 StrMsg = objManip.FNReadResource("V031", strlang, "MSG")
 
-                Dim StrDesc As String = objerr.FnAssgnMsgParam(StrMsgParam, StrMsg)
-                StrErrMsg = objerr.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", StrDesc, "")
+                StrErrMsg = objerr.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", objerr.FnAssgnMsgParam(StrMsgParam, StrMsg), "")
                 ArrPrmt(0) = 0
                 ArrPrmt(1) = StrErrMsg
                 Exit For
@@ -190,8 +183,7 @@ Public Class clsBL_ChrgBOLnk
                 StrMsgParam = objerr.FnReadCaption(_ScrXmlCaption, StrTblNm, StrFldNm)
                 StrMsg = objManip.FNReadResource("V031", strlang, "MSG")
 
-                Dim StrDesc As String = objerr.FnAssgnMsgParam(StrMsgParam, StrMsg)
-                StrErrMsg = objerr.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", StrDesc, "")
+                StrErrMsg = objerr.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", objerr.FnAssgnMsgParam(StrMsgParam, StrMsg), "")
                 ArrPrmt(0) = 0
                 ArrPrmt(1) = StrErrMsg
                 Exit For
