@@ -145,7 +145,6 @@ Public Class clsBL_ChrgBOLnk
         Dim objerr As New TTXMLMessage.clsXMLMessage
         Dim StrMsg, StrFldNm, StrTblNm, StrMsgParam As String
         Dim tblMenu As DataSet
-        Dim blnvalidate As Boolean = True
         Dim intcount As Integer
         ' -1 is stored as "-1" through implicit conversion. It stays so when every row passes, and
         ' slot 1 then stays Nothing.
