@@ -144,26 +144,26 @@ Public Class clsBL_ChrgBOLnk
         Dim objManip As New TTDeveloper.StrManip
         Dim objerr As New TTXMLMessage.clsXMLMessage
         Dim StrMsg, StrFldNm, StrTblNm, StrMsgParam As String
-        Dim tblMenu As DataSet
+        Dim dsChrgDetls As DataSet
         Dim intcount As Integer
         ' -1 is stored as "-1" through implicit conversion. It stays so when every row passes, and
         ' slot 1 then stays Nothing.
         ArrPrmt(0) = -1
         Dim strscrid, strChrgdesc, strBoChrgID, strCHrgID As String
 
-        tblMenu = New DataSet
-        tblMenu = objManip.FnXMLToDS(DataXml, "")
-        tblMenu = objManip.FnXMLToDS(tblMenu.Tables("TBLCONTROL").Rows(0)("ChrgDetls_GrdXml"), "")
-        tblMenu.Tables(0).TableName = "SAM_tChrgBOLnk"
+        dsChrgDetls = New DataSet
+        dsChrgDetls = objManip.FnXMLToDS(DataXml, "")
+        dsChrgDetls = objManip.FnXMLToDS(dsChrgDetls.Tables("TBLCONTROL").Rows(0)("ChrgDetls_GrdXml"), "")
+        dsChrgDetls.Tables(0).TableName = "SAM_tChrgBOLnk"
 
         ' This second name is the one in force during the loop.
-        tblMenu.Tables(0).TableName = "SAM_tChargeEntity"
+        dsChrgDetls.Tables(0).TableName = "SAM_tChargeEntity"
         ' Stops at the first failing row, so at most one V031 message comes back and later rows go
         ' unchecked. ChargeId is tested before ChrgBOID, so a row bad in both reports only
         ' ChargeId.
-        For intcount = 0 To tblMenu.Tables(0).Rows.Count - 1
-            strBoChrgID = tblMenu.Tables(0).Rows(intcount)("ChrgBOID")
-            strCHrgID = tblMenu.Tables(0).Rows(intcount)("ChargeId")
+        For intcount = 0 To dsChrgDetls.Tables(0).Rows.Count - 1
+            strBoChrgID = dsChrgDetls.Tables(0).Rows(intcount)("ChrgBOID")
+            strCHrgID = dsChrgDetls.Tables(0).Rows(intcount)("ChargeId")
             If ObjDAL.FnValidChrgID(UniqueId, strCHrgID) = False Then
 
                 StrTblNm = "SAM_tChargeEntity"
