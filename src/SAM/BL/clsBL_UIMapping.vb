@@ -192,9 +192,7 @@ Public Class clsBL_UIMapping
                 stritemcaption = objxml.FnReadCaption(_ScrXmlCaption, stritem, itmfield)
 
                 strverid = objTDll.FNReadResource("V002", strlang, "MSG")
-                Dim stritemcaption2 As String
-                stritemcaption2 = objxml.FnAssgnMsgParam(stritemcaption, strverid)
-                strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", stritemcaption2, "")
+                strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", objxml.FnAssgnMsgParam(stritemcaption, strverid), "")
                 strmsg(1) = strerrmsg
                 strmsg1(0) = "0"
             End If
