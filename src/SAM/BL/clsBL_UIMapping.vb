@@ -27,7 +27,7 @@ Public Class clsBL_UIMapping
     ''' struniqueid, strMnuId, mode, strlang and dsxml are class fields shared across calls, so one
     ''' instance must not validate two requests at the same time.
     ''' </summary>
-    Private struniqueid, strMnuId, mode, strlang, strscreenxml As String, dsxml As DataSet, strid As String
+    Private struniqueid, strMnuId, mode, strlang, strgridid As String, dsxml As DataSet, strid As String
     Private intA As Integer
     Private objdalcom As New DAL.ClsCommon
     Private _ScrXmlCaption As String
@@ -65,7 +65,7 @@ Public Class clsBL_UIMapping
     ''' </summary>
     Public Function FnChkValidDet(strxml As String, struniqueid As String) As String()
         Try
-            Dim vcolcnxml As Collection(), dsxmlscr As New DataSet, strmsg(2) As String, strverid As String, stritemcaption, stritemcaption1 As String, strmsg1(2) As String
+            Dim vcolcnxml As Collection(), dsxmlscr As New DataSet, strmsg(2) As String, strmsgtext As String, stritemcaption, stritemmsg As String, strmsg1(2) As String
             Dim strmode As String
             objxml.FuncGetXMLString(strxml, vcolcnxml, dsxmlscr, strerrmsg, "")
 
@@ -73,28 +73,28 @@ Public Class clsBL_UIMapping
             strlang = objWELNONOGEN.FnRtnEntColValue(vcolcnxml, "evUsrBrwLang")
             strmode = objWELNONOGEN.FnRtnEntColValue(vcolcnxml, "evOprtnTag")
 
-            Dim stritem3 As String
+            Dim strgridxml As String
 
 
             ' The grid XML is taken from the first column by position, not by name, so the column
             ' order in Tables(1) matters.
-            stritem3 = dsxmlscr.Tables(1).Rows(0).Item(0)
+            strgridxml = dsxmlscr.Tables(1).Rows(0).Item(0)
 
             ' Unlike the time-restriction checks, this grid is not converted to element format,
             ' and its columns are read by name.
-            dsxml = objTDll.FnXMLToDS(stritem3, "")
+            dsxml = objTDll.FnXMLToDS(strgridxml, "")
             '''''''''''''''''OprtnId Master Table'''''''''''''''''''''
             Dim stritemnew As String = "SAM_tBusnsOprtnMst", itmfield = "OprtnId"
             For intA = 0 To dsxml.Tables(0).Rows.Count - 1
-                strscreenxml = dsxml.Tables(0).Rows(intA).Item("OprtnId")
-                strmsg1 = objdalcom.Fn_sChkValidOperationId(struniqueid, strscreenxml)
+                strgridid = dsxml.Tables(0).Rows(intA).Item("OprtnId")
+                strmsg1 = objdalcom.Fn_sChkValidOperationId(struniqueid, strgridid)
                 If strmsg1(0) = "0" Then
                     stritemcaption = objxml.FnReadCaption(_ScrXmlCaption, stritemnew, itmfield)
 
-                    strverid = objttdev.FNReadResource("V025", strlang, "MSG")
-                    stritemcaption1 = objxml.FnAssgnMsgParam(stritemcaption, strverid)
+                    strmsgtext = objttdev.FNReadResource("V025", strlang, "MSG")
+                    stritemmsg = objxml.FnAssgnMsgParam(stritemcaption, strmsgtext)
 
-                    strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V025", "VALIDATION", stritemcaption1, "")
+                    strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V025", "VALIDATION", stritemmsg, "")
                     strmsg1(1) = strerrmsg
                     strmsg(0) = "0"
                 End If
@@ -103,21 +103,21 @@ Public Class clsBL_UIMapping
             stritemnew = ""
             itmfield = ""
             stritemcaption = ""
-            strverid = ""
+            strmsgtext = ""
 
             stritemnew = "SAM_tBusnsOprtnDetls"
             itmfield = "OptnID"
 
             For intA = 0 To dsxml.Tables(0).Rows.Count - 1
-                strscreenxml = dsxml.Tables(0).Rows(intA).Item("OptnID")
-                strmsg1 = objdalcom.Fn_sChkValidOptn(struniqueid, strscreenxml)
+                strgridid = dsxml.Tables(0).Rows(intA).Item("OptnID")
+                strmsg1 = objdalcom.Fn_sChkValidOptn(struniqueid, strgridid)
                 If strmsg1(0) = "0" Then
                     stritemcaption = objxml.FnReadCaption(_ScrXmlCaption, stritemnew, itmfield)
 
-                    strverid = objttdev.FNReadResource("V025", strlang, "MSG")
-                    stritemcaption1 = objxml.FnAssgnMsgParam(stritemcaption, strverid)
+                    strmsgtext = objttdev.FNReadResource("V025", strlang, "MSG")
+                    stritemmsg = objxml.FnAssgnMsgParam(stritemcaption, strmsgtext)
 
-                    strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V025", "VALIDATION", stritemcaption1, "")
+                    strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V025", "VALIDATION", stritemmsg, "")
                     strmsg1(1) = strerrmsg
                     strmsg(0) = "0"
                 End If
@@ -126,20 +126,20 @@ Public Class clsBL_UIMapping
             stritemnew = ""
             itmfield = ""
             stritemcaption = ""
-            strverid = ""
+            strmsgtext = ""
             stritemnew = "SAM_tBusnsSetlmntOptns"
             itmfield = "SetlmntId"
             For intA = 0 To dsxml.Tables(0).Rows.Count - 1
-                strscreenxml = dsxml.Tables(0).Rows(intA).Item("SetlmntId")
-                strmsg1 = objdalcom.Fn_sChkValidSetlmntId(struniqueid, strscreenxml)
+                strgridid = dsxml.Tables(0).Rows(intA).Item("SetlmntId")
+                strmsg1 = objdalcom.Fn_sChkValidSetlmntId(struniqueid, strgridid)
                 If strmsg1(0) = "0" Then
                     stritemcaption = objxml.FnReadCaption(_ScrXmlCaption, stritemnew, itmfield)
 
-                    strverid = objttdev.FNReadResource("V025", strlang, "MSG")
+                    strmsgtext = objttdev.FNReadResource("V025", strlang, "MSG")
 
-                    stritemcaption1 = objxml.FnAssgnMsgParam(stritemcaption, strverid)
+                    stritemmsg = objxml.FnAssgnMsgParam(stritemcaption, strmsgtext)
 
-                    strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V025", "VALIDATION", stritemcaption1, "")
+                    strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V025", "VALIDATION", stritemmsg, "")
                     strmsg1(1) = strerrmsg
                     strmsg(0) = "0"
                 End If
@@ -148,7 +148,7 @@ Public Class clsBL_UIMapping
             stritemnew = ""
             itmfield = ""
             stritemcaption = ""
-            strverid = ""
+            strmsgtext = ""
 
             ' strmsg(0) is set only inside the loops, so the result is "-1" when every id passed.
             If strmsg(0) = "0" Then
@@ -172,27 +172,27 @@ Public Class clsBL_UIMapping
 
         Try
             ' Only the first row of SAM_tBusnsOprtnUIMapng is validated.
-            Dim vcolcnxml As Collection(), dsxml As New DataSet, strmsg(2) As String, strverid As String, stritemcaption As String, strmsg1(2) As String
+            Dim vcolcnxml As Collection(), dsxml As New DataSet, strmsg(2) As String, strmsgtext As String, stritemcaption As String, strmsg1(2) As String
             objxml.FuncGetXMLString(strxml, vcolcnxml, dsxml, strerrmsg, _ScrXmlSchema)
             strscreen = objWELNONOGEN.FnRtnEntColValue(vcolcnxml, "evMnuId")
             strcrtdby = objWELNONOGEN.FnRtnEntColValue(vcolcnxml, "evUsrId")
             strcrtddt = objWELNONOGEN.FnRtnEntColValue(vcolcnxml, "evLogDt")
             strlang = objWELNONOGEN.FnRtnEntColValue(vcolcnxml, "evUsrBrwLang")
             mode = objWELNONOGEN.FnRtnEntColValue(vcolcnxml, "evOprtnTag")
-            Dim stritem5 As String, stritem As String, itmfield As String
-            stritem5 = dsxml.Tables("SAM_tBusnsOprtnUIMapng").Rows(0).Item("ScrId")
+            Dim strscrid As String, stritem As String, itmfield As String
+            strscrid = dsxml.Tables("SAM_tBusnsOprtnUIMapng").Rows(0).Item("ScrId")
             stritem = "SAM_tBusnsOprtnUIMapng"
             itmfield = "ScrId"
             ' Here strmsg holds the data-layer result and strmsg1 is the array returned, which is
             ' the reverse of the other checks.
-            strmsg = objdalcom.Fn_sChkValidScrId(struniqueid, stritem5)
+            strmsg = objdalcom.Fn_sChkValidScrId(struniqueid, strscrid)
 
 
             If strmsg(0) = "0" Then
                 stritemcaption = objxml.FnReadCaption(_ScrXmlCaption, stritem, itmfield)
 
-                strverid = objTDll.FNReadResource("V002", strlang, "MSG")
-                strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", objxml.FnAssgnMsgParam(stritemcaption, strverid), "")
+                strmsgtext = objTDll.FNReadResource("V002", strlang, "MSG")
+                strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", objxml.FnAssgnMsgParam(stritemcaption, strmsgtext), "")
                 strmsg(1) = strerrmsg
                 strmsg1(0) = "0"
             End If
