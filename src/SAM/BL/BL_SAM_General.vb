@@ -24,7 +24,7 @@ Public Class BL_SAM_General
     Dim StrRet(2) As String
     Dim StrLclRet(2) As String
     Private _ScrXmlSchema As String
-    Dim ScrCaptnSchema As String
+    Dim _ScrXmlCaption As String
     Dim objDAL As New DAL_SAM_General.DAL_SAM_General
     Dim objBSyGen As New WELNONOGEN.clsWELNONOGEN
     Dim objBLVldn As New WELNONO.clsDALBusnValidation
@@ -36,10 +36,10 @@ Public Class BL_SAM_General
 
     Public Property ScrXmlCaption() As String
         Get
-            Return ScrCaptnSchema
+            Return _ScrXmlCaption
         End Get
         Set(ByVal value As String)
-            ScrCaptnSchema = value
+            _ScrXmlCaption = value
         End Set
     End Property
 
@@ -79,7 +79,7 @@ Public Class BL_SAM_General
             ' A "0" from FnIsCodeExists is reported as V023 against the Code caption.
             If (StrRet = "0") Then
                 StrLclRet(0) = "0"
-                strdyn_MsgParam = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(ScrCaptnSchema, "SAM_tGeneral", "Code")
+                strdyn_MsgParam = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, "SAM_tGeneral", "Code")
                 strdyn_MsgParam = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(strdyn_MsgParam, objTTDepr.FNReadResource("V023", strLang, "MSG"))
                 StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", strdyn_MsgParam)
                 StrLclRet(1) = StrErrMsg
@@ -128,7 +128,7 @@ Public Class BL_SAM_General
                 ' culture.
                 If CDbl(dsOM.Tables("BRS_tBillsReceivDet").Rows(0).Item("InstrAmt")) <> CDbl(DSTotxml.Tables(0).Rows(0).Item("AMT")) Then
                     StrLclRet(0) = "0"
-                    strMsgParam = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(ScrCaptnSchema, "BRS_tBillsReceivDet", "InstrAmt")
+                    strMsgParam = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, "BRS_tBillsReceivDet", "InstrAmt")
                     strMsgParam = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(strMsgParam, objTTDepr.FNReadResource("V024", strLang, "MSG"))
                     StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V024", "VALIDATION", strMsgParam)
                 End If
