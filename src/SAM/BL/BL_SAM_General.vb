@@ -103,7 +103,7 @@ Public Class BL_SAM_General
             Dim dsGridmsg As DataSet
             Dim strdyn_MsgParam As String
             Dim strdyn_ErrMsg As String
-            Dim StrLocal As String
+            Dim strTblNm As String
             Dim strMsgParam As String
             Dim strStrErrMsg As String
             Dim strMethod As String
@@ -142,10 +142,10 @@ Public Class BL_SAM_General
             ' returns "0".
             If (StrRet(0) <> "-1") Then
                 StrLclRet(0) = "0"
-                StrLocal = "BRS_tBillsReceivDet"
+                strTblNm = "BRS_tBillsReceivDet"
                 dsGridmsg = objTTDepr.FnXMLToDS(StrRet(1))
                 For varpos = 0 To dsGridmsg.Tables(0).Rows.Count - 1
-                    strdyn_ErrMsg = objXMLMsg.FnGetMsg(dsGridmsg.Tables(0).Rows(varpos).Item("ERRORNO"), strLang, dsGridmsg.Tables(0).Rows(varpos).Item("CTRL"), StrLocal, ScrXmlCaption)
+                    strdyn_ErrMsg = objXMLMsg.FnGetMsg(dsGridmsg.Tables(0).Rows(varpos).Item("ERRORNO"), strLang, dsGridmsg.Tables(0).Rows(varpos).Item("CTRL"), strTblNm, ScrXmlCaption)
                     ' The offending value follows the localized text after a single space.
                     strdyn_ErrMsg = strdyn_ErrMsg + " " + dsGridmsg.Tables(0).Rows(varpos).Item("VALUE")
                     StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, dsGridmsg.Tables(0).Rows(varpos).Item("ERRORNO"), "VALIDATION", strdyn_ErrMsg)
