@@ -100,8 +100,8 @@ Public Class clsBL_SAMAuditView
         ' passed. Element 1 carries the reply XML with any appended message.
         Dim ocolEntity() As Collection
         Dim intRes As Integer
-        Dim strNm As String
-        Dim strID As String
+        Dim strUserId As String
+        Dim strResId As String
         Dim DsRes As DataSet
         Dim strRet(2) As String
         DsRes = New DataSet
@@ -114,11 +114,11 @@ Public Class clsBL_SAMAuditView
             strlang = objTHEMEPROCBSGEN.FnRtnEntColValue(ocolEntity, "evUsrBrwLang")
             ' Only the first row of SAM_tAudit is read. A missing or empty table throws, and a
             ' DBNull value fails the conversion to String.
-            strNm = DsRes.Tables("SAM_tAudit").Rows(0).Item("UserId")
-            strID = DsRes.Tables("SAM_tAudit").Rows(0).Item("ResId")
+            strUserId = DsRes.Tables("SAM_tAudit").Rows(0).Item("UserId")
+            strResId = DsRes.Tables("SAM_tAudit").Rows(0).Item("ResId")
             ' The request passes if either UserId or ResId is given. V017 is added, in the user's
             ' browser language, only when both are empty.
-            If Len(strNm) < 1 And Len(strID) < 1 Then
+            If Len(strUserId) < 1 And Len(strResId) < 1 Then
                 strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V017", "VALIDATION", objttdev.FNReadResource("V017", strlang, "MSG"), "")
                 strRet(1) = strerrmsg
                 strRet(0) = "0"
