@@ -94,7 +94,6 @@ Public Class BL_ProductLink
     Dim strTBCaption As String
     Dim objError As New WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage
     Dim dsProductGLDtl As New DataSet
-    Dim blnOk As Boolean = True
     Dim StrLinkId(2) As String
     ' The integer -1 is stored as the string "-1", which is the result when no row fails.
     StrLinkId(0) = -1
