@@ -43,36 +43,36 @@ Public Class BL_ProductLink
   ''' unchanged.
   ''' </summary>
   Public Function FnChkPrd(ByVal UniqueId As String, ByVal PrdId As String, ByVal StrErrMsg As String, ByVal strlang As String) As String()
-    Dim StrLinkId(2) As String
+    Dim StrRet(2) As String
     Dim objManip As New WELNONOFRW.FRW.TTDeveloper.StrManip
     Dim strValuecurr As String
     Dim strCaptioncurr As String
     Dim strmsgcurr As String
     Dim strTBName As String
-    Dim strTBCaption As String
+    Dim strTBField As String
     Dim objError As New WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage
     If ObjDAL.Isproduct(UniqueId, PrdId) Then
       strTBName = "SAM_tPrdGlLnk"
-      strTBCaption = "PrdId"
-      strCaptioncurr = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTBName, strTBCaption)
+      strTBField = "PrdId"
+      strCaptioncurr = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTBName, strTBField)
       strValuecurr = objManip.FNReadResource("V023", strlang, "MSG")
       strmsgcurr = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(strCaptioncurr, strValuecurr)
       StrErrMsg = objError.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", strmsgcurr, "")
-      StrLinkId(0) = "-1"
-      StrLinkId(1) = StrErrMsg
+      StrRet(0) = "-1"
+      StrRet(1) = StrErrMsg
     Else
       strTBName = "SAM_tPrdGlLnk"
-      strTBCaption = "PrdId"
-      strCaptioncurr = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTBName, strTBCaption)
+      strTBField = "PrdId"
+      strCaptioncurr = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTBName, strTBField)
       strValuecurr = objManip.FNReadResource("V031", strlang, "MSG")
       strmsgcurr = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(strCaptioncurr, strValuecurr)
       StrErrMsg = objError.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", strmsgcurr, "")
-      StrLinkId(0) = "0"
-      StrLinkId(1) = StrErrMsg
+      StrRet(0) = "0"
+      StrRet(1) = StrErrMsg
     End If
 
 
-    Return StrLinkId
+    Return StrRet
 
 
   End Function
@@ -91,12 +91,12 @@ Public Class BL_ProductLink
     Dim strGLHeadId As String
     Dim strOptnType As String
     Dim strTBName As String
-    Dim strTBCaption As String
+    Dim strTBField As String
     Dim objError As New WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage
     Dim dsProductGLDtl As New DataSet
-    Dim StrLinkId(2) As String
+    Dim StrRet(2) As String
     ' The integer -1 is stored as the string "-1", which is the result when no row fails.
-    StrLinkId(0) = -1
+    StrRet(0) = -1
     'Pick up the grid details from DataXml
     dsProductGLDtl = objval.FnXMLToDS(DataXml, "")
     ' DataXml wraps the grid. The first row of its TBLCONTROL table carries the grid's own XML in
@@ -115,30 +115,30 @@ Public Class BL_ProductLink
       ' call therefore returns at most one message.
       If Not ObjDAL.FnValidHeadCode(UniqueId, strGLHeadId) Then
         strTBName = "SAM_tPrdGlLnk"
-        strTBCaption = "GLHeadId"
-        strCaptioncurr = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTBName, strTBCaption)
+        strTBField = "GLHeadId"
+        strCaptioncurr = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTBName, strTBField)
         strValuecurr = objval.FNReadResource("V031", strlang, "MSG")
         strmsgcurr = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(strCaptioncurr, strValuecurr)
         StrErrMsg = objError.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", strmsgcurr, "")
-        StrLinkId(0) = 0
-        StrLinkId(1) = StrErrMsg
+        StrRet(0) = 0
+        StrRet(1) = StrErrMsg
         Exit For
       End If
       If Not ObjDAL.FnValidOption(UniqueId, strOptnType) Then
         strTBName = "SAM_tPrdGlLnk"
-        strTBCaption = "OptnType"
-        strCaptioncurr = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTBName, strTBCaption)
+        strTBField = "OptnType"
+        strCaptioncurr = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTBName, strTBField)
         strValuecurr = objval.FNReadResource("V031", strlang, "MSG")
         strmsgcurr = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(strCaptioncurr, strValuecurr)
         StrErrMsg = objError.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", strmsgcurr, "")
-        StrLinkId(0) = 0
-        StrLinkId(1) = StrErrMsg
+        StrRet(0) = 0
+        StrRet(1) = StrErrMsg
         Exit For
       End If
 
     Next
 
-    Return StrLinkId
+    Return StrRet
   End Function
 #End Region
 #End Region
