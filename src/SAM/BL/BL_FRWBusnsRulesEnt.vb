@@ -132,7 +132,7 @@ Public Class BL_FRWBusnsRulesEnt
         Dim strHeadCode As String
         Dim StrVtext As String
 
-        strArrRet(0) = -1
+        strArrRet(0) = "-1"
 
         ' The grid XML sits as a string in the first TBLCONTROL row and must be parsed a second
         ' time. A missing or empty TBLCONTROL table throws.
@@ -156,7 +156,7 @@ Public Class BL_FRWBusnsRulesEnt
                 StrErrText = ObjStr.FNReadResource("V031", strlang, "MSG")
                 StrFldMsg = clsXMLMessage.FnAssgnMsgParam(ObjFldNameCap, StrErrText)
                 StrErrMsg = ObjXMLUt.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", StrFldMsg)
-                strArrRet(0) = 0
+                strArrRet(0) = "0"
                 strArrRet(1) = StrErrMsg
                 Exit For
             End If
@@ -170,7 +170,7 @@ Public Class BL_FRWBusnsRulesEnt
                 StrErrText = ObjStr.FNReadResource("V031", strlang, "MSG")
                 StrFldMsg = clsXMLMessage.FnAssgnMsgParam(ObjFldNameCap, StrErrText)
                 StrErrMsg = ObjXMLUt.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", StrFldMsg)
-                strArrRet(0) = 0
+                strArrRet(0) = "0"
                 strArrRet(1) = StrErrMsg
                 Exit For
             End If
@@ -202,7 +202,7 @@ Public Class BL_FRWBusnsRulesEnt
         Dim StrFldMsg As String
         Dim PrdChrgID As String
 
-        strArrRet(0) = -1
+        strArrRet(0) = "-1"
 
         DsCheck = ObjStr.FnXMLToDS(DataXml, "")
         DsCheck = ObjStr.FnXMLToDS(DsCheck.Tables("TBLCONTROL").Rows(0).Item("GRDSubRules_GrdXml"))
@@ -220,7 +220,7 @@ Public Class BL_FRWBusnsRulesEnt
                 StrErrText = ObjStr.FNReadResource("V031", strlang, "MSG")
                 StrFldMsg = clsXMLMessage.FnAssgnMsgParam(ObjFldNameCap, StrErrText)
                 StrErrMsg = ObjXMLUt.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", StrFldMsg)
-                strArrRet(0) = 0
+                strArrRet(0) = "0"
                 strArrRet(1) = StrErrMsg
                 Exit For
             End If

@@ -95,8 +95,8 @@ Public Class BL_ProductLink
     Dim objError As New WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage
     Dim dsProductGLDtl As New DataSet
     Dim StrRet(2) As String
-    ' The integer -1 is stored as the string "-1", which is the result when no row fails.
-    StrRet(0) = -1
+    ' "-1" is the result when no row fails.
+    StrRet(0) = "-1"
     'Pick up the grid details from DataXml
     dsProductGLDtl = objval.FnXMLToDS(DataXml, "")
     ' DataXml wraps the grid. The first row of its TBLCONTROL table carries the grid's own XML in
@@ -120,7 +120,7 @@ Public Class BL_ProductLink
         strValuecurr = objval.FNReadResource("V031", strlang, "MSG")
         strmsgcurr = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(strCaptioncurr, strValuecurr)
         StrErrMsg = objError.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", strmsgcurr, "")
-        StrRet(0) = 0
+        StrRet(0) = "0"
         StrRet(1) = StrErrMsg
         Exit For
       End If
@@ -131,7 +131,7 @@ Public Class BL_ProductLink
         strValuecurr = objval.FNReadResource("V031", strlang, "MSG")
         strmsgcurr = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(strCaptioncurr, strValuecurr)
         StrErrMsg = objError.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", strmsgcurr, "")
-        StrRet(0) = 0
+        StrRet(0) = "0"
         StrRet(1) = StrErrMsg
         Exit For
       End If

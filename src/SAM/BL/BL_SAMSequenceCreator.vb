@@ -91,7 +91,7 @@ Public Class BL_SAMSequenceCreator
         Dim StrErrText As String
         Dim FldName, FldMsg, Compname, FldCaption As String
         ' Stays "-1" when every location passes, including an empty grid. Ret(1) is then Nothing.
-        Ret(0) = -1
+        Ret(0) = "-1"
         Ds = strgen.FnXMLToDS(DataXml, "")
         ' The grid rows arrive as an XML string in GRDItems_GrdXml on the first TBLCONTROL row and
         ' are parsed a second time. A missing table, row or column throws.
@@ -108,7 +108,7 @@ Public Class BL_SAMSequenceCreator
                 StrErrText = strgen.FNReadResource("V031", strlang, "MSG")
                 FldMsg = clsXMLMessage.FnAssgnMsgParam(FldCaption, StrErrText)
                 StrErrMsg = xmlMessage.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", FldMsg, "")
-                Ret(0) = 0
+                Ret(0) = "0"
                 Ret(1) = StrErrMsg
                 ' Stops at the first location FnValidHeadCode rejects, giving at most one message.
                 Exit For
@@ -127,7 +127,7 @@ Public Class BL_SAMSequenceCreator
         Dim StrErrText As String
         Dim FldName, FldMsg, Compname, FldCaption As String
         ' Stays "-1" when every row passes, including an empty grid, with Ret(1) left Nothing.
-        Ret(0) = -1
+        Ret(0) = "-1"
         Ds = strgen.FnXMLToDS(DataXml, "")
         ' The grid rows come from ChrgDetls_GrdXml on the first TBLCONTROL row.
         Ds = strgen.FnXMLToDS(CStr(Ds.Tables("TBLCONTROL").Rows(0).Item("ChrgDetls_GrdXml")), "")
@@ -147,7 +147,7 @@ Public Class BL_SAMSequenceCreator
                 StrErrText = strgen.FNReadResource("V031", strlang, "MSG")
                 FldMsg = clsXMLMessage.FnAssgnMsgParam(FldCaption, StrErrText)
                 StrErrMsg = xmlMessage.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", FldMsg, "")
-                Ret(0) = 0
+                Ret(0) = "0"
                 Ret(1) = StrErrMsg
                 Exit For
             ElseIf Not ObjDAL.FnValidPrdChrgID(UniqueId, PrdChrgID) Then
@@ -160,7 +160,7 @@ Public Class BL_SAMSequenceCreator
                 StrErrText = strgen.FNReadResource("V031", strlang, "MSG")
                 FldMsg = clsXMLMessage.FnAssgnMsgParam(FldCaption, StrErrText)
                 StrErrMsg = xmlMessage.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", FldMsg, "")
-                Ret(0) = 0
+                Ret(0) = "0"
                 Ret(1) = StrErrMsg
                 Exit For
 

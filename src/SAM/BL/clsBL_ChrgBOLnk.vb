@@ -146,9 +146,8 @@ Public Class clsBL_ChrgBOLnk
         Dim StrMsg, StrFldNm, StrTblNm, StrMsgParam As String
         Dim dsChrgDetls As DataSet
         Dim intcount As Integer
-        ' -1 is stored as "-1" through implicit conversion. It stays so when every row passes, and
-        ' slot 1 then stays Nothing.
-        ArrPrmt(0) = -1
+        ' Stays "-1" when every row passes, and slot 1 then stays Nothing.
+        ArrPrmt(0) = "-1"
         Dim strscrid, strChrgdesc, strBoChrgID, strCHrgID As String
 
         dsChrgDetls = New DataSet
@@ -172,7 +171,7 @@ Public Class clsBL_ChrgBOLnk
                 StrMsg = objManip.FNReadResource("V031", strlang, "MSG")
 
                 StrErrMsg = objerr.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", objerr.FnAssgnMsgParam(StrMsgParam, StrMsg), "")
-                ArrPrmt(0) = 0
+                ArrPrmt(0) = "0"
                 ArrPrmt(1) = StrErrMsg
                 Exit For
             End If
@@ -183,7 +182,7 @@ Public Class clsBL_ChrgBOLnk
                 StrMsg = objManip.FNReadResource("V031", strlang, "MSG")
 
                 StrErrMsg = objerr.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", objerr.FnAssgnMsgParam(StrMsgParam, StrMsg), "")
-                ArrPrmt(0) = 0
+                ArrPrmt(0) = "0"
                 ArrPrmt(1) = StrErrMsg
                 Exit For
             End If

@@ -168,11 +168,11 @@ Public Class clsBL_OprtnLvls
         Dim dsVal As New DataSet
         Dim ObjDll As New StrManip
         Dim objMsg As New clsXMLMessage
-        StrLclRet(0) = -1
+        StrLclRet(0) = "-1"
         Try
 
             dsVal = ObjDll.FnXMLToDS(DetailXML)
-            StrLclRet(0) = -1
+            StrLclRet(0) = "-1"
             Return StrLclRet
         Catch ex As Exception
             Throw
