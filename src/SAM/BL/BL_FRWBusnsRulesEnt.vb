@@ -41,27 +41,27 @@ Public Class BL_FRWBusnsRulesEnt
         Dim ObjXMLUt As New clsXMLMessage
         Dim BlnIsProduct As Boolean
         Dim StrErrText As String
-        Dim ObjScrBRuleId As String
-        Dim ObjScrBRuleIdCap As String
+        Dim StrFldName As String
+        Dim StrFldCaption As String
         Dim StrFldMsg As String
 
         BlnIsProduct = ObjDAL.Isproduct(UniqueId, BRuleId)
         If BlnIsProduct = True Then
             Dim StrTableName As String = "FRW_tBusnsRulesEnt"
-            ObjScrBRuleId = "BRuleId"
-            ObjScrBRuleIdCap = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTableName, ObjScrBRuleId)
+            StrFldName = "BRuleId"
+            StrFldCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTableName, StrFldName)
             StrErrText = ObjStr.FNReadResource("V023", strlang, "MSG")
-            StrFldMsg = clsXMLMessage.FnAssgnMsgParam(ObjScrBRuleIdCap, StrErrText)
+            StrFldMsg = clsXMLMessage.FnAssgnMsgParam(StrFldCaption, StrErrText)
             StrErrMsg = ObjXMLUt.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", StrFldMsg)
             strArrRet(0) = "-1"
             strArrRet(1) = StrErrMsg
 
         Else
             Dim StrTableName As String = "FRW_tBusnsRulesEnt"
-            ObjScrBRuleId = "BRuleId"
-            ObjScrBRuleIdCap = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTableName, ObjScrBRuleId)
+            StrFldName = "BRuleId"
+            StrFldCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTableName, StrFldName)
             StrErrText = ObjStr.FNReadResource("V031", strlang, "MSG")
-            StrFldMsg = clsXMLMessage.FnAssgnMsgParam(ObjScrBRuleIdCap, StrErrText)
+            StrFldMsg = clsXMLMessage.FnAssgnMsgParam(StrFldCaption, StrErrText)
             StrErrMsg = ObjXMLUt.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", StrFldMsg)
             strArrRet(0) = "0"
             strArrRet(1) = StrErrMsg
@@ -77,27 +77,27 @@ Public Class BL_FRWBusnsRulesEnt
         Dim ObjXMLUt As New clsXMLMessage
         Dim IsBruleID As Boolean
         Dim StrErrText As String
-        Dim ObjScrBRuleId As String
-        Dim ObjScrBRuleIdCap As String
+        Dim StrFldName As String
+        Dim StrFldCaption As String
         Dim StrFldMsg As String
 
         IsBruleID = ObjDAL.IsBruleID(UniqueId, BRuleId)
         If IsBruleID = True Then
             Dim StrTableName As String = "FRW_tBusnsRulesEnt"
-            ObjScrBRuleId = "BRuleId"
-            ObjScrBRuleIdCap = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTableName, ObjScrBRuleId)
+            StrFldName = "BRuleId"
+            StrFldCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTableName, StrFldName)
             StrErrText = ObjStr.FNReadResource("V023", strlang, "MSG")
-            StrFldMsg = clsXMLMessage.FnAssgnMsgParam(ObjScrBRuleIdCap, StrErrText)
+            StrFldMsg = clsXMLMessage.FnAssgnMsgParam(StrFldCaption, StrErrText)
             StrErrMsg = ObjXMLUt.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", StrFldMsg)
             strArrRet(0) = "-1"
             strArrRet(1) = StrErrMsg
 
         Else
             Dim StrTableName As String = "FRW_tBusnsRulesEnt"
-            ObjScrBRuleId = "BRuleId"
-            ObjScrBRuleIdCap = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTableName, ObjScrBRuleId)
+            StrFldName = "BRuleId"
+            StrFldCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTableName, StrFldName)
             StrErrText = ObjStr.FNReadResource("V031", strlang, "MSG")
-            StrFldMsg = clsXMLMessage.FnAssgnMsgParam(ObjScrBRuleIdCap, StrErrText)
+            StrFldMsg = clsXMLMessage.FnAssgnMsgParam(StrFldCaption, StrErrText)
             StrErrMsg = ObjXMLUt.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", StrFldMsg)
             strArrRet(0) = "0"
             strArrRet(1) = StrErrMsg
@@ -121,10 +121,10 @@ Public Class BL_FRWBusnsRulesEnt
         Dim [CType] As String
         Dim TFields As String
         Dim CTypeId As String
-        Dim ObjScrnName As String
-        Dim ObjFldName As String
-        Dim ObjScrnNameCap As String
-        Dim ObjFldNameCap As String
+        Dim StrTableName As String
+        Dim StrFldName As String
+        Dim StrTableCaption As String
+        Dim StrFldCaption As String
         Dim StrErrText As String
         Dim StrFldMsg As String
         Dim StrOptnType As String
@@ -150,11 +150,11 @@ Public Class BL_FRWBusnsRulesEnt
             StrValue = DsCheck.Tables(0).Rows(NRow).Item("SubRuleID")
 
             If ObjDAL.FnValidHeadCode(UniqueId, StrSubRuleID) = False Then
-                ObjScrnName = "FRW_BusnssubRules"
-                ObjFldName = "SubRuleID"
-                ObjFldNameCap = clsXMLMessage.FnReadCaption(_ScrXmlCaption, ObjScrnName, ObjFldName)
+                StrTableName = "FRW_BusnssubRules"
+                StrFldName = "SubRuleID"
+                StrFldCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTableName, StrFldName)
                 StrErrText = ObjStr.FNReadResource("V031", strlang, "MSG")
-                StrFldMsg = clsXMLMessage.FnAssgnMsgParam(ObjFldNameCap, StrErrText)
+                StrFldMsg = clsXMLMessage.FnAssgnMsgParam(StrFldCaption, StrErrText)
                 StrErrMsg = ObjXMLUt.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", StrFldMsg)
                 strArrRet(0) = "0"
                 strArrRet(1) = StrErrMsg
@@ -164,11 +164,11 @@ Public Class BL_FRWBusnsRulesEnt
             ' Runs only after the head-code check passed. Both checks append the same V031 message
             ' with the SubRuleID caption, so the text does not show which check failed.
             If ObjDAL.FnValidOption(UniqueId, StrSubRuleID) = False Then
-                ObjScrnName = "FRW_BusnssubRules"
-                ObjFldName = "SubRuleID"
-                ObjFldNameCap = clsXMLMessage.FnReadCaption(_ScrXmlCaption, ObjScrnName, ObjFldName)
+                StrTableName = "FRW_BusnssubRules"
+                StrFldName = "SubRuleID"
+                StrFldCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTableName, StrFldName)
                 StrErrText = ObjStr.FNReadResource("V031", strlang, "MSG")
-                StrFldMsg = clsXMLMessage.FnAssgnMsgParam(ObjFldNameCap, StrErrText)
+                StrFldMsg = clsXMLMessage.FnAssgnMsgParam(StrFldCaption, StrErrText)
                 StrErrMsg = ObjXMLUt.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", StrFldMsg)
                 strArrRet(0) = "0"
                 strArrRet(1) = StrErrMsg
@@ -194,10 +194,10 @@ Public Class BL_FRWBusnsRulesEnt
         Dim [CType] As String
         Dim TFields As String
         Dim CTypeId As String
-        Dim ObjScrnName As String
-        Dim ObjFldName As String
-        Dim ObjScrnNameCap As String
-        Dim ObjFldNameCap As String
+        Dim StrTableName As String
+        Dim StrFldName As String
+        Dim StrTableCaption As String
+        Dim StrFldCaption As String
         Dim StrErrText As String
         Dim StrFldMsg As String
         Dim PrdChrgID As String
@@ -214,11 +214,11 @@ Public Class BL_FRWBusnsRulesEnt
             ' checked, because reading it into a String throws otherwise.
             PrdChrgID = DsCheck.Tables(0).Rows(NRow).Item("PrdChrgID")
             If ObjDAL.FnValidPrdID(UniqueId, StrValue) = False Then
-                ObjScrnName = "FRW_tBusnsRulesEnt"
-                ObjFldName = "BRuleID"
-                ObjFldNameCap = clsXMLMessage.FnReadCaption(_ScrXmlCaption, ObjScrnName, ObjFldName)
+                StrTableName = "FRW_tBusnsRulesEnt"
+                StrFldName = "BRuleID"
+                StrFldCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTableName, StrFldName)
                 StrErrText = ObjStr.FNReadResource("V031", strlang, "MSG")
-                StrFldMsg = clsXMLMessage.FnAssgnMsgParam(ObjFldNameCap, StrErrText)
+                StrFldMsg = clsXMLMessage.FnAssgnMsgParam(StrFldCaption, StrErrText)
                 StrErrMsg = ObjXMLUt.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", StrFldMsg)
                 strArrRet(0) = "0"
                 strArrRet(1) = StrErrMsg
