@@ -40,29 +40,29 @@ Public Class BL_FRWBusnsRulesEnt
         Dim ObjStr As New StrManip
         Dim ObjXMLUt As New clsXMLMessage
         Dim BlnIsProduct As Boolean
-        Dim StrCaption As String
-        Dim ObjScrBRuleId As String
-        Dim ObjScrBRuleIdCap As String
-        Dim StrTemp As String
+        Dim StrErrText As String
+        Dim StrFldName As String
+        Dim StrFldCaption As String
+        Dim StrFldMsg As String
 
         BlnIsProduct = ObjDAL.Isproduct(UniqueId, BRuleId)
         If BlnIsProduct = True Then
             Dim StrTableName As String = "FRW_tBusnsRulesEnt"
-            ObjScrBRuleId = "BRuleId"
-            ObjScrBRuleIdCap = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTableName, ObjScrBRuleId)
-            StrCaption = ObjStr.FNReadResource("V023", strlang, "MSG")
-            StrTemp = clsXMLMessage.FnAssgnMsgParam(ObjScrBRuleIdCap, StrCaption)
-            StrErrMsg = ObjXMLUt.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", StrTemp)
+            StrFldName = "BRuleId"
+            StrFldCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTableName, StrFldName)
+            StrErrText = ObjStr.FNReadResource("V023", strlang, "MSG")
+            StrFldMsg = clsXMLMessage.FnAssgnMsgParam(StrFldCaption, StrErrText)
+            StrErrMsg = ObjXMLUt.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", StrFldMsg)
             strArrRet(0) = "-1"
             strArrRet(1) = StrErrMsg
 
         Else
             Dim StrTableName As String = "FRW_tBusnsRulesEnt"
-            ObjScrBRuleId = "BRuleId"
-            ObjScrBRuleIdCap = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTableName, ObjScrBRuleId)
-            StrCaption = ObjStr.FNReadResource("V031", strlang, "MSG")
-            StrTemp = clsXMLMessage.FnAssgnMsgParam(ObjScrBRuleIdCap, StrCaption)
-            StrErrMsg = ObjXMLUt.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", StrTemp)
+            StrFldName = "BRuleId"
+            StrFldCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTableName, StrFldName)
+            StrErrText = ObjStr.FNReadResource("V031", strlang, "MSG")
+            StrFldMsg = clsXMLMessage.FnAssgnMsgParam(StrFldCaption, StrErrText)
+            StrErrMsg = ObjXMLUt.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", StrFldMsg)
             strArrRet(0) = "0"
             strArrRet(1) = StrErrMsg
         End If
@@ -76,29 +76,29 @@ Public Class BL_FRWBusnsRulesEnt
         Dim ObjStr As New StrManip
         Dim ObjXMLUt As New clsXMLMessage
         Dim IsBruleID As Boolean
-        Dim StrCaption As String
-        Dim ObjScrBRuleId As String
-        Dim ObjScrBRuleIdCap As String
-        Dim StrTemp As String
+        Dim StrErrText As String
+        Dim StrFldName As String
+        Dim StrFldCaption As String
+        Dim StrFldMsg As String
 
         IsBruleID = ObjDAL.IsBruleID(UniqueId, BRuleId)
         If IsBruleID = True Then
             Dim StrTableName As String = "FRW_tBusnsRulesEnt"
-            ObjScrBRuleId = "BRuleId"
-            ObjScrBRuleIdCap = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTableName, ObjScrBRuleId)
-            StrCaption = ObjStr.FNReadResource("V023", strlang, "MSG")
-            StrTemp = clsXMLMessage.FnAssgnMsgParam(ObjScrBRuleIdCap, StrCaption)
-            StrErrMsg = ObjXMLUt.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", StrTemp)
+            StrFldName = "BRuleId"
+            StrFldCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTableName, StrFldName)
+            StrErrText = ObjStr.FNReadResource("V023", strlang, "MSG")
+            StrFldMsg = clsXMLMessage.FnAssgnMsgParam(StrFldCaption, StrErrText)
+            StrErrMsg = ObjXMLUt.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", StrFldMsg)
             strArrRet(0) = "-1"
             strArrRet(1) = StrErrMsg
 
         Else
             Dim StrTableName As String = "FRW_tBusnsRulesEnt"
-            ObjScrBRuleId = "BRuleId"
-            ObjScrBRuleIdCap = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTableName, ObjScrBRuleId)
-            StrCaption = ObjStr.FNReadResource("V031", strlang, "MSG")
-            StrTemp = clsXMLMessage.FnAssgnMsgParam(ObjScrBRuleIdCap, StrCaption)
-            StrErrMsg = ObjXMLUt.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", StrTemp)
+            StrFldName = "BRuleId"
+            StrFldCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTableName, StrFldName)
+            StrErrText = ObjStr.FNReadResource("V031", strlang, "MSG")
+            StrFldMsg = clsXMLMessage.FnAssgnMsgParam(StrFldCaption, StrErrText)
+            StrErrMsg = ObjXMLUt.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", StrFldMsg)
             strArrRet(0) = "0"
             strArrRet(1) = StrErrMsg
         End If
@@ -117,23 +117,22 @@ Public Class BL_FRWBusnsRulesEnt
         Dim NRow As Integer
         Dim Strfields As String
         Dim DsCheck As New DataSet
-        Dim NErrorFound As Boolean = True
         Dim StrValue As String
         Dim [CType] As String
         Dim TFields As String
         Dim CTypeId As String
-        Dim ObjScrnName As String
-        Dim ObjFldName As String
-        Dim ObjScrnNameCap As String
-        Dim ObjFldNameCap As String
-        Dim StrCaption As String
-        Dim StrTemp As String
+        Dim StrTableName As String
+        Dim StrFldName As String
+        Dim StrTableCaption As String
+        Dim StrFldCaption As String
+        Dim StrErrText As String
+        Dim StrFldMsg As String
         Dim StrOptnType As String
         Dim StrSubRuleID As String
         Dim strHeadCode As String
         Dim StrVtext As String
 
-        strArrRet(0) = -1
+        strArrRet(0) = "-1"
 
         ' The grid XML sits as a string in the first TBLCONTROL row and must be parsed a second
         ' time. A missing or empty TBLCONTROL table throws.
@@ -151,13 +150,13 @@ Public Class BL_FRWBusnsRulesEnt
             StrValue = DsCheck.Tables(0).Rows(NRow).Item("SubRuleID")
 
             If ObjDAL.FnValidHeadCode(UniqueId, StrSubRuleID) = False Then
-                ObjScrnName = "FRW_BusnssubRules"
-                ObjFldName = "SubRuleID"
-                ObjFldNameCap = clsXMLMessage.FnReadCaption(_ScrXmlCaption, ObjScrnName, ObjFldName)
-                StrCaption = ObjStr.FNReadResource("V031", strlang, "MSG")
-                StrTemp = clsXMLMessage.FnAssgnMsgParam(ObjFldNameCap, StrCaption)
-                StrErrMsg = ObjXMLUt.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", StrTemp)
-                strArrRet(0) = 0
+                StrTableName = "FRW_BusnssubRules"
+                StrFldName = "SubRuleID"
+                StrFldCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTableName, StrFldName)
+                StrErrText = ObjStr.FNReadResource("V031", strlang, "MSG")
+                StrFldMsg = clsXMLMessage.FnAssgnMsgParam(StrFldCaption, StrErrText)
+                StrErrMsg = ObjXMLUt.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", StrFldMsg)
+                strArrRet(0) = "0"
                 strArrRet(1) = StrErrMsg
                 Exit For
             End If
@@ -165,13 +164,13 @@ Public Class BL_FRWBusnsRulesEnt
             ' Runs only after the head-code check passed. Both checks append the same V031 message
             ' with the SubRuleID caption, so the text does not show which check failed.
             If ObjDAL.FnValidOption(UniqueId, StrSubRuleID) = False Then
-                ObjScrnName = "FRW_BusnssubRules"
-                ObjFldName = "SubRuleID"
-                ObjFldNameCap = clsXMLMessage.FnReadCaption(_ScrXmlCaption, ObjScrnName, ObjFldName)
-                StrCaption = ObjStr.FNReadResource("V031", strlang, "MSG")
-                StrTemp = clsXMLMessage.FnAssgnMsgParam(ObjFldNameCap, StrCaption)
-                StrErrMsg = ObjXMLUt.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", StrTemp)
-                strArrRet(0) = 0
+                StrTableName = "FRW_BusnssubRules"
+                StrFldName = "SubRuleID"
+                StrFldCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTableName, StrFldName)
+                StrErrText = ObjStr.FNReadResource("V031", strlang, "MSG")
+                StrFldMsg = clsXMLMessage.FnAssgnMsgParam(StrFldCaption, StrErrText)
+                StrErrMsg = ObjXMLUt.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", StrFldMsg)
+                strArrRet(0) = "0"
                 strArrRet(1) = StrErrMsg
                 Exit For
             End If
@@ -191,20 +190,19 @@ Public Class BL_FRWBusnsRulesEnt
         Dim NRow As Integer
         Dim Strfields As String
         Dim DsCheck As New DataSet
-        Dim NErrorFound As Boolean = True
         Dim StrValue As String
         Dim [CType] As String
         Dim TFields As String
         Dim CTypeId As String
-        Dim ObjScrnName As String
-        Dim ObjFldName As String
-        Dim ObjScrnNameCap As String
-        Dim ObjFldNameCap As String
-        Dim StrCaption As String
-        Dim StrTemp As String
+        Dim StrTableName As String
+        Dim StrFldName As String
+        Dim StrTableCaption As String
+        Dim StrFldCaption As String
+        Dim StrErrText As String
+        Dim StrFldMsg As String
         Dim PrdChrgID As String
 
-        strArrRet(0) = -1
+        strArrRet(0) = "-1"
 
         DsCheck = ObjStr.FnXMLToDS(DataXml, "")
         DsCheck = ObjStr.FnXMLToDS(DsCheck.Tables("TBLCONTROL").Rows(0).Item("GRDSubRules_GrdXml"))
@@ -216,13 +214,13 @@ Public Class BL_FRWBusnsRulesEnt
             ' checked, because reading it into a String throws otherwise.
             PrdChrgID = DsCheck.Tables(0).Rows(NRow).Item("PrdChrgID")
             If ObjDAL.FnValidPrdID(UniqueId, StrValue) = False Then
-                ObjScrnName = "FRW_tBusnsRulesEnt"
-                ObjFldName = "BRuleID"
-                ObjFldNameCap = clsXMLMessage.FnReadCaption(_ScrXmlCaption, ObjScrnName, ObjFldName)
-                StrCaption = ObjStr.FNReadResource("V031", strlang, "MSG")
-                StrTemp = clsXMLMessage.FnAssgnMsgParam(ObjFldNameCap, StrCaption)
-                StrErrMsg = ObjXMLUt.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", StrTemp)
-                strArrRet(0) = 0
+                StrTableName = "FRW_tBusnsRulesEnt"
+                StrFldName = "BRuleID"
+                StrFldCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTableName, StrFldName)
+                StrErrText = ObjStr.FNReadResource("V031", strlang, "MSG")
+                StrFldMsg = clsXMLMessage.FnAssgnMsgParam(StrFldCaption, StrErrText)
+                StrErrMsg = ObjXMLUt.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", StrFldMsg)
+                strArrRet(0) = "0"
                 strArrRet(1) = StrErrMsg
                 Exit For
             End If

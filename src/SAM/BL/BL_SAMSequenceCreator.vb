@@ -24,25 +24,25 @@ Public Class BL_SAMSequenceCreator
         Dim XmlMessage As New clsXMLMessage
         Dim Ret(2) As String
         Dim strgen As New StrManip
-        Dim StrSuccMsg, StrErrCode As String
-        Dim FldName, FldValue, CaptionFile, MethName, Compname, FldCaption As String
+        Dim StrSuccMsg, StrErrText As String
+        Dim FldName, FldMsg, CaptionFile, MethName, Compname, FldCaption As String
         If ObjDAL.IsoperationID(UniqueId, Purpose) Then
             Compname = "SAM_tSeqInitial"
             FldName = "Purpose"
             FldCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, Compname, FldName)
-            StrErrCode = strgen.FNReadResource("V023", strlang, "MSG")
-            FldValue = clsXMLMessage.FnAssgnMsgParam(FldCaption, StrErrCode)
+            StrErrText = strgen.FNReadResource("V023", strlang, "MSG")
+            FldMsg = clsXMLMessage.FnAssgnMsgParam(FldCaption, StrErrText)
             ' StrErrMsg is ByVal, so the caller gets the appended text only through Ret(1).
-            StrErrMsg = XmlMessage.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", FldValue, "")
+            StrErrMsg = XmlMessage.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", FldMsg, "")
             Ret(0) = "-1"
             Ret(1) = StrErrMsg
         Else
             Compname = "SAM_tSeqInitial"
             FldName = "Purpose"
             FldCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, Compname, FldName)
-            StrErrCode = strgen.FNReadResource("V031", strlang, "MSG")
-            FldValue = clsXMLMessage.FnAssgnMsgParam(FldCaption, StrErrCode)
-            StrErrMsg = XmlMessage.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", FldValue, "")
+            StrErrText = strgen.FNReadResource("V031", strlang, "MSG")
+            FldMsg = clsXMLMessage.FnAssgnMsgParam(FldCaption, StrErrText)
+            StrErrMsg = XmlMessage.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", FldMsg, "")
             Ret(0) = "0"
             Ret(1) = StrErrMsg
         End If
@@ -55,24 +55,24 @@ Public Class BL_SAMSequenceCreator
         Dim XmlMessage As New clsXMLMessage
         Dim Ret(2) As String
         Dim strgen As New StrManip
-        Dim StrErrCode As String
-        Dim FldName, FldValue, Compname, FldCaption As String
+        Dim StrErrText As String
+        Dim FldName, FldMsg, Compname, FldCaption As String
         If ObjDAL.IsPrdChrgID(UniqueId, CallerTypeId) Then
             Compname = "FRW_tBRuleLnk"
             FldName = "CallerTypeId"
             FldCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, Compname, FldName)
-            StrErrCode = strgen.FNReadResource("V023", strlang, "MSG")
-            FldValue = clsXMLMessage.FnAssgnMsgParam(FldCaption, StrErrCode)
-            StrErrMsg = XmlMessage.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", FldValue, "")
+            StrErrText = strgen.FNReadResource("V023", strlang, "MSG")
+            FldMsg = clsXMLMessage.FnAssgnMsgParam(FldCaption, StrErrText)
+            StrErrMsg = XmlMessage.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", FldMsg, "")
             Ret(0) = "-1"
             Ret(1) = StrErrMsg
         Else
             Compname = "FRW_tBRuleLnk"
             FldName = "CallerTypeId"
             FldCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, Compname, FldName)
-            StrErrCode = strgen.FNReadResource("V031", strlang, "MSG")
-            FldValue = clsXMLMessage.FnAssgnMsgParam(FldCaption, StrErrCode)
-            StrErrMsg = XmlMessage.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", FldValue, "")
+            StrErrText = strgen.FNReadResource("V031", strlang, "MSG")
+            FldMsg = clsXMLMessage.FnAssgnMsgParam(FldCaption, StrErrText)
+            StrErrMsg = XmlMessage.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", FldMsg, "")
             Ret(0) = "0"
             Ret(1) = StrErrMsg
         End If
@@ -88,12 +88,10 @@ Public Class BL_SAMSequenceCreator
         Dim xmlMessage As New clsXMLMessage
         Dim Ret(2) As String
         Dim strgen As New StrManip
-        Dim StrErrCode As String
-        Dim FldName, FldValue, Compname, FldCaption As String
-        Dim IsValidItems As Boolean
-        IsValidItems = True
+        Dim StrErrText As String
+        Dim FldName, FldMsg, Compname, FldCaption As String
         ' Stays "-1" when every location passes, including an empty grid. Ret(1) is then Nothing.
-        Ret(0) = -1
+        Ret(0) = "-1"
         Ds = strgen.FnXMLToDS(DataXml, "")
         ' The grid rows arrive as an XML string in GRDItems_GrdXml on the first TBLCONTROL row and
         ' are parsed a second time. A missing table, row or column throws.
@@ -107,10 +105,10 @@ Public Class BL_SAMSequenceCreator
                 Compname = "SAM_tSeqInitial"
                 FldName = "Location"
                 FldCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, Compname, FldName)
-                StrErrCode = strgen.FNReadResource("V031", strlang, "MSG")
-                FldValue = clsXMLMessage.FnAssgnMsgParam(FldCaption, StrErrCode)
-                StrErrMsg = xmlMessage.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", FldValue, "")
-                Ret(0) = 0
+                StrErrText = strgen.FNReadResource("V031", strlang, "MSG")
+                FldMsg = clsXMLMessage.FnAssgnMsgParam(FldCaption, StrErrText)
+                StrErrMsg = xmlMessage.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", FldMsg, "")
+                Ret(0) = "0"
                 Ret(1) = StrErrMsg
                 ' Stops at the first location FnValidHeadCode rejects, giving at most one message.
                 Exit For
@@ -126,12 +124,10 @@ Public Class BL_SAMSequenceCreator
         Dim xmlMessage As New clsXMLMessage
         Dim Ret(2) As String
         Dim strgen As New StrManip
-        Dim StrErrCode As String
-        Dim IsValidPrd As Boolean
-        Dim FldName, FldValue, Compname, FldCaption As String
-        IsValidPrd = True
+        Dim StrErrText As String
+        Dim FldName, FldMsg, Compname, FldCaption As String
         ' Stays "-1" when every row passes, including an empty grid, with Ret(1) left Nothing.
-        Ret(0) = -1
+        Ret(0) = "-1"
         Ds = strgen.FnXMLToDS(DataXml, "")
         ' The grid rows come from ChrgDetls_GrdXml on the first TBLCONTROL row.
         Ds = strgen.FnXMLToDS(CStr(Ds.Tables("TBLCONTROL").Rows(0).Item("ChrgDetls_GrdXml")), "")
@@ -148,10 +144,10 @@ Public Class BL_SAMSequenceCreator
                 Compname = "SAM_tChrgBOLnk"
                 FldName = "PrdID"
                 FldCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, Compname, FldName)
-                StrErrCode = strgen.FNReadResource("V031", strlang, "MSG")
-                FldValue = clsXMLMessage.FnAssgnMsgParam(FldCaption, StrErrCode)
-                StrErrMsg = xmlMessage.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", FldValue, "")
-                Ret(0) = 0
+                StrErrText = strgen.FNReadResource("V031", strlang, "MSG")
+                FldMsg = clsXMLMessage.FnAssgnMsgParam(FldCaption, StrErrText)
+                StrErrMsg = xmlMessage.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", FldMsg, "")
+                Ret(0) = "0"
                 Ret(1) = StrErrMsg
                 Exit For
             ElseIf Not ObjDAL.FnValidPrdChrgID(UniqueId, PrdChrgID) Then
@@ -161,10 +157,10 @@ Public Class BL_SAMSequenceCreator
                 Compname = "SAM_tPrdChrgHdr"
                 FldName = "PrdChrgID"
                 FldCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, Compname, FldName)
-                StrErrCode = strgen.FNReadResource("V031", strlang, "MSG")
-                FldValue = clsXMLMessage.FnAssgnMsgParam(FldCaption, StrErrCode)
-                StrErrMsg = xmlMessage.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", FldValue, "")
-                Ret(0) = 0
+                StrErrText = strgen.FNReadResource("V031", strlang, "MSG")
+                FldMsg = clsXMLMessage.FnAssgnMsgParam(FldCaption, StrErrText)
+                StrErrMsg = xmlMessage.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", FldMsg, "")
+                Ret(0) = "0"
                 Ret(1) = StrErrMsg
                 Exit For
 
@@ -184,24 +180,24 @@ Public Class BL_SAMSequenceCreator
         Dim XmlMessage As New clsXMLMessage
         Dim Ret(2) As String
         Dim strgen As New StrManip
-        Dim StrSuccMsg, StrErrCode As String
-        Dim FldName, FldValue, CaptionFile, MethName, Compname, FldCaption As String
+        Dim StrSuccMsg, StrErrText As String
+        Dim FldName, FldMsg, CaptionFile, MethName, Compname, FldCaption As String
         If ObjDAL.Isoperation(UniqueId, OprtnID) Then
             Compname = "SAM_tBusnsAcctTrfmapng"
             FldName = "OprtnID"
             FldCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, Compname, FldName)
-            StrErrCode = strgen.FNReadResource("V023", strlang, "MSG")
-            FldValue = clsXMLMessage.FnAssgnMsgParam(FldCaption, StrErrCode)
-            StrErrMsg = XmlMessage.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", FldValue, "")
+            StrErrText = strgen.FNReadResource("V023", strlang, "MSG")
+            FldMsg = clsXMLMessage.FnAssgnMsgParam(FldCaption, StrErrText)
+            StrErrMsg = XmlMessage.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", FldMsg, "")
             Ret(0) = "-1"
             Ret(1) = StrErrMsg
         Else
             Compname = "SAM_tBusnsAcctTrfmapng"
             FldName = "OprtnID"
             FldCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, Compname, FldName)
-            StrErrCode = strgen.FNReadResource("V031", strlang, "MSG")
-            FldValue = clsXMLMessage.FnAssgnMsgParam(FldCaption, StrErrCode)
-            StrErrMsg = XmlMessage.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", FldValue, "")
+            StrErrText = strgen.FNReadResource("V031", strlang, "MSG")
+            FldMsg = clsXMLMessage.FnAssgnMsgParam(FldCaption, StrErrText)
+            StrErrMsg = XmlMessage.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", FldMsg, "")
             Ret(0) = "0"
             Ret(1) = StrErrMsg
         End If
@@ -217,24 +213,24 @@ Public Class BL_SAMSequenceCreator
         Dim XmlMessage As New clsXMLMessage
         Dim Ret(2) As String
         Dim strgen As New StrManip
-        Dim StrSuccMsg, StrErrCode As String
-        Dim FldName, FldValue, CaptionFile, MethName, Compname, FldCaption As String
+        Dim StrSuccMsg, StrErrText As String
+        Dim FldName, FldMsg, CaptionFile, MethName, Compname, FldCaption As String
         If ObjDAL.IsoperationIDExists(UniqueId, Purpose) Then
             Compname = "SAM_tSeqInitial"
             FldName = "Purpose"
             FldCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, Compname, FldName)
-            StrErrCode = strgen.FNReadResource("V023", strlang, "MSG")
-            FldValue = clsXMLMessage.FnAssgnMsgParam(FldCaption, StrErrCode)
-            StrErrMsg = XmlMessage.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", FldValue, "")
+            StrErrText = strgen.FNReadResource("V023", strlang, "MSG")
+            FldMsg = clsXMLMessage.FnAssgnMsgParam(FldCaption, StrErrText)
+            StrErrMsg = XmlMessage.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", FldMsg, "")
             Ret(0) = "-1"
             Ret(1) = StrErrMsg
         Else
             Compname = "SAM_tSeqInitial"
             FldName = "Purpose"
             FldCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, Compname, FldName)
-            StrErrCode = strgen.FNReadResource("V031", strlang, "MSG")
-            FldValue = clsXMLMessage.FnAssgnMsgParam(FldCaption, StrErrCode)
-            StrErrMsg = XmlMessage.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", FldValue, "")
+            StrErrText = strgen.FNReadResource("V031", strlang, "MSG")
+            FldMsg = clsXMLMessage.FnAssgnMsgParam(FldCaption, StrErrText)
+            StrErrMsg = XmlMessage.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", FldMsg, "")
             Ret(0) = "0"
             Ret(1) = StrErrMsg
         End If

@@ -54,8 +54,7 @@ Public Class clsBL_ChrgBOLnk
 
             StrMsgParam = objerr.FnReadCaption(_ScrXmlCaption, StrTblNm, StrFldNm)
             StrMsg = objManip.FNReadResource("V023", strlang, "MSG")
-            Dim StrDesc As String = objerr.FnAssgnMsgParam(StrMsgParam, StrMsg)
-            StrErrMsg = objerr.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", StrDesc, "")
+            StrErrMsg = objerr.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", objerr.FnAssgnMsgParam(StrMsgParam, StrMsg), "")
             ArrPrmt(0) = "-1"
             ArrPrmt(1) = StrErrMsg
         Else
@@ -63,8 +62,7 @@ Public Class clsBL_ChrgBOLnk
             StrFldNm = "PrdID"
             StrMsgParam = objerr.FnReadCaption(_ScrXmlCaption, StrTblNm, StrFldNm)
             StrMsg = objManip.FNReadResource("V031", strlang, "MSG")
-            Dim StrDesc As String = objerr.FnAssgnMsgParam(StrMsgParam, StrMsg)
-            StrErrMsg = objerr.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", StrDesc, "")
+            StrErrMsg = objerr.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", objerr.FnAssgnMsgParam(StrMsgParam, StrMsg), "")
             ArrPrmt(0) = "0"
             ArrPrmt(1) = StrErrMsg
         End If
@@ -90,8 +88,7 @@ Public Class clsBL_ChrgBOLnk
 
             StrMsgParam = objerr.FnReadCaption(_ScrXmlCaption, StrTblNm, StrFldNm)
             StrMsg = objManip.FNReadResource("V023", strlang, "MSG")
-            Dim StrDesc As String = objerr.FnAssgnMsgParam(StrMsgParam, StrMsg)
-            StrErrMsg = objerr.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", StrDesc, "")
+            StrErrMsg = objerr.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", objerr.FnAssgnMsgParam(StrMsgParam, StrMsg), "")
             ArrPrmt(0) = "-1"
             ArrPrmt(1) = StrErrMsg
         Else
@@ -99,8 +96,7 @@ Public Class clsBL_ChrgBOLnk
             StrFldNm = IIf(blnPrdIdChk = True, "PrdID", "PrdChrgID")
             StrMsgParam = objerr.FnReadCaption(_ScrXmlCaption, StrTblNm, StrFldNm)
             StrMsg = objManip.FNReadResource("V031", strlang, "MSG")
-            Dim StrDesc As String = objerr.FnAssgnMsgParam(StrMsgParam, StrMsg)
-            StrErrMsg = objerr.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", StrDesc, "")
+            StrErrMsg = objerr.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", objerr.FnAssgnMsgParam(StrMsgParam, StrMsg), "")
             ArrPrmt(0) = "0"
             ArrPrmt(1) = StrErrMsg
         End If
@@ -123,8 +119,7 @@ Public Class clsBL_ChrgBOLnk
 
             StrMsgParam = objerr.FnReadCaption(_ScrXmlCaption, StrTblNm, StrFldNm)
             StrMsg = objManip.FNReadResource("V023", strlang, "MSG")
-            Dim StrDesc As String = objerr.FnAssgnMsgParam(StrMsgParam, StrMsg)
-            StrErrMsg = objerr.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", StrDesc, "")
+            StrErrMsg = objerr.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", objerr.FnAssgnMsgParam(StrMsgParam, StrMsg), "")
             ArrPrmt(0) = "-1"
             ArrPrmt(1) = StrErrMsg
         Else
@@ -132,8 +127,7 @@ Public Class clsBL_ChrgBOLnk
             StrFldNm = "PrdChrgID"
             StrMsgParam = objerr.FnReadCaption(_ScrXmlCaption, StrTblNm, StrFldNm)
             StrMsg = objManip.FNReadResource("V031", strlang, "MSG")
-            Dim StrDesc As String = objerr.FnAssgnMsgParam(StrMsgParam, StrMsg)
-            StrErrMsg = objerr.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", StrDesc, "")
+            StrErrMsg = objerr.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", objerr.FnAssgnMsgParam(StrMsgParam, StrMsg), "")
             ArrPrmt(0) = "0"
             ArrPrmt(1) = StrErrMsg
         End If
@@ -150,27 +144,25 @@ Public Class clsBL_ChrgBOLnk
         Dim objManip As New TTDeveloper.StrManip
         Dim objerr As New TTXMLMessage.clsXMLMessage
         Dim StrMsg, StrFldNm, StrTblNm, StrMsgParam As String
-        Dim tblMenu As DataSet
-        Dim blnvalidate As Boolean = True
+        Dim dsChrgDetls As DataSet
         Dim intcount As Integer
-        ' -1 is stored as "-1" through implicit conversion. It stays so when every row passes, and
-        ' slot 1 then stays Nothing.
-        ArrPrmt(0) = -1
+        ' Stays "-1" when every row passes, and slot 1 then stays Nothing.
+        ArrPrmt(0) = "-1"
         Dim strscrid, strChrgdesc, strBoChrgID, strCHrgID As String
 
-        tblMenu = New DataSet
-        tblMenu = objManip.FnXMLToDS(DataXml, "")
-        tblMenu = objManip.FnXMLToDS(tblMenu.Tables("TBLCONTROL").Rows(0)("ChrgDetls_GrdXml"), "")
-        tblMenu.Tables(0).TableName = "SAM_tChrgBOLnk"
+        dsChrgDetls = New DataSet
+        dsChrgDetls = objManip.FnXMLToDS(DataXml, "")
+        dsChrgDetls = objManip.FnXMLToDS(dsChrgDetls.Tables("TBLCONTROL").Rows(0)("ChrgDetls_GrdXml"), "")
+        dsChrgDetls.Tables(0).TableName = "SAM_tChrgBOLnk"
 
         ' This second name is the one in force during the loop.
-        tblMenu.Tables(0).TableName = "SAM_tChargeEntity"
+        dsChrgDetls.Tables(0).TableName = "SAM_tChargeEntity"
         ' Stops at the first failing row, so at most one V031 message comes back and later rows go
         ' unchecked. ChargeId is tested before ChrgBOID, so a row bad in both reports only
         ' ChargeId.
-        For intcount = 0 To tblMenu.Tables(0).Rows.Count - 1
-            strBoChrgID = tblMenu.Tables(0).Rows(intcount)("ChrgBOID")
-            strCHrgID = tblMenu.Tables(0).Rows(intcount)("ChargeId")
+        For intcount = 0 To dsChrgDetls.Tables(0).Rows.Count - 1
+            strBoChrgID = dsChrgDetls.Tables(0).Rows(intcount)("ChrgBOID")
+            strCHrgID = dsChrgDetls.Tables(0).Rows(intcount)("ChargeId")
             If ObjDAL.FnValidChrgID(UniqueId, strCHrgID) = False Then
 
                 StrTblNm = "SAM_tChargeEntity"
@@ -178,9 +170,8 @@ Public Class clsBL_ChrgBOLnk
                 StrMsgParam = objerr.FnReadCaption(_ScrXmlCaption, StrTblNm, StrFldNm)
                 StrMsg = objManip.FNReadResource("V031", strlang, "MSG")
 
-                Dim StrDesc As String = objerr.FnAssgnMsgParam(StrMsgParam, StrMsg)
-                StrErrMsg = objerr.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", StrDesc, "")
-                ArrPrmt(0) = 0
+                StrErrMsg = objerr.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", objerr.FnAssgnMsgParam(StrMsgParam, StrMsg), "")
+                ArrPrmt(0) = "0"
                 ArrPrmt(1) = StrErrMsg
                 Exit For
             End If
@@ -190,9 +181,8 @@ Public Class clsBL_ChrgBOLnk
                 StrMsgParam = objerr.FnReadCaption(_ScrXmlCaption, StrTblNm, StrFldNm)
                 StrMsg = objManip.FNReadResource("V031", strlang, "MSG")
 
-                Dim StrDesc As String = objerr.FnAssgnMsgParam(StrMsgParam, StrMsg)
-                StrErrMsg = objerr.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", StrDesc, "")
-                ArrPrmt(0) = 0
+                StrErrMsg = objerr.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", objerr.FnAssgnMsgParam(StrMsgParam, StrMsg), "")
+                ArrPrmt(0) = "0"
                 ArrPrmt(1) = StrErrMsg
                 Exit For
             End If

@@ -79,9 +79,7 @@ Public Class clsBL_UserRightsAssign
                 StrFldNm = "UserId"
                 StrMsgParam = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrtblNm, StrFldNm)
                 StrErrMsg1 = ObjtDll.FNReadResource("V002", StrLang, "MSG")
-                Dim UserId As String
-                UserId = clsXMLMessage.FnAssgnMsgParam(StrMsgParam, StrErrMsg1)
-                strerrmsg = ObjXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", UserId)
+                strerrmsg = ObjXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", clsXMLMessage.FnAssgnMsgParam(StrMsgParam, StrErrMsg1))
             End If
             If Not isValidMenuId(UniqueId, StrMnuId) Then
                 StrErr(0) = "0"
@@ -89,9 +87,7 @@ Public Class clsBL_UserRightsAssign
                 StrFldNm = "MnuId"
                 StrMsgParam = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrtblNm, StrFldNm)
                 StrErrMsg1 = ObjtDll.FNReadResource("V002", StrLang, "MSG")
-                Dim MnuId As String
-                MnuId = clsXMLMessage.FnAssgnMsgParam(StrMsgParam, StrErrMsg1)
-                strerrmsg = ObjXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", MnuId)
+                strerrmsg = ObjXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", clsXMLMessage.FnAssgnMsgParam(StrMsgParam, StrErrMsg1))
             End If
             StrErr(1) = strerrmsg
             Return StrErr
@@ -118,35 +114,31 @@ Public Class clsBL_UserRightsAssign
             StrErr(0) = "-1"
 
             ' The results are kept because they decide whether the access failure is reported.
-            Dim strU As Boolean = isValidUserId(UniqueId, StrUserId)
+            Dim blnUserId As Boolean = isValidUserId(UniqueId, StrUserId)
 
-            If Not strU Then
+            If Not blnUserId Then
                 StrErr(0) = "0"
                 StrtblNm = "Table"
                 StrFldNm = "UserId"
                 StrMsgParam = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrtblNm, StrFldNm)
                 StrErrMsg1 = ObjtDll.FNReadResource("V002", StrLang, "MSG")
-                Dim UserId As String
-                UserId = clsXMLMessage.FnAssgnMsgParam(StrMsgParam, StrErrMsg1)
-                strerrmsg = ObjXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", UserId)
+                strerrmsg = ObjXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", clsXMLMessage.FnAssgnMsgParam(StrMsgParam, StrErrMsg1))
             End If
 
-            Dim strM As Boolean = isValidMenuId(UniqueId, StrMnuId)
+            Dim blnMenuId As Boolean = isValidMenuId(UniqueId, StrMnuId)
 
-            If Not strM Then
+            If Not blnMenuId Then
                 StrErr(0) = "0"
                 StrtblNm = "Table"
                 StrFldNm = "MnuId"
                 StrMsgParam = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrtblNm, StrFldNm)
                 StrErrMsg1 = ObjtDll.FNReadResource("V002", StrLang, "MSG")
-                Dim MnuId As String
-                MnuId = clsXMLMessage.FnAssgnMsgParam(StrMsgParam, StrErrMsg1)
-                strerrmsg = ObjXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", MnuId)
+                strerrmsg = ObjXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", clsXMLMessage.FnAssgnMsgParam(StrMsgParam, StrErrMsg1))
             End If
 
             ' And does not short-circuit, so isValidMenuAccessId runs on every call. Only the P019
-            ' message depends on strU and strM.
-            If strU And strM And Not isValidMenuAccessId(UniqueId, StrMnuId, StrUserId) Then
+            ' message depends on blnUserId and blnMenuId.
+            If blnUserId And blnMenuId And Not isValidMenuAccessId(UniqueId, StrMnuId, StrUserId) Then
                 StrErr(0) = "0"
                 strerrmsg = ObjXMLMsg.FuncAppendMessage(strerrmsg, "P019", "PROCESS", ObjtDll.FNReadResource("P019", StrLang, "MSG"))
             End If
