@@ -54,13 +54,13 @@ Public Class BL_ReceiptNoModification
     Dim strmsgcurr As String
     Dim objError As New WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage
     Dim StrRet(2) As String
-    Dim strTBCaption As String
+    Dim strTBField As String
     Dim strtable As String
 
     If ObjDAL.IsARCAcctID(UniqueId, BrnID, PrdID, AcctID, strOPRTN) Then
       strtable = "DEP_tDupCertDetl"
-      strTBCaption = "AcctID"
-      strCaptioncurr = clsXMLMessage.FnReadCaption(_ScrXmlCaption, strtable, strTBCaption)
+      strTBField = "AcctID"
+      strCaptioncurr = clsXMLMessage.FnReadCaption(_ScrXmlCaption, strtable, strTBField)
       strValuecurr = objManip.FNReadResource("V023", strlang, "MSG")
       ' For operation "N" the text is the fixed English "Details Already Exist!" instead of the
       ' localised V023 resource filled with the caption.
@@ -74,8 +74,8 @@ Public Class BL_ReceiptNoModification
       StrRet(1) = StrErrMsg
     Else
       strtable = "DEP_tDupCertDetl"
-      strTBCaption = "AcctID"
-      strCaptioncurr = clsXMLMessage.FnReadCaption(_ScrXmlCaption, strtable, strTBCaption)
+      strTBField = "AcctID"
+      strCaptioncurr = clsXMLMessage.FnReadCaption(_ScrXmlCaption, strtable, strTBField)
       strValuecurr = objManip.FNReadResource("V031", strlang, "MSG")
       strmsgcurr = clsXMLMessage.FnAssgnMsgParam(strCaptioncurr, strValuecurr)
       StrErrMsg = objError.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", strmsgcurr, "")
@@ -94,16 +94,16 @@ Public Class BL_ReceiptNoModification
     Dim strValuecurr As String
     Dim strCaptioncurr As String
     Dim strmsgcurr As String
-    Dim strTBCaption As String
+    Dim strTBField As String
     Dim strtable As String
     Dim objError As New WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage
     If ObjDAL.IsBrPrdAcctID(UniqueId, strBrId, strPrdId, strID, intIDCode) Then
       strtable = "DEP_tDupCertDetl"
-      ' The caption follows intIDCode: 1 or 11 gives BrID, 2 or 22 gives PrdID, and 3 or 33 gives
-      ' AcctID. Any other code gives an empty caption name. The same code goes to the DAL, so both
+      ' The caption's field follows intIDCode: 1 or 11 gives BrID, 2 or 22 gives PrdID, and 3 or 33
+      ' gives AcctID. Any other code gives an empty field name. The same code goes to the DAL, so both
       ' sides must agree on it.
-      strTBCaption = IIf(intIDCode = 1 Or intIDCode = 11, "BrID", IIf(intIDCode = 2 Or intIDCode = 22, "PrdID", IIf(intIDCode = 3 Or intIDCode = 33, "AcctID", "")))
-      strCaptioncurr = clsXMLMessage.FnReadCaption(_ScrXmlCaption, strtable, strTBCaption)
+      strTBField = IIf(intIDCode = 1 Or intIDCode = 11, "BrID", IIf(intIDCode = 2 Or intIDCode = 22, "PrdID", IIf(intIDCode = 3 Or intIDCode = 33, "AcctID", "")))
+      strCaptioncurr = clsXMLMessage.FnReadCaption(_ScrXmlCaption, strtable, strTBField)
       strValuecurr = objManip.FNReadResource("V023", strlang, "MSG")
       strmsgcurr = clsXMLMessage.FnAssgnMsgParam(strCaptioncurr, strValuecurr)
       StrErrMsg = objError.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", strmsgcurr, "")
@@ -111,8 +111,8 @@ Public Class BL_ReceiptNoModification
       StrRet(1) = StrErrMsg
     Else
       strtable = "DEP_tDupCertDetl"
-      strTBCaption = IIf(intIDCode = 1 Or intIDCode = 11, "BrID", IIf(intIDCode = 2 Or intIDCode = 22, "PrdID", IIf(intIDCode = 3 Or intIDCode = 33, "AcctID", "")))
-      strCaptioncurr = clsXMLMessage.FnReadCaption(_ScrXmlCaption, strtable, strTBCaption)
+      strTBField = IIf(intIDCode = 1 Or intIDCode = 11, "BrID", IIf(intIDCode = 2 Or intIDCode = 22, "PrdID", IIf(intIDCode = 3 Or intIDCode = 33, "AcctID", "")))
+      strCaptioncurr = clsXMLMessage.FnReadCaption(_ScrXmlCaption, strtable, strTBField)
       strValuecurr = objManip.FNReadResource("V031", strlang, "MSG")
       strmsgcurr = clsXMLMessage.FnAssgnMsgParam(strCaptioncurr, strValuecurr)
       StrErrMsg = objError.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", strmsgcurr, "")
