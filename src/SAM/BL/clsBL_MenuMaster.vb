@@ -135,8 +135,8 @@ Public Class CLsBL_MenuMaster
     End Function
 
     ''' <summary>
-    ''' Existence is checked first. Approval is only queried for a found ID, so at most one of V002
-    ''' or P019 is returned.
+    ''' Existence is checked first. And does not short-circuit, so approval is queried even for an
+    ''' unknown ID, but P019 is only added for a found ID, so at most one of V002 or P019 is returned.
     ''' </summary>
     Public Function FuncApprovedMenuId(ByVal UniqueId As String, ByVal StrXml As String) As String()
         Dim isFound As Boolean

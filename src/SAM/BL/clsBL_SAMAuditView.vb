@@ -34,7 +34,7 @@ Public Class clsBL_SAMAuditView
     Private strcrtddt As String   'Variable Decalared to Store the value of created date
     Private intResult As Integer  'Variable Decalared to Store the result of data set
     Private struniqueid As String   'Variable Decalared to Unique Variables
-    Private _ScrXmlCaption As String   'Function to Execute Schema With Value
+    Private _ScrXmlCaption As String   'Variable to Store the screen's caption XML
     Private strMnuId As String     'Variable Decalared to Menu ID
     Private mode As String  'Variable to Pass the Operation
     Private strlang As String   'Variable to PAss Language Values
