@@ -141,7 +141,7 @@ Public Class BL_A_CTransferMapping_Add
         Dim strobj As String
         Dim ds, ds1, ds2 As DataSet
         ds = New DataSet
-        ArrErrMsg(0) = CStr(-1)
+        ArrErrMsg(0) = "-1"
         ' DataXml is parsed twice, because the first row of its TBLCONTROL table carries the grid
         ' as XML in OPGRD_GrdXml. A missing TBLCONTROL table, or one with no rows, throws here.
         ds = ObjTTdll.FnXMLToDS(DataXml, "")
@@ -165,7 +165,7 @@ Public Class BL_A_CTransferMapping_Add
                 strMsgParam = ObjTTdll.FNReadResource(strcode, strlang, "MSG")
                 Dim strMsg As String = clsXMLMessage.FnAssgnMsgParam(StrMsgTag, strMsgParam)
                 StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, strcode, "VALIDATION", strMsg, "")
-                ArrErrMsg(0) = CStr(0)
+                ArrErrMsg(0) = "0"
                 ArrErrMsg(1) = StrErrMsg
                 ' Stops at the first failing row, so each call appends at most one message and
                 ' later rows go unchecked.
@@ -187,7 +187,7 @@ Public Class BL_A_CTransferMapping_Add
                 strMsgParam = ObjTTdll.FNReadResource(strcode, strlang, "MSG")
                 Dim strMsg As String = clsXMLMessage.FnAssgnMsgParam(StrMsgTag, strMsgParam)
                 StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, strcode, "VALIDATION", strMsg, "")
-                ArrErrMsg(0) = CStr(0)
+                ArrErrMsg(0) = "0"
                 ArrErrMsg(1) = StrErrMsg
                 Exit For
 
@@ -210,7 +210,7 @@ Public Class BL_A_CTransferMapping_Add
         Dim strobj As String
         Dim ds, ds1, ds2 As DataSet
         ds = New DataSet
-        ArrErrMsg(0) = CStr(-1)
+        ArrErrMsg(0) = "-1"
         ds = ObjTTdll.FnXMLToDS(DataXml, "")
         ds = ObjTTdll.FnXMLToDS(ds.Tables("TBLCONTROL").Rows(0)("ChrgDetls_GrdXml"), "")
         ds.Tables(0).TableName = "SAM_tChrgBOLnk"
@@ -232,7 +232,7 @@ Public Class BL_A_CTransferMapping_Add
                 strMsgParam = ObjTTdll.FNReadResource(strcode, strlang, "MSG")
                 Dim strMsg As String = clsXMLMessage.FnAssgnMsgParam(StrMsgTag, strMsgParam)
                 StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, strcode, "VALIDATION", strMsg, "")
-                ArrErrMsg(0) = CStr(0)
+                ArrErrMsg(0) = "0"
                 ArrErrMsg(1) = StrErrMsg
                 Exit For
 
@@ -249,7 +249,7 @@ Public Class BL_A_CTransferMapping_Add
                 strMsgParam = ObjTTdll.FNReadResource(strcode, strlang, "MSG")
                 Dim strMsg As String = clsXMLMessage.FnAssgnMsgParam(StrMsgTag, strMsgParam)
                 StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, strcode, "VALIDATION", strMsg, "")
-                ArrErrMsg(0) = CStr(0)
+                ArrErrMsg(0) = "0"
                 ArrErrMsg(1) = StrErrMsg
                 Exit For
 
