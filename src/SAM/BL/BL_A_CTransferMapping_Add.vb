@@ -60,12 +60,12 @@ Public Class BL_A_CTransferMapping_Add
         Dim ArrErrMsg(0 To 2) As String
         Dim ObjBusinessLayer As New THEMEPROCBSFRW.FRW.TTDeveloper.StrManip
         Dim ObjTXMLMSg As New clsXMLMessage
-        Dim StrMsgParam, strcode, StrRet, Strgridname, strFieldName, StrMsgTag, StrFldName As String
+        Dim StrMsgParam, strcode, StrRet, Strgridname, strFieldName, StrMsgTag, StrTblName As String
         If ObjDAL.IsoperationID(UniqueId, OprtnID) Then
 
-            StrFldName = "SAM_tBusnsAcctTrfmapng"
+            StrTblName = "SAM_tBusnsAcctTrfmapng"
             strFieldName = "OprtnID"
-            StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrFldName, strFieldName)
+            StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTblName, strFieldName)
             StrMsgParam = ObjBusinessLayer.FNReadResource("V023", strlang, "MSG")
             Dim strMsg As String = clsXMLMessage.FnAssgnMsgParam(StrMsgTag, StrMsgParam)
             ' StrErrMsg is passed by value, so the appended text reaches the caller only through
@@ -76,9 +76,9 @@ Public Class BL_A_CTransferMapping_Add
 
         Else
 
-            StrFldName = "SAM_tBusnsAcctTrfmapng"
+            StrTblName = "SAM_tBusnsAcctTrfmapng"
             strFieldName = "OprtnID"
-            StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrFldName, strFieldName)
+            StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTblName, strFieldName)
             StrMsgParam = ObjBusinessLayer.FNReadResource("V031", strlang, "MSG")
             Dim strMsg As String = clsXMLMessage.FnAssgnMsgParam(StrMsgTag, StrMsgParam)
             StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", strMsg, "")
@@ -99,12 +99,12 @@ Public Class BL_A_CTransferMapping_Add
         Dim ArrErrMsg(0 To 2) As String
         Dim ObjBusinessLayer As New THEMEPROCBSFRW.FRW.TTDeveloper.StrManip
         Dim ObjTXMLMSg As New clsXMLMessage
-        Dim StrMsgParam, strcode, StrRet, Strgridname, strFieldName, StrMsgTag, StrFldName As String
+        Dim StrMsgParam, strcode, StrRet, Strgridname, strFieldName, StrMsgTag, StrTblName As String
         If ObjDAL.IsOpCOm(UniqueId, OprtnID) Then
 
-            StrFldName = "SAM_tBusnsAcctTrfmapng"
+            StrTblName = "SAM_tBusnsAcctTrfmapng"
             strFieldName = "OprtnID"
-            StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrFldName, strFieldName)
+            StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTblName, strFieldName)
             StrMsgParam = ObjBusinessLayer.FNReadResource("V023", strlang, "MSG")
             Dim strMsg As String = clsXMLMessage.FnAssgnMsgParam(StrMsgTag, StrMsgParam)
             StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", strMsg, "")
@@ -113,9 +113,9 @@ Public Class BL_A_CTransferMapping_Add
 
         Else
 
-            StrFldName = "SAM_tBusnsAcctTrfmapng"
+            StrTblName = "SAM_tBusnsAcctTrfmapng"
             strFieldName = "OprtnID"
-            StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrFldName, strFieldName)
+            StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTblName, strFieldName)
             StrMsgParam = ObjBusinessLayer.FNReadResource("V031", strlang, "MSG")
             Dim strMsg As String = clsXMLMessage.FnAssgnMsgParam(StrMsgTag, StrMsgParam)
             StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", strMsg, "")
@@ -158,9 +158,9 @@ Public Class BL_A_CTransferMapping_Add
                 strcode = "V031"
 
 
-                Dim str As String = "SAM_tBusnsAcctTrfMapng"
+                Dim strTblName As String = "SAM_tBusnsAcctTrfMapng"
                 strFieldName = "AllowedOprtnID"
-                StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, str, strFieldName)
+                StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTblName, strFieldName)
 
                 strMsgParam = ObjTTdll.FNReadResource(strcode, strlang, "MSG")
                 Dim strMsg As String = clsXMLMessage.FnAssgnMsgParam(StrMsgTag, strMsgParam)
@@ -180,9 +180,9 @@ Public Class BL_A_CTransferMapping_Add
 
                 ' The label comes from the operation master caption, so the message names the
                 ' header operation field rather than the grid column.
-                Dim str As String = "SAM_tBusnsOprtnMst"
+                Dim strTblName As String = "SAM_tBusnsOprtnMst"
                 strFieldName = "OprtnID"
-                StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, str, strFieldName)
+                StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTblName, strFieldName)
 
                 strMsgParam = ObjTTdll.FNReadResource(strcode, strlang, "MSG")
                 Dim strMsg As String = clsXMLMessage.FnAssgnMsgParam(StrMsgTag, strMsgParam)
@@ -225,9 +225,9 @@ Public Class BL_A_CTransferMapping_Add
                 strcode = "V031"
 
 
-                Dim str As String = "SAM_tChrgBOLnk"
+                Dim strTblName As String = "SAM_tChrgBOLnk"
                 strFieldName = "PrdID"
-                StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, str, strFieldName)
+                StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTblName, strFieldName)
 
                 strMsgParam = ObjTTdll.FNReadResource(strcode, strlang, "MSG")
                 Dim strMsg As String = clsXMLMessage.FnAssgnMsgParam(StrMsgTag, strMsgParam)
@@ -242,9 +242,9 @@ Public Class BL_A_CTransferMapping_Add
                 strcode = "V031"
 
 
-                Dim str As String = "SAM_tPrdChrgHdr"
+                Dim strTblName As String = "SAM_tPrdChrgHdr"
                 strFieldName = "PrdChrgID"
-                StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, str, strFieldName)
+                StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTblName, strFieldName)
 
                 strMsgParam = ObjTTdll.FNReadResource(strcode, strlang, "MSG")
                 Dim strMsg As String = clsXMLMessage.FnAssgnMsgParam(StrMsgTag, strMsgParam)
@@ -268,12 +268,12 @@ Public Class BL_A_CTransferMapping_Add
         Dim ArrErrMsg(0 To 2) As String
         Dim ObjBusinessLayer As New THEMEPROCBSFRW.FRW.TTDeveloper.StrManip
         Dim ObjTXMLMSg As New clsXMLMessage
-        Dim StrMsgParam, strcode, StrRet, Strgridname, strFieldName, StrMsgTag, StrFldName As String
+        Dim StrMsgParam, strcode, StrRet, Strgridname, strFieldName, StrMsgTag, StrTblName As String
         If ObjDAL.Isoperation(UniqueId, OprtnID) Then
 
-            StrFldName = "SAM_tBusnsAcctTrfmapng"
+            StrTblName = "SAM_tBusnsAcctTrfmapng"
             strFieldName = "OprtnID"
-            StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrFldName, strFieldName)
+            StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTblName, strFieldName)
             StrMsgParam = ObjBusinessLayer.FNReadResource("V023", strlang, "MSG")
             Dim strMsg As String = clsXMLMessage.FnAssgnMsgParam(StrMsgTag, StrMsgParam)
             StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", strMsg, "")
@@ -282,9 +282,9 @@ Public Class BL_A_CTransferMapping_Add
 
         Else
 
-            StrFldName = "SAM_tBusnsAcctTrfmapng"
+            StrTblName = "SAM_tBusnsAcctTrfmapng"
             strFieldName = "OprtnID"
-            StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrFldName, strFieldName)
+            StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTblName, strFieldName)
             StrMsgParam = ObjBusinessLayer.FNReadResource("V031", strlang, "MSG")
             Dim strMsg As String = clsXMLMessage.FnAssgnMsgParam(StrMsgTag, StrMsgParam)
             StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", strMsg, "")
@@ -302,12 +302,12 @@ Public Class BL_A_CTransferMapping_Add
         Dim ArrErrMsg(0 To 2) As String
         Dim ObjBusinessLayer As New THEMEPROCBSFRW.FRW.TTDeveloper.StrManip
         Dim ObjTXMLMSg As New clsXMLMessage
-        Dim StrMsgParam, strcode, StrRet, Strgridname, strFieldName, StrMsgTag, StrFldName As String
+        Dim StrMsgParam, strcode, StrRet, Strgridname, strFieldName, StrMsgTag, StrTblName As String
         If ObjDAL.IsoperationIDExists(UniqueId, OprtnID) Then
 
-            StrFldName = "SAM_tBusnsAcctTrfmapng"
+            StrTblName = "SAM_tBusnsAcctTrfmapng"
             strFieldName = "OprtnID"
-            StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrFldName, strFieldName)
+            StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTblName, strFieldName)
             StrMsgParam = ObjBusinessLayer.FNReadResource("V023", strlang, "MSG")
             Dim strMsg As String = clsXMLMessage.FnAssgnMsgParam(StrMsgTag, StrMsgParam)
             StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", strMsg, "")
@@ -316,9 +316,9 @@ Public Class BL_A_CTransferMapping_Add
 
         Else
 
-            StrFldName = "SAM_tBusnsAcctTrfmapng"
+            StrTblName = "SAM_tBusnsAcctTrfmapng"
             strFieldName = "OprtnID"
-            StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrFldName, strFieldName)
+            StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTblName, strFieldName)
             StrMsgParam = ObjBusinessLayer.FNReadResource("V031", strlang, "MSG")
             Dim strMsg As String = clsXMLMessage.FnAssgnMsgParam(StrMsgTag, StrMsgParam)
             StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", strMsg, "")
@@ -336,12 +336,12 @@ Public Class BL_A_CTransferMapping_Add
         Dim ArrErrMsg(0 To 2) As String
         Dim ObjBusinessLayer As New THEMEPROCBSFRW.FRW.TTDeveloper.StrManip
         Dim ObjTXMLMSg As New clsXMLMessage
-        Dim StrMsgParam, strcode, StrRet, Strgridname, strFieldName, StrMsgTag, StrFldName As String
+        Dim StrMsgParam, strcode, StrRet, Strgridname, strFieldName, StrMsgTag, StrTblName As String
         If ObjDAL.IsOperationCheck(UniqueId, OprtnID) Then
 
-            StrFldName = "SAM_tBusnsAcctTrfmapng"
+            StrTblName = "SAM_tBusnsAcctTrfmapng"
             strFieldName = "OprtnID"
-            StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrFldName, strFieldName)
+            StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTblName, strFieldName)
             StrMsgParam = ObjBusinessLayer.FNReadResource("V023", strlang, "MSG")
             Dim strMsg As String = clsXMLMessage.FnAssgnMsgParam(StrMsgTag, StrMsgParam)
             StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", strMsg, "")
@@ -350,9 +350,9 @@ Public Class BL_A_CTransferMapping_Add
 
         Else
 
-            StrFldName = "SAM_tBusnsAcctTrfmapng"
+            StrTblName = "SAM_tBusnsAcctTrfmapng"
             strFieldName = "OprtnID"
-            StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrFldName, strFieldName)
+            StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTblName, strFieldName)
             StrMsgParam = ObjBusinessLayer.FNReadResource("V031", strlang, "MSG")
             Dim strMsg As String = clsXMLMessage.FnAssgnMsgParam(StrMsgTag, StrMsgParam)
             StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", strMsg, "")
@@ -369,12 +369,12 @@ Public Class BL_A_CTransferMapping_Add
         Dim ArrErrMsg(0 To 2) As String
         Dim ObjBusinessLayer As New THEMEPROCBSFRW.FRW.TTDeveloper.StrManip
         Dim ObjTXMLMSg As New clsXMLMessage
-        Dim StrMsgParam, strcode, StrRet, Strgridname, strFieldName, StrMsgTag, StrFldName As String
+        Dim StrMsgParam, strcode, StrRet, Strgridname, strFieldName, StrMsgTag, StrTblName As String
         If ObjDAL.IsoperationIDValid(UniqueId, OprtnID) Then
 
-            StrFldName = "SAM_tBusnsAcctTrfmapng"
+            StrTblName = "SAM_tBusnsAcctTrfmapng"
             strFieldName = "OprtnID"
-            StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrFldName, strFieldName)
+            StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTblName, strFieldName)
             StrMsgParam = ObjBusinessLayer.FNReadResource("V023", strlang, "MSG")
             Dim strMsg As String = clsXMLMessage.FnAssgnMsgParam(StrMsgTag, StrMsgParam)
             StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", strMsg, "")
@@ -383,9 +383,9 @@ Public Class BL_A_CTransferMapping_Add
 
         Else
 
-            StrFldName = "SAM_tBusnsAcctTrfmapng"
+            StrTblName = "SAM_tBusnsAcctTrfmapng"
             strFieldName = "OprtnID"
-            StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrFldName, strFieldName)
+            StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTblName, strFieldName)
             StrMsgParam = ObjBusinessLayer.FNReadResource("V031", strlang, "MSG")
             Dim strMsg As String = clsXMLMessage.FnAssgnMsgParam(StrMsgTag, StrMsgParam)
             StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", strMsg, "")
