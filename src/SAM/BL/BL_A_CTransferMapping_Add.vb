@@ -60,14 +60,14 @@ Public Class BL_A_CTransferMapping_Add
         Dim ArrErrMsg(0 To 2) As String
         Dim ObjBusinessLayer As New THEMEPROCBSFRW.FRW.TTDeveloper.StrManip
         Dim ObjTXMLMSg As New clsXMLMessage
-        Dim StrMsgParam, strcode, StrRet, Strgridname, strFieldName, StrMsgTag, StrTblName As String
+        Dim StrMsgText, strcode, StrRet, Strgridname, strFieldName, StrMsgTag, StrTblName As String
         If ObjDAL.IsoperationID(UniqueId, OprtnID) Then
 
             StrTblName = "SAM_tBusnsAcctTrfmapng"
             strFieldName = "OprtnID"
             StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTblName, strFieldName)
-            StrMsgParam = ObjBusinessLayer.FNReadResource("V023", strlang, "MSG")
-            Dim strMsg As String = clsXMLMessage.FnAssgnMsgParam(StrMsgTag, StrMsgParam)
+            StrMsgText = ObjBusinessLayer.FNReadResource("V023", strlang, "MSG")
+            Dim strMsg As String = clsXMLMessage.FnAssgnMsgParam(StrMsgTag, StrMsgText)
             ' StrErrMsg is passed by value, so the appended text reaches the caller only through
             ' slot 1.
             StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", strMsg, "")
@@ -79,8 +79,8 @@ Public Class BL_A_CTransferMapping_Add
             StrTblName = "SAM_tBusnsAcctTrfmapng"
             strFieldName = "OprtnID"
             StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTblName, strFieldName)
-            StrMsgParam = ObjBusinessLayer.FNReadResource("V031", strlang, "MSG")
-            Dim strMsg As String = clsXMLMessage.FnAssgnMsgParam(StrMsgTag, StrMsgParam)
+            StrMsgText = ObjBusinessLayer.FNReadResource("V031", strlang, "MSG")
+            Dim strMsg As String = clsXMLMessage.FnAssgnMsgParam(StrMsgTag, StrMsgText)
             StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", strMsg, "")
             ArrErrMsg(0) = "0"
             ArrErrMsg(1) = StrErrMsg
@@ -99,14 +99,14 @@ Public Class BL_A_CTransferMapping_Add
         Dim ArrErrMsg(0 To 2) As String
         Dim ObjBusinessLayer As New THEMEPROCBSFRW.FRW.TTDeveloper.StrManip
         Dim ObjTXMLMSg As New clsXMLMessage
-        Dim StrMsgParam, strcode, StrRet, Strgridname, strFieldName, StrMsgTag, StrTblName As String
+        Dim StrMsgText, strcode, StrRet, Strgridname, strFieldName, StrMsgTag, StrTblName As String
         If ObjDAL.IsOpCOm(UniqueId, OprtnID) Then
 
             StrTblName = "SAM_tBusnsAcctTrfmapng"
             strFieldName = "OprtnID"
             StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTblName, strFieldName)
-            StrMsgParam = ObjBusinessLayer.FNReadResource("V023", strlang, "MSG")
-            Dim strMsg As String = clsXMLMessage.FnAssgnMsgParam(StrMsgTag, StrMsgParam)
+            StrMsgText = ObjBusinessLayer.FNReadResource("V023", strlang, "MSG")
+            Dim strMsg As String = clsXMLMessage.FnAssgnMsgParam(StrMsgTag, StrMsgText)
             StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", strMsg, "")
             ArrErrMsg(0) = "-1"
             ArrErrMsg(1) = StrErrMsg
@@ -116,8 +116,8 @@ Public Class BL_A_CTransferMapping_Add
             StrTblName = "SAM_tBusnsAcctTrfmapng"
             strFieldName = "OprtnID"
             StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTblName, strFieldName)
-            StrMsgParam = ObjBusinessLayer.FNReadResource("V031", strlang, "MSG")
-            Dim strMsg As String = clsXMLMessage.FnAssgnMsgParam(StrMsgTag, StrMsgParam)
+            StrMsgText = ObjBusinessLayer.FNReadResource("V031", strlang, "MSG")
+            Dim strMsg As String = clsXMLMessage.FnAssgnMsgParam(StrMsgTag, StrMsgText)
             StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", strMsg, "")
             ArrErrMsg(0) = "0"
             ArrErrMsg(1) = StrErrMsg
@@ -147,7 +147,7 @@ Public Class BL_A_CTransferMapping_Add
         ds = ObjTTdll.FnXMLToDS(DataXml, "")
         ds = ObjTTdll.FnXMLToDS(ds.Tables("TBLCONTROL").Rows(0)("OPGRD_GrdXml"), "")
         ds.Tables(0).TableName = "SAM_tBusnsAcctTrfMapng"
-        Dim strMsgParam, strcode, strFieldName, strRet, Strgridname, StrMsgTag As String
+        Dim strMsgText, strcode, strFieldName, strRet, Strgridname, StrMsgTag As String
         For i As Integer = 0 To ds.Tables(0).Rows.Count - 1
             ' CStr throws on a DBNull cell, so every row needs an AllowedOprtnID value.
             strOprtnID = CStr(ds.Tables(0).Rows(i)("AllowedOprtnID"))
@@ -162,8 +162,8 @@ Public Class BL_A_CTransferMapping_Add
                 strFieldName = "AllowedOprtnID"
                 StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTblName, strFieldName)
 
-                strMsgParam = ObjTTdll.FNReadResource(strcode, strlang, "MSG")
-                Dim strMsg As String = clsXMLMessage.FnAssgnMsgParam(StrMsgTag, strMsgParam)
+                strMsgText = ObjTTdll.FNReadResource(strcode, strlang, "MSG")
+                Dim strMsg As String = clsXMLMessage.FnAssgnMsgParam(StrMsgTag, strMsgText)
                 StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, strcode, "VALIDATION", strMsg, "")
                 ArrErrMsg(0) = "0"
                 ArrErrMsg(1) = StrErrMsg
@@ -184,8 +184,8 @@ Public Class BL_A_CTransferMapping_Add
                 strFieldName = "OprtnID"
                 StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTblName, strFieldName)
 
-                strMsgParam = ObjTTdll.FNReadResource(strcode, strlang, "MSG")
-                Dim strMsg As String = clsXMLMessage.FnAssgnMsgParam(StrMsgTag, strMsgParam)
+                strMsgText = ObjTTdll.FNReadResource(strcode, strlang, "MSG")
+                Dim strMsg As String = clsXMLMessage.FnAssgnMsgParam(StrMsgTag, strMsgText)
                 StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, strcode, "VALIDATION", strMsg, "")
                 ArrErrMsg(0) = "0"
                 ArrErrMsg(1) = StrErrMsg
@@ -214,7 +214,7 @@ Public Class BL_A_CTransferMapping_Add
         ds = ObjTTdll.FnXMLToDS(DataXml, "")
         ds = ObjTTdll.FnXMLToDS(ds.Tables("TBLCONTROL").Rows(0)("ChrgDetls_GrdXml"), "")
         ds.Tables(0).TableName = "SAM_tChrgBOLnk"
-        Dim strMsgParam, strcode, strFieldName, strRet, Strgridname, StrMsgTag As String
+        Dim strMsgText, strcode, strFieldName, strRet, Strgridname, StrMsgTag As String
         For i As Integer = 0 To ds.Tables(0).Rows.Count - 1
             strPrdId = CStr(ds.Tables(0).Rows(i)("PrdID"))
             ' Both cells are read before either check runs. A DBNull in either column throws, even
@@ -229,8 +229,8 @@ Public Class BL_A_CTransferMapping_Add
                 strFieldName = "PrdID"
                 StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTblName, strFieldName)
 
-                strMsgParam = ObjTTdll.FNReadResource(strcode, strlang, "MSG")
-                Dim strMsg As String = clsXMLMessage.FnAssgnMsgParam(StrMsgTag, strMsgParam)
+                strMsgText = ObjTTdll.FNReadResource(strcode, strlang, "MSG")
+                Dim strMsg As String = clsXMLMessage.FnAssgnMsgParam(StrMsgTag, strMsgText)
                 StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, strcode, "VALIDATION", strMsg, "")
                 ArrErrMsg(0) = "0"
                 ArrErrMsg(1) = StrErrMsg
@@ -246,8 +246,8 @@ Public Class BL_A_CTransferMapping_Add
                 strFieldName = "PrdChrgID"
                 StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTblName, strFieldName)
 
-                strMsgParam = ObjTTdll.FNReadResource(strcode, strlang, "MSG")
-                Dim strMsg As String = clsXMLMessage.FnAssgnMsgParam(StrMsgTag, strMsgParam)
+                strMsgText = ObjTTdll.FNReadResource(strcode, strlang, "MSG")
+                Dim strMsg As String = clsXMLMessage.FnAssgnMsgParam(StrMsgTag, strMsgText)
                 StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, strcode, "VALIDATION", strMsg, "")
                 ArrErrMsg(0) = "0"
                 ArrErrMsg(1) = StrErrMsg
@@ -268,14 +268,14 @@ Public Class BL_A_CTransferMapping_Add
         Dim ArrErrMsg(0 To 2) As String
         Dim ObjBusinessLayer As New THEMEPROCBSFRW.FRW.TTDeveloper.StrManip
         Dim ObjTXMLMSg As New clsXMLMessage
-        Dim StrMsgParam, strcode, StrRet, Strgridname, strFieldName, StrMsgTag, StrTblName As String
+        Dim StrMsgText, strcode, StrRet, Strgridname, strFieldName, StrMsgTag, StrTblName As String
         If ObjDAL.Isoperation(UniqueId, OprtnID) Then
 
             StrTblName = "SAM_tBusnsAcctTrfmapng"
             strFieldName = "OprtnID"
             StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTblName, strFieldName)
-            StrMsgParam = ObjBusinessLayer.FNReadResource("V023", strlang, "MSG")
-            Dim strMsg As String = clsXMLMessage.FnAssgnMsgParam(StrMsgTag, StrMsgParam)
+            StrMsgText = ObjBusinessLayer.FNReadResource("V023", strlang, "MSG")
+            Dim strMsg As String = clsXMLMessage.FnAssgnMsgParam(StrMsgTag, StrMsgText)
             StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", strMsg, "")
             ArrErrMsg(0) = "-1"
             ArrErrMsg(1) = StrErrMsg
@@ -285,8 +285,8 @@ Public Class BL_A_CTransferMapping_Add
             StrTblName = "SAM_tBusnsAcctTrfmapng"
             strFieldName = "OprtnID"
             StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTblName, strFieldName)
-            StrMsgParam = ObjBusinessLayer.FNReadResource("V031", strlang, "MSG")
-            Dim strMsg As String = clsXMLMessage.FnAssgnMsgParam(StrMsgTag, StrMsgParam)
+            StrMsgText = ObjBusinessLayer.FNReadResource("V031", strlang, "MSG")
+            Dim strMsg As String = clsXMLMessage.FnAssgnMsgParam(StrMsgTag, StrMsgText)
             StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", strMsg, "")
             ArrErrMsg(0) = "0"
             ArrErrMsg(1) = StrErrMsg
@@ -302,14 +302,14 @@ Public Class BL_A_CTransferMapping_Add
         Dim ArrErrMsg(0 To 2) As String
         Dim ObjBusinessLayer As New THEMEPROCBSFRW.FRW.TTDeveloper.StrManip
         Dim ObjTXMLMSg As New clsXMLMessage
-        Dim StrMsgParam, strcode, StrRet, Strgridname, strFieldName, StrMsgTag, StrTblName As String
+        Dim StrMsgText, strcode, StrRet, Strgridname, strFieldName, StrMsgTag, StrTblName As String
         If ObjDAL.IsoperationIDExists(UniqueId, OprtnID) Then
 
             StrTblName = "SAM_tBusnsAcctTrfmapng"
             strFieldName = "OprtnID"
             StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTblName, strFieldName)
-            StrMsgParam = ObjBusinessLayer.FNReadResource("V023", strlang, "MSG")
-            Dim strMsg As String = clsXMLMessage.FnAssgnMsgParam(StrMsgTag, StrMsgParam)
+            StrMsgText = ObjBusinessLayer.FNReadResource("V023", strlang, "MSG")
+            Dim strMsg As String = clsXMLMessage.FnAssgnMsgParam(StrMsgTag, StrMsgText)
             StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", strMsg, "")
             ArrErrMsg(0) = "-1"
             ArrErrMsg(1) = StrErrMsg
@@ -319,8 +319,8 @@ Public Class BL_A_CTransferMapping_Add
             StrTblName = "SAM_tBusnsAcctTrfmapng"
             strFieldName = "OprtnID"
             StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTblName, strFieldName)
-            StrMsgParam = ObjBusinessLayer.FNReadResource("V031", strlang, "MSG")
-            Dim strMsg As String = clsXMLMessage.FnAssgnMsgParam(StrMsgTag, StrMsgParam)
+            StrMsgText = ObjBusinessLayer.FNReadResource("V031", strlang, "MSG")
+            Dim strMsg As String = clsXMLMessage.FnAssgnMsgParam(StrMsgTag, StrMsgText)
             StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", strMsg, "")
             ArrErrMsg(0) = "0"
             ArrErrMsg(1) = StrErrMsg
@@ -336,14 +336,14 @@ Public Class BL_A_CTransferMapping_Add
         Dim ArrErrMsg(0 To 2) As String
         Dim ObjBusinessLayer As New THEMEPROCBSFRW.FRW.TTDeveloper.StrManip
         Dim ObjTXMLMSg As New clsXMLMessage
-        Dim StrMsgParam, strcode, StrRet, Strgridname, strFieldName, StrMsgTag, StrTblName As String
+        Dim StrMsgText, strcode, StrRet, Strgridname, strFieldName, StrMsgTag, StrTblName As String
         If ObjDAL.IsOperationCheck(UniqueId, OprtnID) Then
 
             StrTblName = "SAM_tBusnsAcctTrfmapng"
             strFieldName = "OprtnID"
             StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTblName, strFieldName)
-            StrMsgParam = ObjBusinessLayer.FNReadResource("V023", strlang, "MSG")
-            Dim strMsg As String = clsXMLMessage.FnAssgnMsgParam(StrMsgTag, StrMsgParam)
+            StrMsgText = ObjBusinessLayer.FNReadResource("V023", strlang, "MSG")
+            Dim strMsg As String = clsXMLMessage.FnAssgnMsgParam(StrMsgTag, StrMsgText)
             StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", strMsg, "")
             ArrErrMsg(0) = "-1"
             ArrErrMsg(1) = StrErrMsg
@@ -353,8 +353,8 @@ Public Class BL_A_CTransferMapping_Add
             StrTblName = "SAM_tBusnsAcctTrfmapng"
             strFieldName = "OprtnID"
             StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTblName, strFieldName)
-            StrMsgParam = ObjBusinessLayer.FNReadResource("V031", strlang, "MSG")
-            Dim strMsg As String = clsXMLMessage.FnAssgnMsgParam(StrMsgTag, StrMsgParam)
+            StrMsgText = ObjBusinessLayer.FNReadResource("V031", strlang, "MSG")
+            Dim strMsg As String = clsXMLMessage.FnAssgnMsgParam(StrMsgTag, StrMsgText)
             StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", strMsg, "")
             ArrErrMsg(0) = "0"
             ArrErrMsg(1) = StrErrMsg
@@ -369,14 +369,14 @@ Public Class BL_A_CTransferMapping_Add
         Dim ArrErrMsg(0 To 2) As String
         Dim ObjBusinessLayer As New THEMEPROCBSFRW.FRW.TTDeveloper.StrManip
         Dim ObjTXMLMSg As New clsXMLMessage
-        Dim StrMsgParam, strcode, StrRet, Strgridname, strFieldName, StrMsgTag, StrTblName As String
+        Dim StrMsgText, strcode, StrRet, Strgridname, strFieldName, StrMsgTag, StrTblName As String
         If ObjDAL.IsoperationIDValid(UniqueId, OprtnID) Then
 
             StrTblName = "SAM_tBusnsAcctTrfmapng"
             strFieldName = "OprtnID"
             StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTblName, strFieldName)
-            StrMsgParam = ObjBusinessLayer.FNReadResource("V023", strlang, "MSG")
-            Dim strMsg As String = clsXMLMessage.FnAssgnMsgParam(StrMsgTag, StrMsgParam)
+            StrMsgText = ObjBusinessLayer.FNReadResource("V023", strlang, "MSG")
+            Dim strMsg As String = clsXMLMessage.FnAssgnMsgParam(StrMsgTag, StrMsgText)
             StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", strMsg, "")
             ArrErrMsg(0) = "-1"
             ArrErrMsg(1) = StrErrMsg
@@ -386,8 +386,8 @@ Public Class BL_A_CTransferMapping_Add
             StrTblName = "SAM_tBusnsAcctTrfmapng"
             strFieldName = "OprtnID"
             StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTblName, strFieldName)
-            StrMsgParam = ObjBusinessLayer.FNReadResource("V031", strlang, "MSG")
-            Dim strMsg As String = clsXMLMessage.FnAssgnMsgParam(StrMsgTag, StrMsgParam)
+            StrMsgText = ObjBusinessLayer.FNReadResource("V031", strlang, "MSG")
+            Dim strMsg As String = clsXMLMessage.FnAssgnMsgParam(StrMsgTag, StrMsgText)
             StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", strMsg, "")
             ArrErrMsg(0) = "0"
             ArrErrMsg(1) = StrErrMsg
