@@ -67,10 +67,9 @@ Public Class BL_A_CTransferMapping_Add
             strFieldName = "OprtnID"
             StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTblName, strFieldName)
             StrMsgText = ObjBusinessLayer.FNReadResource("V023", strlang, "MSG")
-            Dim strMsg As String = clsXMLMessage.FnAssgnMsgParam(StrMsgTag, StrMsgText)
             ' StrErrMsg is passed by value, so the appended text reaches the caller only through
             ' slot 1.
-            StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", strMsg, "")
+            StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", clsXMLMessage.FnAssgnMsgParam(StrMsgTag, StrMsgText), "")
             ArrErrMsg(0) = "-1"
             ArrErrMsg(1) = StrErrMsg
 
@@ -80,8 +79,7 @@ Public Class BL_A_CTransferMapping_Add
             strFieldName = "OprtnID"
             StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTblName, strFieldName)
             StrMsgText = ObjBusinessLayer.FNReadResource("V031", strlang, "MSG")
-            Dim strMsg As String = clsXMLMessage.FnAssgnMsgParam(StrMsgTag, StrMsgText)
-            StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", strMsg, "")
+            StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", clsXMLMessage.FnAssgnMsgParam(StrMsgTag, StrMsgText), "")
             ArrErrMsg(0) = "0"
             ArrErrMsg(1) = StrErrMsg
 
@@ -106,8 +104,7 @@ Public Class BL_A_CTransferMapping_Add
             strFieldName = "OprtnID"
             StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTblName, strFieldName)
             StrMsgText = ObjBusinessLayer.FNReadResource("V023", strlang, "MSG")
-            Dim strMsg As String = clsXMLMessage.FnAssgnMsgParam(StrMsgTag, StrMsgText)
-            StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", strMsg, "")
+            StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", clsXMLMessage.FnAssgnMsgParam(StrMsgTag, StrMsgText), "")
             ArrErrMsg(0) = "-1"
             ArrErrMsg(1) = StrErrMsg
 
@@ -117,8 +114,7 @@ Public Class BL_A_CTransferMapping_Add
             strFieldName = "OprtnID"
             StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTblName, strFieldName)
             StrMsgText = ObjBusinessLayer.FNReadResource("V031", strlang, "MSG")
-            Dim strMsg As String = clsXMLMessage.FnAssgnMsgParam(StrMsgTag, StrMsgText)
-            StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", strMsg, "")
+            StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", clsXMLMessage.FnAssgnMsgParam(StrMsgTag, StrMsgText), "")
             ArrErrMsg(0) = "0"
             ArrErrMsg(1) = StrErrMsg
 
@@ -163,8 +159,7 @@ Public Class BL_A_CTransferMapping_Add
                 StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTblName, strFieldName)
 
                 strMsgText = ObjTTdll.FNReadResource(strcode, strlang, "MSG")
-                Dim strMsg As String = clsXMLMessage.FnAssgnMsgParam(StrMsgTag, strMsgText)
-                StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, strcode, "VALIDATION", strMsg, "")
+                StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, strcode, "VALIDATION", clsXMLMessage.FnAssgnMsgParam(StrMsgTag, strMsgText), "")
                 ArrErrMsg(0) = "0"
                 ArrErrMsg(1) = StrErrMsg
                 ' Stops at the first failing row, so each call appends at most one message and
@@ -185,8 +180,7 @@ Public Class BL_A_CTransferMapping_Add
                 StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTblName, strFieldName)
 
                 strMsgText = ObjTTdll.FNReadResource(strcode, strlang, "MSG")
-                Dim strMsg As String = clsXMLMessage.FnAssgnMsgParam(StrMsgTag, strMsgText)
-                StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, strcode, "VALIDATION", strMsg, "")
+                StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, strcode, "VALIDATION", clsXMLMessage.FnAssgnMsgParam(StrMsgTag, strMsgText), "")
                 ArrErrMsg(0) = "0"
                 ArrErrMsg(1) = StrErrMsg
                 Exit For
@@ -230,8 +224,7 @@ Public Class BL_A_CTransferMapping_Add
                 StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTblName, strFieldName)
 
                 strMsgText = ObjTTdll.FNReadResource(strcode, strlang, "MSG")
-                Dim strMsg As String = clsXMLMessage.FnAssgnMsgParam(StrMsgTag, strMsgText)
-                StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, strcode, "VALIDATION", strMsg, "")
+                StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, strcode, "VALIDATION", clsXMLMessage.FnAssgnMsgParam(StrMsgTag, strMsgText), "")
                 ArrErrMsg(0) = "0"
                 ArrErrMsg(1) = StrErrMsg
                 Exit For
@@ -247,8 +240,7 @@ Public Class BL_A_CTransferMapping_Add
                 StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTblName, strFieldName)
 
                 strMsgText = ObjTTdll.FNReadResource(strcode, strlang, "MSG")
-                Dim strMsg As String = clsXMLMessage.FnAssgnMsgParam(StrMsgTag, strMsgText)
-                StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, strcode, "VALIDATION", strMsg, "")
+                StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, strcode, "VALIDATION", clsXMLMessage.FnAssgnMsgParam(StrMsgTag, strMsgText), "")
                 ArrErrMsg(0) = "0"
                 ArrErrMsg(1) = StrErrMsg
                 Exit For
@@ -275,8 +267,7 @@ Public Class BL_A_CTransferMapping_Add
             strFieldName = "OprtnID"
             StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTblName, strFieldName)
             StrMsgText = ObjBusinessLayer.FNReadResource("V023", strlang, "MSG")
-            Dim strMsg As String = clsXMLMessage.FnAssgnMsgParam(StrMsgTag, StrMsgText)
-            StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", strMsg, "")
+            StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", clsXMLMessage.FnAssgnMsgParam(StrMsgTag, StrMsgText), "")
             ArrErrMsg(0) = "-1"
             ArrErrMsg(1) = StrErrMsg
 
@@ -286,8 +277,7 @@ Public Class BL_A_CTransferMapping_Add
             strFieldName = "OprtnID"
             StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTblName, strFieldName)
             StrMsgText = ObjBusinessLayer.FNReadResource("V031", strlang, "MSG")
-            Dim strMsg As String = clsXMLMessage.FnAssgnMsgParam(StrMsgTag, StrMsgText)
-            StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", strMsg, "")
+            StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", clsXMLMessage.FnAssgnMsgParam(StrMsgTag, StrMsgText), "")
             ArrErrMsg(0) = "0"
             ArrErrMsg(1) = StrErrMsg
 
@@ -309,8 +299,7 @@ Public Class BL_A_CTransferMapping_Add
             strFieldName = "OprtnID"
             StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTblName, strFieldName)
             StrMsgText = ObjBusinessLayer.FNReadResource("V023", strlang, "MSG")
-            Dim strMsg As String = clsXMLMessage.FnAssgnMsgParam(StrMsgTag, StrMsgText)
-            StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", strMsg, "")
+            StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", clsXMLMessage.FnAssgnMsgParam(StrMsgTag, StrMsgText), "")
             ArrErrMsg(0) = "-1"
             ArrErrMsg(1) = StrErrMsg
 
@@ -320,8 +309,7 @@ Public Class BL_A_CTransferMapping_Add
             strFieldName = "OprtnID"
             StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTblName, strFieldName)
             StrMsgText = ObjBusinessLayer.FNReadResource("V031", strlang, "MSG")
-            Dim strMsg As String = clsXMLMessage.FnAssgnMsgParam(StrMsgTag, StrMsgText)
-            StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", strMsg, "")
+            StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", clsXMLMessage.FnAssgnMsgParam(StrMsgTag, StrMsgText), "")
             ArrErrMsg(0) = "0"
             ArrErrMsg(1) = StrErrMsg
 
@@ -343,8 +331,7 @@ Public Class BL_A_CTransferMapping_Add
             strFieldName = "OprtnID"
             StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTblName, strFieldName)
             StrMsgText = ObjBusinessLayer.FNReadResource("V023", strlang, "MSG")
-            Dim strMsg As String = clsXMLMessage.FnAssgnMsgParam(StrMsgTag, StrMsgText)
-            StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", strMsg, "")
+            StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", clsXMLMessage.FnAssgnMsgParam(StrMsgTag, StrMsgText), "")
             ArrErrMsg(0) = "-1"
             ArrErrMsg(1) = StrErrMsg
 
@@ -354,8 +341,7 @@ Public Class BL_A_CTransferMapping_Add
             strFieldName = "OprtnID"
             StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTblName, strFieldName)
             StrMsgText = ObjBusinessLayer.FNReadResource("V031", strlang, "MSG")
-            Dim strMsg As String = clsXMLMessage.FnAssgnMsgParam(StrMsgTag, StrMsgText)
-            StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", strMsg, "")
+            StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", clsXMLMessage.FnAssgnMsgParam(StrMsgTag, StrMsgText), "")
             ArrErrMsg(0) = "0"
             ArrErrMsg(1) = StrErrMsg
 
@@ -376,8 +362,7 @@ Public Class BL_A_CTransferMapping_Add
             strFieldName = "OprtnID"
             StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTblName, strFieldName)
             StrMsgText = ObjBusinessLayer.FNReadResource("V023", strlang, "MSG")
-            Dim strMsg As String = clsXMLMessage.FnAssgnMsgParam(StrMsgTag, StrMsgText)
-            StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", strMsg, "")
+            StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", clsXMLMessage.FnAssgnMsgParam(StrMsgTag, StrMsgText), "")
             ArrErrMsg(0) = "-1"
             ArrErrMsg(1) = StrErrMsg
 
@@ -387,8 +372,7 @@ Public Class BL_A_CTransferMapping_Add
             strFieldName = "OprtnID"
             StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTblName, strFieldName)
             StrMsgText = ObjBusinessLayer.FNReadResource("V031", strlang, "MSG")
-            Dim strMsg As String = clsXMLMessage.FnAssgnMsgParam(StrMsgTag, StrMsgText)
-            StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", strMsg, "")
+            StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", clsXMLMessage.FnAssgnMsgParam(StrMsgTag, StrMsgText), "")
             ArrErrMsg(0) = "0"
             ArrErrMsg(1) = StrErrMsg
 
