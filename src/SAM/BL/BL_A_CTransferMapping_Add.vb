@@ -133,7 +133,6 @@ Public Class BL_A_CTransferMapping_Add
         Dim ObjTTdll As New THEMEPROCBSFRW.FRW.TTDeveloper.StrManip
         Dim strOprtnID As String
         Dim ObjTXMLMSg As New clsXMLMessage
-        Dim blnresult As Boolean = True
         Dim strobj As String
         Dim ds, ds1, ds2 As DataSet
         ds = New DataSet
@@ -200,7 +199,6 @@ Public Class BL_A_CTransferMapping_Add
         Dim ObjTTdll As New THEMEPROCBSFRW.FRW.TTDeveloper.StrManip
         Dim strPrdId, strPrdchrgID As String
         Dim ObjTXMLMSg As New clsXMLMessage
-        Dim blnresult As Boolean = True
         Dim strobj As String
         Dim ds, ds1, ds2 As DataSet
         ds = New DataSet
