@@ -31,7 +31,7 @@ Public Class clsBL_BusOprMaster
     Dim strMnuId As String
     Dim mode As String
     Dim strlang As String
-    Dim strscreenxml As String
+    Dim strgridid As String
     Dim dsxml As DataSet
     Dim strid As String
     Dim intA As Integer
@@ -268,8 +268,8 @@ Public Class clsBL_BusOprMaster
             strid = ds.Tables(1).Rows(0)("OperationDetails")
             dsxml = objTDll.FnXMLToDS(strid, "")
             For intA = 0 To dsxml.Tables(0).Rows.Count - 1
-                strscreenxml = dsxml.Tables(0).Rows(intA)("GLHeadId")
-                arrPar = objdalcom.Fn_sChkValidGLHead(struniqueid, strscreenxml)
+                strgridid = dsxml.Tables(0).Rows(intA)("GLHeadId")
+                arrPar = objdalcom.Fn_sChkValidGLHead(struniqueid, strgridid)
                 ' One V009 message is added per failing row, not one per call.
                 If arrPar(0) = "0" Then
                     _msg = objttdev.FNReadResource("V009", strlang, "MSG")
@@ -282,8 +282,8 @@ Public Class clsBL_BusOprMaster
             strid = ds.Tables(1).Rows(0)("OperationDetails")
             dsxml = objTDll.FnXMLToDS(strid, "")
             For intA = 0 To dsxml.Tables(0).Rows.Count - 1
-                strscreenxml = dsxml.Tables(0).Rows(intA)("OptnTypeId")
-                arrPar = objdalcom.Fn_sChkValidOptnTy(struniqueid, strscreenxml)
+                strgridid = dsxml.Tables(0).Rows(intA)("OptnTypeId")
+                arrPar = objdalcom.Fn_sChkValidOptnTy(struniqueid, strgridid)
                 If arrPar(0) = "0" Then
                     _msg = objttdev.FNReadResource("V010", strlang, "MSG")
                     strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V010", "VALIDATION", _msg, "")
@@ -295,8 +295,8 @@ Public Class clsBL_BusOprMaster
             strid = ds.Tables(1).Rows(0)("SettlementDetails")
             dsxml = objTDll.FnXMLToDS(strid, "")
             For intA = 0 To dsxml.Tables(0).Rows.Count - 1
-                strscreenxml = dsxml.Tables(0).Rows(intA)("SetlmntId")
-                arrPar = objdalcom.Fn_sChkValidSetlmntId(struniqueid, strscreenxml)
+                strgridid = dsxml.Tables(0).Rows(intA)("SetlmntId")
+                arrPar = objdalcom.Fn_sChkValidSetlmntId(struniqueid, strgridid)
                 If arrPar(0) = "0" Then
                     _msg = objttdev.FNReadResource("V011", strlang, "MSG")
                     strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V011", "VALIDATION", _msg, "")
