@@ -386,15 +386,15 @@ Public Class clsBL_BusOprMaster
     ''' </summary>
     Public Function FnGridvalidation(ByVal UniqueId As String, ByVal DetailXML As String) As String()
         Dim strarr(2) As String
-        Dim tblmenu As DataSet
+        Dim dsdetail As DataSet
         Dim objmanip As New TTDeveloper.StrManip
         Dim objXMLMsg As New TTXMLMessage.clsXMLMessage
-        tblmenu = New DataSet()
+        dsdetail = New DataSet()
         Dim blnvalidate As Boolean = True
         Dim intcount As Integer
         strarr(0) = -1
         Try
-            tblmenu = objmanip.FnXMLToDS(DetailXML, "")
+            dsdetail = objmanip.FnXMLToDS(DetailXML, "")
             strarr(0) = -1
             Return strarr
         Catch ex As Exception
