@@ -84,8 +84,7 @@ Public Class clsBL_BusOprMaster
 
                     StrMsgParam = objxml.FnReadCaption(_ScrXmlCaption, StrtblNm, StrFldNm)
                     strerrmsg1 = objttdev.FNReadResource("V002", strlang, "MSG")
-                    Dim strdesc As String = objxml.FnAssgnMsgParam(StrMsgParam, strerrmsg1)
-                    strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", strdesc, "")
+                    strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", objxml.FnAssgnMsgParam(StrMsgParam, strerrmsg1), "")
                     arrpar(1) = strerrmsg
                     arrpar(0) = "0"
                 End If
@@ -93,8 +92,7 @@ Public Class clsBL_BusOprMaster
                 If (arrpar(0) = "-1") Then
                     StrMsgParam = objxml.FnReadCaption(_ScrXmlCaption, StrtblNm, StrFldNm)
                     strerrmsg1 = objttdev.FNReadResource("V023", strlang, "MSG")
-                    Dim strdesc As String = objxml.FnAssgnMsgParam(StrMsgParam, strerrmsg1)
-                    strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V023", "VALIDATION", strdesc, "")
+                    strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V023", "VALIDATION", objxml.FnAssgnMsgParam(StrMsgParam, strerrmsg1), "")
                     arrpar(1) = strerrmsg
                     arrpar(0) = "0"
                     strarr(0) = "0"
@@ -159,8 +157,7 @@ Public Class clsBL_BusOprMaster
             If arrpar(0) = "0" Then
                 StrMsgParam = objxml.FnReadCaption(_ScrXmlCaption, StrtblNm, StrFldNm)
                 strerrmsg1 = objttdev.FNReadResource("V002", strlang, "MSG")
-                Dim strdesc As String = objxml.FnAssgnMsgParam(StrMsgParam, strerrmsg1)
-                strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", strdesc, "")
+                strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", objxml.FnAssgnMsgParam(StrMsgParam, strerrmsg1), "")
                 arrpar(1) = strerrmsg
                 arrpar(0) = "0"
             End If
@@ -362,8 +359,7 @@ Public Class clsBL_BusOprMaster
             If arrpar(0) = "0" Then
                 StrMsgParam = objxml.FnReadCaption(_ScrXmlCaption, StrtblNm, StrFldNm)
                 strerrmsg1 = objttdev.FNReadResource("V002", strlang, "MSG")
-                Dim strdesc As String = objxml.FnAssgnMsgParam(StrMsgParam, strerrmsg1)
-                strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", strdesc, "")
+                strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", objxml.FnAssgnMsgParam(StrMsgParam, strerrmsg1), "")
                 arrpar(1) = strerrmsg
                 arrpar(0) = "0"
             End If
