@@ -386,7 +386,6 @@ Public Class clsBL_BusOprMaster
         Dim objmanip As New TTDeveloper.StrManip
         Dim objXMLMsg As New TTXMLMessage.clsXMLMessage
         dsdetail = New DataSet()
-        Dim blnvalidate As Boolean = True
         Dim intcount As Integer
         strarr(0) = -1
         Try
