@@ -377,8 +377,8 @@ Public Class clsBL_BusOprMaster
         End Try
     End Function
     ''' <summary>
-    ''' Assigning -1 stores "-1" through implicit conversion. DetailXML is parsed, so XML that
-    ''' cannot be parsed throws. Otherwise slot 0 is always "-1" and slot 1 stays Nothing.
+    ''' DetailXML is parsed, so XML that cannot be parsed throws. Otherwise slot 0 is always "-1"
+    ''' and slot 1 stays Nothing.
     ''' </summary>
     Public Function FnGridvalidation(ByVal UniqueId As String, ByVal DetailXML As String) As String()
         Dim strarr(2) As String
@@ -387,10 +387,10 @@ Public Class clsBL_BusOprMaster
         Dim objXMLMsg As New TTXMLMessage.clsXMLMessage
         dsdetail = New DataSet()
         Dim intcount As Integer
-        strarr(0) = -1
+        strarr(0) = "-1"
         Try
             dsdetail = objmanip.FnXMLToDS(DetailXML, "")
-            strarr(0) = -1
+            strarr(0) = "-1"
             Return strarr
         Catch ex As Exception
             Throw
