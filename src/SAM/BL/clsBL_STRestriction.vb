@@ -144,7 +144,7 @@ Public Class clsBL_STRestriction
         ' be appended in one call.
         Try
             Dim vcolcnxml As Collection(), dsxmlscr As New DataSet, strmsg() As String = New String(2) {}, strmsg1() As String = New String(2) {}, chkflg1 As String
-            Dim strfrmt1, strfrmt2, strfrmt3, strfrmt4 As Date, chkflg As String
+            Dim dtime1, dtime2, dtime3, dtime4 As Date, chkflg As String
             objxml.FuncGetXMLString(strxml, vcolcnxml, dsxmlscr, strerrmsg, _ScrXmlSchema)
             strlang = objWELNONOGEN.FnRtnEntColValue(vcolcnxml, "evUsrBrwLang")
             Dim stritem As String, stritem1 As String, stritem2 As String, stritem3 As String, stritem4 As String
@@ -179,20 +179,20 @@ Public Class clsBL_STRestriction
                         ' never across different pairs.
                         For intC = 0 To 12 Step 2
                             stritem1 = dsxml.Tables(0).Rows(intA).Item(intC)
-                            strfrmt1 = CDate(stritem1)
+                            dtime1 = CDate(stritem1)
 
                             stritem3 = dsxml.Tables(0).Rows(intA).Item(intC + 1)
-                            strfrmt2 = CDate(stritem3)
+                            dtime2 = CDate(stritem3)
 
                             stritem = dsxml.Tables(0).Rows(intB + 1).Item(intC)
-                            strfrmt3 = CDate(stritem)
+                            dtime3 = CDate(stritem)
                             stritem2 = dsxml.Tables(0).Rows(intB + 1).Item(intC + 1)
 
-                            strfrmt4 = CDate(stritem2)
+                            dtime4 = CDate(stritem2)
                             ' Flags when each period starts before the other ends, so equal or
                             ' enclosing periods clash. Periods that only touch, such as
                             ' 09:00–10:00 and 10:00–11:00, are accepted.
-                            If strfrmt1 < strfrmt4 And strfrmt3 < strfrmt2 Then
+                            If dtime1 < dtime4 And dtime3 < dtime2 Then
                                 chkflg = "Y"
                             End If
                         Next
@@ -211,10 +211,10 @@ Public Class clsBL_STRestriction
             For intA = 0 To dsxml.Tables(0).Rows.Count - 1
                 For intB = 0 To 12 Step 2
                     stritem1 = dsxml.Tables(0).Rows(intA).Item(intB)
-                    strfrmt1 = CDate(stritem1)
+                    dtime1 = CDate(stritem1)
                     stritem = dsxml.Tables(0).Rows(intA).Item(intB + 1)
-                    strfrmt2 = CDate(stritem)
-                    If strfrmt1 > strfrmt2 Then
+                    dtime2 = CDate(stritem)
+                    If dtime1 > dtime2 Then
                         chkflg1 = "Y"
                         Exit For
                     End If
