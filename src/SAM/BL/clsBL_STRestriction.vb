@@ -248,7 +248,7 @@ Public Class clsBL_STRestriction
             ' when its result element 0 is "0": V002 for Fn_sIsValidMenuID and V084 for
             ' Fn_sMenuIDExists.
             Dim vcolcnxml As Collection(), dsxml As New DataSet, strmsg(2) As String, strmsg1(2) As String
-            Dim strverid, stritemcaption, stritemcaption1 As String
+            Dim strmsgtext, stritemcaption, stritemmsg As String
             Dim strMnuId As String
             objxml.FuncGetXMLString(strxml, vcolcnxml, dsxml, strerrmsg, _ScrXmlSchema)
             strlang = objWELNONOGEN.FnRtnEntColValue(vcolcnxml, "evUsrBrwLang")
@@ -258,9 +258,9 @@ Public Class clsBL_STRestriction
             strmsg1 = objDAL.Fn_sIsValidMenuID(struniqueid, strMnuId)
             If strmsg1(0) = "0" Then
                 stritemcaption = objxml.FnReadCaption(_ScrXmlCaption, stritem, itmfield)
-                strverid = objttdev.FNReadResource("V002", strlang, "MSG")
-                stritemcaption1 = objxml.FnAssgnMsgParam(stritemcaption, strverid)
-                strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", stritemcaption1, "")
+                strmsgtext = objttdev.FNReadResource("V002", strlang, "MSG")
+                stritemmsg = objxml.FnAssgnMsgParam(stritemcaption, strmsgtext)
+                strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", stritemmsg, "")
                 strmsg1(1) = strerrmsg
                 strmsg(0) = "0"
             End If
@@ -268,9 +268,9 @@ Public Class clsBL_STRestriction
             If strmsg1(0) = "0" Then
 
                 stritemcaption = objxml.FnReadCaption(_ScrXmlCaption, stritem, itmfield)
-                strverid = objttdev.FNReadResource("V084", strlang, "MSG")
-                stritemcaption1 = objxml.FnAssgnMsgParam(stritemcaption, strverid)
-                strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V084", "VALIDATION", stritemcaption1, "")
+                strmsgtext = objttdev.FNReadResource("V084", strlang, "MSG")
+                stritemmsg = objxml.FnAssgnMsgParam(stritemcaption, strmsgtext)
+                strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V084", "VALIDATION", stritemmsg, "")
                 strmsg1(1) = strerrmsg
                 strmsg(0) = "0"
             End If
@@ -296,8 +296,8 @@ Public Class clsBL_STRestriction
     Public Function FnChkValidMenuBLM(strxml As String, struniqueid As String) As String()
         ' CREATING DATASET 
         Try
-            Dim vcolcnxml As Collection(), dsxml As New DataSet, strmsg(2) As String, strverid, strmsg1(2) As String, strmsg2(2) As String
-            Dim stritemcaption, stritemcaption1 As String
+            Dim vcolcnxml As Collection(), dsxml As New DataSet, strmsg(2) As String, strmsgtext, strmsg1(2) As String, strmsg2(2) As String
+            Dim stritemcaption, stritemmsg As String
             Dim strmenutag As String, mnutype As String, strMnuId As String
 
             objxml.FuncGetXMLString(strxml, vcolcnxml, dsxml, strerrmsg, _ScrXmlSchema)
@@ -316,17 +316,17 @@ Public Class clsBL_STRestriction
             ' that branch is skipped.
             If strmenutag = "S" And mnutype = "M" Then
                 stritemcaption = objxml.FnReadCaption(_ScrXmlCaption, stritem, itmfield)
-                strverid = objttdev.FNReadResource("V002", strlang, "MSG")
-                stritemcaption1 = objxml.FnAssgnMsgParam(stritemcaption, strverid)
-                strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", stritemcaption1, "")
+                strmsgtext = objttdev.FNReadResource("V002", strlang, "MSG")
+                stritemmsg = objxml.FnAssgnMsgParam(stritemcaption, strmsgtext)
+                strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", stritemmsg, "")
                 strmsg1(1) = strerrmsg
                 strmsg(0) = "0"
 
             ElseIf strmenutag = "S" Then
                 stritemcaption = objxml.FnReadCaption(_ScrXmlCaption, stritem, itmfield)
-                strverid = objttdev.FNReadResource("V025", strlang, "MSG")
-                stritemcaption1 = objxml.FnAssgnMsgParam(stritemcaption, strverid)
-                strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V025", "VALIDATION", stritemcaption1, "")
+                strmsgtext = objttdev.FNReadResource("V025", strlang, "MSG")
+                stritemmsg = objxml.FnAssgnMsgParam(stritemcaption, strmsgtext)
+                strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V025", "VALIDATION", stritemmsg, "")
                 strmsg1(1) = strerrmsg
                 strmsg(0) = "0"
             End If
@@ -351,8 +351,8 @@ Public Class clsBL_STRestriction
     Public Function FnChkMnuIDExists(Menu_Id As String, strxml As String, struniqueid As String) As String()
         ' CREATING DATASET 
         Try
-            Dim vcolcnxml As Collection(), dsxml As New DataSet, strmsg(2) As String, strverid, strmsg2(2) As String
-            Dim stritemcaption, stritemcaption1 As String
+            Dim vcolcnxml As Collection(), dsxml As New DataSet, strmsg(2) As String, strmsgtext, strmsg2(2) As String
+            Dim stritemcaption, stritemmsg As String
             Dim strMnuId As String
 
             objxml.FuncGetXMLString(strxml, vcolcnxml, dsxml, strerrmsg, _ScrXmlSchema)
@@ -366,9 +366,9 @@ Public Class clsBL_STRestriction
             If strmsg2(0) = "0" Then
 
                 stritemcaption = objxml.FnReadCaption(_ScrXmlCaption, stritem, itmfield)
-                strverid = objttdev.FNReadResource("V023", strlang, "MSG")
-                stritemcaption1 = objxml.FnAssgnMsgParam(stritemcaption, strverid)
-                strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V023", "VALIDATION", stritemcaption1, "")
+                strmsgtext = objttdev.FNReadResource("V023", strlang, "MSG")
+                stritemmsg = objxml.FnAssgnMsgParam(stritemcaption, strmsgtext)
+                strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V023", "VALIDATION", stritemmsg, "")
                 strmsg2(1) = strerrmsg
                 strmsg(0) = "0"
             End If
