@@ -254,10 +254,10 @@ Public Class clsBL_STRestriction
             strlang = objWELNONOGEN.FnRtnEntColValue(vcolcnxml, "evUsrBrwLang")
             ' Only the first row of Tables(0) is validated.
             strMnuId = dsxml.Tables(0).Rows(0).Item("Menu_Id")
-            Dim stritem As String = "SAM_tScrTimeRstrct_h", itmfield = "Menu_Id"
+            Dim strtblnm As String = "SAM_tScrTimeRstrct_h", itmfield = "Menu_Id"
             strmsg1 = objDAL.Fn_sIsValidMenuID(struniqueid, strMnuId)
             If strmsg1(0) = "0" Then
-                stritemcaption = objxml.FnReadCaption(_ScrXmlCaption, stritem, itmfield)
+                stritemcaption = objxml.FnReadCaption(_ScrXmlCaption, strtblnm, itmfield)
                 strmsgtext = objttdev.FNReadResource("V002", strlang, "MSG")
                 stritemmsg = objxml.FnAssgnMsgParam(stritemcaption, strmsgtext)
                 strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", stritemmsg, "")
@@ -267,7 +267,7 @@ Public Class clsBL_STRestriction
             strmsg1 = objDAL.Fn_sMenuIDExists(struniqueid, strMnuId)
             If strmsg1(0) = "0" Then
 
-                stritemcaption = objxml.FnReadCaption(_ScrXmlCaption, stritem, itmfield)
+                stritemcaption = objxml.FnReadCaption(_ScrXmlCaption, strtblnm, itmfield)
                 strmsgtext = objttdev.FNReadResource("V084", strlang, "MSG")
                 stritemmsg = objxml.FnAssgnMsgParam(stritemcaption, strmsgtext)
                 strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V084", "VALIDATION", stritemmsg, "")
@@ -302,7 +302,7 @@ Public Class clsBL_STRestriction
 
             objxml.FuncGetXMLString(strxml, vcolcnxml, dsxml, strerrmsg, _ScrXmlSchema)
             strlang = objWELNONOGEN.FnRtnEntColValue(vcolcnxml, "evUsrBrwLang")
-            Dim stritem As String = "SAM_tScrTimeRstrct_h", itmfield = "Menu_Id"
+            Dim strtblnm As String = "SAM_tScrTimeRstrct_h", itmfield = "Menu_Id"
             strMnuId = dsxml.Tables(0).Rows(0).Item("Menu_Id")
             strmsg1 = objDAL.Fn_sIsValidMenuID(struniqueid, strMnuId)
             If strmsg1(0) = "0" Then
@@ -315,7 +315,7 @@ Public Class clsBL_STRestriction
             ' An unset strmenutag or mnutype is Nothing, which compares unequal to "S" and "M", so
             ' that branch is skipped.
             If strmenutag = "S" And mnutype = "M" Then
-                stritemcaption = objxml.FnReadCaption(_ScrXmlCaption, stritem, itmfield)
+                stritemcaption = objxml.FnReadCaption(_ScrXmlCaption, strtblnm, itmfield)
                 strmsgtext = objttdev.FNReadResource("V002", strlang, "MSG")
                 stritemmsg = objxml.FnAssgnMsgParam(stritemcaption, strmsgtext)
                 strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", stritemmsg, "")
@@ -323,7 +323,7 @@ Public Class clsBL_STRestriction
                 strmsg(0) = "0"
 
             ElseIf strmenutag = "S" Then
-                stritemcaption = objxml.FnReadCaption(_ScrXmlCaption, stritem, itmfield)
+                stritemcaption = objxml.FnReadCaption(_ScrXmlCaption, strtblnm, itmfield)
                 strmsgtext = objttdev.FNReadResource("V025", strlang, "MSG")
                 stritemmsg = objxml.FnAssgnMsgParam(stritemcaption, strmsgtext)
                 strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V025", "VALIDATION", stritemmsg, "")
@@ -360,12 +360,12 @@ Public Class clsBL_STRestriction
 
             strMnuId = Menu_Id
 
-            Dim stritem As String = "SAM_tScrTimeRstrct_h", itmfield = "Menu_Id"
+            Dim strtblnm As String = "SAM_tScrTimeRstrct_h", itmfield = "Menu_Id"
             strmsg2 = objDAL.Fn_sMenuIDExists(struniqueid, strMnuId)
 
             If strmsg2(0) = "0" Then
 
-                stritemcaption = objxml.FnReadCaption(_ScrXmlCaption, stritem, itmfield)
+                stritemcaption = objxml.FnReadCaption(_ScrXmlCaption, strtblnm, itmfield)
                 strmsgtext = objttdev.FNReadResource("V023", strlang, "MSG")
                 stritemmsg = objxml.FnAssgnMsgParam(stritemcaption, strmsgtext)
                 strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V023", "VALIDATION", stritemmsg, "")
