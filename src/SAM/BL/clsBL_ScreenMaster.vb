@@ -250,8 +250,7 @@ Public Class clsBL_ScreenMaster
             ''strRet is the holding variable for function return value
             StrtblNm = "SAM_tScrMst"
             StrFldNm = "ScrId"
-            ' objdal and objDAL are the same field, since VB names ignore case.
-            ObjScr = objdal.Fn_schkAsset(StrUniqueId, strScrId)
+            ObjScr = objDAL.Fn_schkAsset(StrUniqueId, strScrId)
             If ObjScr(0) = "0" Then
                 strRet(0) = "0"
                 intResult = "0"
