@@ -253,7 +253,7 @@ Public Class clsBL_ScreenMaster
             ObjScr = objDAL.Fn_schkAsset(StrUniqueId, strScrId)
             If ObjScr(0) = "0" Then
                 strRet(0) = "0"
-                intResult = "0"
+                intResult = 0
                 StrMsgParam = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrtblNm, StrFldNm)
                 strerrmsg1 = objttdev.FNReadResource("V023", strlang, "MSG")
                 StrMsgParam = clsXMLMessage.FnAssgnMsgParam(StrMsgParam, strerrmsg1)
