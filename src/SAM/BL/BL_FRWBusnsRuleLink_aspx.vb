@@ -58,13 +58,13 @@ Public Class BL_FRWBusnsRuleLink_aspx
         Dim ObjStr As New StrManip
         Dim ObjXMLUt As New clsXMLMessage
         Dim Result As Boolean
-        Dim StrCaption As String
+        Dim StrErrText As String
         Dim ObjScrCallerType As String
         Dim ObjScrCallerTypeID As String
         Dim ObjScrCallerTypeCap As String
         Dim ObjScrCallerTypeIDCap As String
         Dim StrMsg As String
-        Dim StrTemp As String
+        Dim StrFldMsg As String
         Dim StrTableName As String
         Dim StrColumnNames As String
         Dim StrColumnValues As String
@@ -80,9 +80,9 @@ Public Class BL_FRWBusnsRuleLink_aspx
             ObjScrCallerTypeIDCap = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTableName, ObjScrCallerTypeID)
             ' The resource text is read in the caller's language, and the caller-type caption is
             ' then filled in as its message parameter.
-            StrCaption = ObjStr.FNReadResource("V023", strlang, "MSG")
-            StrTemp = clsXMLMessage.FnAssgnMsgParam(ObjScrCallerTypeCap, StrCaption)
-            StrErrMsg = ObjXMLUt.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", StrTemp)
+            StrErrText = ObjStr.FNReadResource("V023", strlang, "MSG")
+            StrFldMsg = clsXMLMessage.FnAssgnMsgParam(ObjScrCallerTypeCap, StrErrText)
+            StrErrMsg = ObjXMLUt.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", StrFldMsg)
             strArrRet(0) = "-1"
             strArrRet(1) = StrErrMsg
         Else
@@ -91,9 +91,9 @@ Public Class BL_FRWBusnsRuleLink_aspx
             ObjScrCallerTypeID = "CallerTypeId"
             ObjScrCallerTypeCap = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTableName, ObjScrCallerType)
             ObjScrCallerTypeIDCap = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTableName, ObjScrCallerTypeID)
-            StrCaption = ObjStr.FNReadResource("V031", strlang, "MSG")
-            StrTemp = clsXMLMessage.FnAssgnMsgParam(ObjScrCallerTypeCap, StrCaption)
-            StrErrMsg = ObjXMLUt.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", StrTemp)
+            StrErrText = ObjStr.FNReadResource("V031", strlang, "MSG")
+            StrFldMsg = clsXMLMessage.FnAssgnMsgParam(ObjScrCallerTypeCap, StrErrText)
+            StrErrMsg = ObjXMLUt.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", StrFldMsg)
             strArrRet(0) = "0"
             strArrRet(1) = StrErrMsg
         End If
@@ -108,13 +108,13 @@ Public Class BL_FRWBusnsRuleLink_aspx
         Dim ObjStr As New StrManip
         Dim ObjXMLUt As New clsXMLMessage
         Dim Result As Boolean
-        Dim StrCaption As String
+        Dim StrErrText As String
         Dim ObjScrCallerType As String
         Dim ObjScrCallerTypeID As String
         Dim ObjScrCallerTypeCap As String
         Dim ObjScrCallerTypeIDCap As String
         Dim StrMsg As String
-        Dim StrTemp As String
+        Dim StrFldMsg As String
         Dim StrTableName As String
         Dim StrColumnNames As String
         Dim StrColumnValues As String
@@ -127,9 +127,9 @@ Public Class BL_FRWBusnsRuleLink_aspx
             StrTableName = "FRW_tBRuleLnk"
             ObjScrCallerType = "CallerType"
             ObjScrCallerTypeCap = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTableName, ObjScrCallerType)
-            StrCaption = ObjStr.FNReadResource("V023", strlang, "MSG")
-            StrTemp = clsXMLMessage.FnAssgnMsgParam(ObjScrCallerTypeCap, StrCaption)
-            StrErrMsg = ObjXMLUt.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", StrTemp)
+            StrErrText = ObjStr.FNReadResource("V023", strlang, "MSG")
+            StrFldMsg = clsXMLMessage.FnAssgnMsgParam(ObjScrCallerTypeCap, StrErrText)
+            StrErrMsg = ObjXMLUt.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", StrFldMsg)
             strArrRet(0) = "-1"
             strArrRet(1) = StrErrMsg
         Else
@@ -138,9 +138,9 @@ Public Class BL_FRWBusnsRuleLink_aspx
             ObjScrCallerTypeID = "CallerTypeId"
             ObjScrCallerTypeCap = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTableName, ObjScrCallerType)
             ObjScrCallerTypeIDCap = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTableName, ObjScrCallerTypeID)
-            StrCaption = ObjStr.FNReadResource("V031", strlang, "MSG")
-            StrTemp = clsXMLMessage.FnAssgnMsgParam(ObjScrCallerTypeCap, StrCaption)
-            StrErrMsg = ObjXMLUt.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", StrTemp)
+            StrErrText = ObjStr.FNReadResource("V031", strlang, "MSG")
+            StrFldMsg = clsXMLMessage.FnAssgnMsgParam(ObjScrCallerTypeCap, StrErrText)
+            StrErrMsg = ObjXMLUt.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", StrFldMsg)
             strArrRet(0) = "0"
             strArrRet(1) = StrErrMsg
         End If
@@ -155,11 +155,11 @@ Public Class BL_FRWBusnsRuleLink_aspx
         Dim ObjStr As New StrManip
         Dim ObjXMLUt As New clsXMLMessage
         Dim ISPrdChrgID As Boolean
-        Dim StrCaption As String
+        Dim StrErrText As String
         Dim ObjScrCallerTypeID As String
         Dim ObjScrCallerTypeIDCap As String
         Dim StrMsg As String
-        Dim StrTemp As String
+        Dim StrFldMsg As String
         Dim StrTableName As String
         Dim StrColumnNames As String
         Dim StrColumnValues As String
@@ -172,18 +172,18 @@ Public Class BL_FRWBusnsRuleLink_aspx
             StrTableName = "FRW_tBRuleLnk"
             ObjScrCallerTypeID = "CallerTypeId"
             ObjScrCallerTypeIDCap = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTableName, ObjScrCallerTypeID)
-            StrCaption = ObjStr.FNReadResource("V023", strlang, "MSG")
-            StrTemp = clsXMLMessage.FnAssgnMsgParam(ObjScrCallerTypeIDCap, StrCaption)
-            StrErrMsg = ObjXMLUt.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", StrTemp)
+            StrErrText = ObjStr.FNReadResource("V023", strlang, "MSG")
+            StrFldMsg = clsXMLMessage.FnAssgnMsgParam(ObjScrCallerTypeIDCap, StrErrText)
+            StrErrMsg = ObjXMLUt.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", StrFldMsg)
             strArrRet(0) = "-1"
             strArrRet(1) = StrErrMsg
         Else
             StrTableName = "FRW_tBRuleLnk"
             ObjScrCallerTypeID = "CallerTypeId"
             ObjScrCallerTypeIDCap = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTableName, ObjScrCallerTypeID)
-            StrCaption = ObjStr.FNReadResource("V031", strlang, "MSG")
-            StrTemp = clsXMLMessage.FnAssgnMsgParam(ObjScrCallerTypeIDCap, StrCaption)
-            StrErrMsg = ObjXMLUt.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", StrTemp)
+            StrErrText = ObjStr.FNReadResource("V031", strlang, "MSG")
+            StrFldMsg = clsXMLMessage.FnAssgnMsgParam(ObjScrCallerTypeIDCap, StrErrText)
+            StrErrMsg = ObjXMLUt.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", StrFldMsg)
             strArrRet(0) = "0"
             strArrRet(1) = StrErrMsg
         End If
@@ -211,8 +211,8 @@ Public Class BL_FRWBusnsRuleLink_aspx
         Dim ObjFldName As String
         Dim ObjScrnNameCap As String
         Dim ObjFldNameCap As String
-        Dim StrCaption As String
-        Dim StrTemp As String
+        Dim StrErrText As String
+        Dim StrFldMsg As String
 
         ' Assigning the Integer -1 to a String slot stores "-1" through implicit conversion, which
         ' matches the codes the other checks return.
@@ -235,9 +235,9 @@ Public Class BL_FRWBusnsRuleLink_aspx
                 ObjScrnName = "FRW_tBRuleLnk"
                 ObjFldName = "BruleId"
                 ObjFldNameCap = clsXMLMessage.FnReadCaption(_ScrXmlCaption, ObjScrnName, ObjFldName)
-                StrCaption = ObjStr.FNReadResource("V031", strlang, "MSG")
-                StrTemp = clsXMLMessage.FnAssgnMsgParam(ObjFldNameCap, StrCaption)
-                StrErrMsg = ObjXMLUt.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", StrTemp)
+                StrErrText = ObjStr.FNReadResource("V031", strlang, "MSG")
+                StrFldMsg = clsXMLMessage.FnAssgnMsgParam(ObjFldNameCap, StrErrText)
+                StrErrMsg = ObjXMLUt.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", StrFldMsg)
                 strArrRet(0) = 0
                 strArrRet(1) = StrErrMsg
                 Exit For
@@ -267,8 +267,8 @@ Public Class BL_FRWBusnsRuleLink_aspx
         Dim ObjFldName As String
         Dim ObjScrnNameCap As String
         Dim ObjFldNameCap As String
-        Dim StrCaption As String
-        Dim StrTemp As String
+        Dim StrErrText As String
+        Dim StrFldMsg As String
         Dim PrdChrgID As String
 
         strArrRet(0) = -1
@@ -284,9 +284,9 @@ Public Class BL_FRWBusnsRuleLink_aspx
                 ObjScrnName = "SAM_tChrgBOLnk"
                 ObjFldName = "PrdID"
                 ObjFldNameCap = clsXMLMessage.FnReadCaption(_ScrXmlCaption, ObjScrnName, ObjFldName)
-                StrCaption = ObjStr.FNReadResource("V031", strlang, "MSG")
-                StrTemp = clsXMLMessage.FnAssgnMsgParam(ObjFldNameCap, StrCaption)
-                StrErrMsg = ObjXMLUt.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", StrTemp)
+                StrErrText = ObjStr.FNReadResource("V031", strlang, "MSG")
+                StrFldMsg = clsXMLMessage.FnAssgnMsgParam(ObjFldNameCap, StrErrText)
+                StrErrMsg = ObjXMLUt.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", StrFldMsg)
                 strArrRet(0) = 0
                 strArrRet(1) = StrErrMsg
                 Exit For
@@ -297,9 +297,9 @@ Public Class BL_FRWBusnsRuleLink_aspx
                 ObjScrnName = "SAM_tPrdChrgHdr"
                 ObjFldName = "PrdChrgID"
                 ObjFldNameCap = clsXMLMessage.FnReadCaption(_ScrXmlCaption, ObjScrnName, ObjFldName)
-                StrCaption = ObjStr.FNReadResource("V031", strlang, "MSG")
-                StrTemp = clsXMLMessage.FnAssgnMsgParam(ObjFldNameCap, StrCaption)
-                StrErrMsg = ObjXMLUt.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", StrTemp)
+                StrErrText = ObjStr.FNReadResource("V031", strlang, "MSG")
+                StrFldMsg = clsXMLMessage.FnAssgnMsgParam(ObjFldNameCap, StrErrText)
+                StrErrMsg = ObjXMLUt.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", StrFldMsg)
                 strArrRet(0) = 0
                 strArrRet(1) = StrErrMsg
                 Exit For
