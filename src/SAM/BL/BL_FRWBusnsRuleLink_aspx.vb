@@ -207,10 +207,10 @@ Public Class BL_FRWBusnsRuleLink_aspx
         Dim [CType] As String
         Dim TFields As String
         Dim CTypeId As String
-        Dim ObjScrnName As String
-        Dim ObjFldName As String
-        Dim ObjScrnNameCap As String
-        Dim ObjFldNameCap As String
+        Dim StrTableName As String
+        Dim StrFldName As String
+        Dim StrTableCaption As String
+        Dim StrFldCaption As String
         Dim StrErrText As String
         Dim StrFldMsg As String
 
@@ -232,11 +232,11 @@ Public Class BL_FRWBusnsRuleLink_aspx
             StrValue = DsCheck.Tables(0).Rows(NRow).Item("BruleId")
 
             If ObjDAL.FnValidHeadCode(UniqueId, StrValue) = False Then
-                ObjScrnName = "FRW_tBRuleLnk"
-                ObjFldName = "BruleId"
-                ObjFldNameCap = clsXMLMessage.FnReadCaption(_ScrXmlCaption, ObjScrnName, ObjFldName)
+                StrTableName = "FRW_tBRuleLnk"
+                StrFldName = "BruleId"
+                StrFldCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTableName, StrFldName)
                 StrErrText = ObjStr.FNReadResource("V031", strlang, "MSG")
-                StrFldMsg = clsXMLMessage.FnAssgnMsgParam(ObjFldNameCap, StrErrText)
+                StrFldMsg = clsXMLMessage.FnAssgnMsgParam(StrFldCaption, StrErrText)
                 StrErrMsg = ObjXMLUt.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", StrFldMsg)
                 strArrRet(0) = 0
                 strArrRet(1) = StrErrMsg
@@ -263,10 +263,10 @@ Public Class BL_FRWBusnsRuleLink_aspx
         Dim [CType] As String
         Dim TFields As String
         Dim CTypeId As String
-        Dim ObjScrnName As String
-        Dim ObjFldName As String
-        Dim ObjScrnNameCap As String
-        Dim ObjFldNameCap As String
+        Dim StrTableName As String
+        Dim StrFldName As String
+        Dim StrTableCaption As String
+        Dim StrFldCaption As String
         Dim StrErrText As String
         Dim StrFldMsg As String
         Dim PrdChrgID As String
@@ -281,11 +281,11 @@ Public Class BL_FRWBusnsRuleLink_aspx
             StrValue = DsCheck.Tables(0).Rows(NRow).Item("PrdID")
             PrdChrgID = DsCheck.Tables(0).Rows(NRow).Item("PrdChrgID")
             If ObjDAL.FnValidPrdID(UniqueId, StrValue) = False Then
-                ObjScrnName = "SAM_tChrgBOLnk"
-                ObjFldName = "PrdID"
-                ObjFldNameCap = clsXMLMessage.FnReadCaption(_ScrXmlCaption, ObjScrnName, ObjFldName)
+                StrTableName = "SAM_tChrgBOLnk"
+                StrFldName = "PrdID"
+                StrFldCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTableName, StrFldName)
                 StrErrText = ObjStr.FNReadResource("V031", strlang, "MSG")
-                StrFldMsg = clsXMLMessage.FnAssgnMsgParam(ObjFldNameCap, StrErrText)
+                StrFldMsg = clsXMLMessage.FnAssgnMsgParam(StrFldCaption, StrErrText)
                 StrErrMsg = ObjXMLUt.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", StrFldMsg)
                 strArrRet(0) = 0
                 strArrRet(1) = StrErrMsg
@@ -294,11 +294,11 @@ Public Class BL_FRWBusnsRuleLink_aspx
             ' Reached only when the row's PrdID passed. The caption comes from the SAM_tPrdChrgHdr
             ' screen entry, so the message names the charge field.
             If ObjDAL.FnValidPrdChrgID(UniqueId, PrdChrgID) = False Then
-                ObjScrnName = "SAM_tPrdChrgHdr"
-                ObjFldName = "PrdChrgID"
-                ObjFldNameCap = clsXMLMessage.FnReadCaption(_ScrXmlCaption, ObjScrnName, ObjFldName)
+                StrTableName = "SAM_tPrdChrgHdr"
+                StrFldName = "PrdChrgID"
+                StrFldCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTableName, StrFldName)
                 StrErrText = ObjStr.FNReadResource("V031", strlang, "MSG")
-                StrFldMsg = clsXMLMessage.FnAssgnMsgParam(ObjFldNameCap, StrErrText)
+                StrFldMsg = clsXMLMessage.FnAssgnMsgParam(StrFldCaption, StrErrText)
                 StrErrMsg = ObjXMLUt.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", StrFldMsg)
                 strArrRet(0) = 0
                 strArrRet(1) = StrErrMsg
