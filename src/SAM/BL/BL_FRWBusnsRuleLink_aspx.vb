@@ -59,10 +59,10 @@ Public Class BL_FRWBusnsRuleLink_aspx
         Dim ObjXMLUt As New clsXMLMessage
         Dim Result As Boolean
         Dim StrErrText As String
-        Dim ObjScrCallerType As String
-        Dim ObjScrCallerTypeID As String
-        Dim ObjScrCallerTypeCap As String
-        Dim ObjScrCallerTypeIDCap As String
+        Dim StrCallerTypeFld As String
+        Dim StrCallerTypeIdFld As String
+        Dim StrCallerTypeCaption As String
+        Dim StrCallerTypeIdCaption As String
         Dim StrMsg As String
         Dim StrFldMsg As String
         Dim StrTableName As String
@@ -74,25 +74,25 @@ Public Class BL_FRWBusnsRuleLink_aspx
         Result = ObjDAL.IsCallerType(UniqueId, CallerType, CallerTypeId)
         If Result = True Then
             StrTableName = "FRW_tBRuleLnk"
-            ObjScrCallerType = "CallerType"
-            ObjScrCallerTypeID = "CallerTypeId"
-            ObjScrCallerTypeCap = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTableName, ObjScrCallerType)
-            ObjScrCallerTypeIDCap = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTableName, ObjScrCallerTypeID)
+            StrCallerTypeFld = "CallerType"
+            StrCallerTypeIdFld = "CallerTypeId"
+            StrCallerTypeCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTableName, StrCallerTypeFld)
+            StrCallerTypeIdCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTableName, StrCallerTypeIdFld)
             ' The resource text is read in the caller's language, and the caller-type caption is
             ' then filled in as its message parameter.
             StrErrText = ObjStr.FNReadResource("V023", strlang, "MSG")
-            StrFldMsg = clsXMLMessage.FnAssgnMsgParam(ObjScrCallerTypeCap, StrErrText)
+            StrFldMsg = clsXMLMessage.FnAssgnMsgParam(StrCallerTypeCaption, StrErrText)
             StrErrMsg = ObjXMLUt.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", StrFldMsg)
             strArrRet(0) = "-1"
             strArrRet(1) = StrErrMsg
         Else
             StrTableName = "FRW_tBRuleLnk"
-            ObjScrCallerType = "CallerType"
-            ObjScrCallerTypeID = "CallerTypeId"
-            ObjScrCallerTypeCap = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTableName, ObjScrCallerType)
-            ObjScrCallerTypeIDCap = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTableName, ObjScrCallerTypeID)
+            StrCallerTypeFld = "CallerType"
+            StrCallerTypeIdFld = "CallerTypeId"
+            StrCallerTypeCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTableName, StrCallerTypeFld)
+            StrCallerTypeIdCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTableName, StrCallerTypeIdFld)
             StrErrText = ObjStr.FNReadResource("V031", strlang, "MSG")
-            StrFldMsg = clsXMLMessage.FnAssgnMsgParam(ObjScrCallerTypeCap, StrErrText)
+            StrFldMsg = clsXMLMessage.FnAssgnMsgParam(StrCallerTypeCaption, StrErrText)
             StrErrMsg = ObjXMLUt.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", StrFldMsg)
             strArrRet(0) = "0"
             strArrRet(1) = StrErrMsg
@@ -109,10 +109,10 @@ Public Class BL_FRWBusnsRuleLink_aspx
         Dim ObjXMLUt As New clsXMLMessage
         Dim Result As Boolean
         Dim StrErrText As String
-        Dim ObjScrCallerType As String
-        Dim ObjScrCallerTypeID As String
-        Dim ObjScrCallerTypeCap As String
-        Dim ObjScrCallerTypeIDCap As String
+        Dim StrCallerTypeFld As String
+        Dim StrCallerTypeIdFld As String
+        Dim StrCallerTypeCaption As String
+        Dim StrCallerTypeIdCaption As String
         Dim StrMsg As String
         Dim StrFldMsg As String
         Dim StrTableName As String
@@ -125,21 +125,21 @@ Public Class BL_FRWBusnsRuleLink_aspx
         Result = ObjDAL.IsValidCallerTypeID(UniqueId, CallerType, CallerTypeId)
         If Result = True Then
             StrTableName = "FRW_tBRuleLnk"
-            ObjScrCallerType = "CallerType"
-            ObjScrCallerTypeCap = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTableName, ObjScrCallerType)
+            StrCallerTypeFld = "CallerType"
+            StrCallerTypeCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTableName, StrCallerTypeFld)
             StrErrText = ObjStr.FNReadResource("V023", strlang, "MSG")
-            StrFldMsg = clsXMLMessage.FnAssgnMsgParam(ObjScrCallerTypeCap, StrErrText)
+            StrFldMsg = clsXMLMessage.FnAssgnMsgParam(StrCallerTypeCaption, StrErrText)
             StrErrMsg = ObjXMLUt.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", StrFldMsg)
             strArrRet(0) = "-1"
             strArrRet(1) = StrErrMsg
         Else
             StrTableName = "FRW_tBRuleLnk"
-            ObjScrCallerType = "CallerType"
-            ObjScrCallerTypeID = "CallerTypeId"
-            ObjScrCallerTypeCap = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTableName, ObjScrCallerType)
-            ObjScrCallerTypeIDCap = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTableName, ObjScrCallerTypeID)
+            StrCallerTypeFld = "CallerType"
+            StrCallerTypeIdFld = "CallerTypeId"
+            StrCallerTypeCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTableName, StrCallerTypeFld)
+            StrCallerTypeIdCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTableName, StrCallerTypeIdFld)
             StrErrText = ObjStr.FNReadResource("V031", strlang, "MSG")
-            StrFldMsg = clsXMLMessage.FnAssgnMsgParam(ObjScrCallerTypeCap, StrErrText)
+            StrFldMsg = clsXMLMessage.FnAssgnMsgParam(StrCallerTypeCaption, StrErrText)
             StrErrMsg = ObjXMLUt.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", StrFldMsg)
             strArrRet(0) = "0"
             strArrRet(1) = StrErrMsg
@@ -156,8 +156,8 @@ Public Class BL_FRWBusnsRuleLink_aspx
         Dim ObjXMLUt As New clsXMLMessage
         Dim ISPrdChrgID As Boolean
         Dim StrErrText As String
-        Dim ObjScrCallerTypeID As String
-        Dim ObjScrCallerTypeIDCap As String
+        Dim StrCallerTypeIdFld As String
+        Dim StrCallerTypeIdCaption As String
         Dim StrMsg As String
         Dim StrFldMsg As String
         Dim StrTableName As String
@@ -170,19 +170,19 @@ Public Class BL_FRWBusnsRuleLink_aspx
         ISPrdChrgID = ObjDAL.IsPrdChrgID(UniqueId, CallerTypeId)
         If ISPrdChrgID = True Then
             StrTableName = "FRW_tBRuleLnk"
-            ObjScrCallerTypeID = "CallerTypeId"
-            ObjScrCallerTypeIDCap = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTableName, ObjScrCallerTypeID)
+            StrCallerTypeIdFld = "CallerTypeId"
+            StrCallerTypeIdCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTableName, StrCallerTypeIdFld)
             StrErrText = ObjStr.FNReadResource("V023", strlang, "MSG")
-            StrFldMsg = clsXMLMessage.FnAssgnMsgParam(ObjScrCallerTypeIDCap, StrErrText)
+            StrFldMsg = clsXMLMessage.FnAssgnMsgParam(StrCallerTypeIdCaption, StrErrText)
             StrErrMsg = ObjXMLUt.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", StrFldMsg)
             strArrRet(0) = "-1"
             strArrRet(1) = StrErrMsg
         Else
             StrTableName = "FRW_tBRuleLnk"
-            ObjScrCallerTypeID = "CallerTypeId"
-            ObjScrCallerTypeIDCap = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTableName, ObjScrCallerTypeID)
+            StrCallerTypeIdFld = "CallerTypeId"
+            StrCallerTypeIdCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTableName, StrCallerTypeIdFld)
             StrErrText = ObjStr.FNReadResource("V031", strlang, "MSG")
-            StrFldMsg = clsXMLMessage.FnAssgnMsgParam(ObjScrCallerTypeIDCap, StrErrText)
+            StrFldMsg = clsXMLMessage.FnAssgnMsgParam(StrCallerTypeIdCaption, StrErrText)
             StrErrMsg = ObjXMLUt.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", StrFldMsg)
             strArrRet(0) = "0"
             strArrRet(1) = StrErrMsg
