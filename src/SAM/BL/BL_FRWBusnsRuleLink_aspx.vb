@@ -202,7 +202,6 @@ Public Class BL_FRWBusnsRuleLink_aspx
         Dim NRow As Integer
         Dim Strfields As String
         Dim DsCheck As New DataSet
-        Dim NErrorFound As Boolean = True
         Dim StrValue As String
         Dim [CType] As String
         Dim TFields As String
@@ -258,7 +257,6 @@ Public Class BL_FRWBusnsRuleLink_aspx
         Dim NRow As Integer
         Dim Strfields As String
         Dim DsCheck As New DataSet
-        Dim NErrorFound As Boolean = True
         Dim StrValue As String
         Dim [CType] As String
         Dim TFields As String
