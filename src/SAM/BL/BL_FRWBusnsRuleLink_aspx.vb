@@ -213,9 +213,7 @@ Public Class BL_FRWBusnsRuleLink_aspx
         Dim StrErrText As String
         Dim StrFldMsg As String
 
-        ' Assigning the Integer -1 to a String slot stores "-1" through implicit conversion, which
-        ' matches the codes the other checks return.
-        strArrRet(0) = -1
+        strArrRet(0) = "-1"
 
         ' The posted XML is parsed twice. The outer document carries a TBLCONTROL table whose
         ' first row holds the grid XML as a string, and that string is parsed into the rows
@@ -237,7 +235,7 @@ Public Class BL_FRWBusnsRuleLink_aspx
                 StrErrText = ObjStr.FNReadResource("V031", strlang, "MSG")
                 StrFldMsg = clsXMLMessage.FnAssgnMsgParam(StrFldCaption, StrErrText)
                 StrErrMsg = ObjXMLUt.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", StrFldMsg)
-                strArrRet(0) = 0
+                strArrRet(0) = "0"
                 strArrRet(1) = StrErrMsg
                 Exit For
             End If
@@ -269,7 +267,7 @@ Public Class BL_FRWBusnsRuleLink_aspx
         Dim StrFldMsg As String
         Dim PrdChrgID As String
 
-        strArrRet(0) = -1
+        strArrRet(0) = "-1"
 
         DsCheck = ObjStr.FnXMLToDS(DataXml, "")
         DsCheck = ObjStr.FnXMLToDS(DsCheck.Tables("TBLCONTROL").Rows(0).Item("ChrgDetls_GrdXml"))
@@ -285,7 +283,7 @@ Public Class BL_FRWBusnsRuleLink_aspx
                 StrErrText = ObjStr.FNReadResource("V031", strlang, "MSG")
                 StrFldMsg = clsXMLMessage.FnAssgnMsgParam(StrFldCaption, StrErrText)
                 StrErrMsg = ObjXMLUt.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", StrFldMsg)
-                strArrRet(0) = 0
+                strArrRet(0) = "0"
                 strArrRet(1) = StrErrMsg
                 Exit For
             End If
@@ -298,7 +296,7 @@ Public Class BL_FRWBusnsRuleLink_aspx
                 StrErrText = ObjStr.FNReadResource("V031", strlang, "MSG")
                 StrFldMsg = clsXMLMessage.FnAssgnMsgParam(StrFldCaption, StrErrText)
                 StrErrMsg = ObjXMLUt.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", StrFldMsg)
-                strArrRet(0) = 0
+                strArrRet(0) = "0"
                 strArrRet(1) = StrErrMsg
                 Exit For
             End If
