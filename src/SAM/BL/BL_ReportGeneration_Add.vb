@@ -26,8 +26,8 @@ Public Class BL_ReportGeneration_Add
         Dim XmlMessage As New clsXMLMessage
         Dim Ret(2) As String
         Dim strgen As New StrManip
-        Dim StrSuccMsg, StrErrCode As String
-        Dim FldName, FldValue, CaptionFile, MethName, Compname, FldCaption As String
+        Dim StrSuccMsg, StrErrText As String
+        Dim FldName, FldMsg, CaptionFile, MethName, Compname, FldCaption As String
         If ObjDAL.IsRptCode(UniqueId, RoutineRptCode, RptCode) Then
             Compname = "FRW_tSchldRpts"
             FldName = "RoutineRptCode"
@@ -35,11 +35,11 @@ Public Class BL_ReportGeneration_Add
             ' The grid and operation checks below pass the component name alone.
             MethName = Compname + "|" + CaptionFile
             FldCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, MethName, FldName)
-            StrErrCode = strgen.FNReadResource("V023", strlang, "MSG")
-            FldValue = clsXMLMessage.FnAssgnMsgParam(FldCaption, StrErrCode)
+            StrErrText = strgen.FNReadResource("V023", strlang, "MSG")
+            FldMsg = clsXMLMessage.FnAssgnMsgParam(FldCaption, StrErrText)
             ' StrErrMsg is passed ByVal, so the caller's own string is not changed; the appended
             ' message comes back only in Ret(1).
-            StrErrMsg = XmlMessage.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", FldValue, "")
+            StrErrMsg = XmlMessage.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", FldMsg, "")
             Ret(0) = "-1"
             Ret(1) = StrErrMsg
         Else
@@ -47,9 +47,9 @@ Public Class BL_ReportGeneration_Add
             FldName = "RoutineRptCode"
             MethName = Compname + "|" + CaptionFile
             FldCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, MethName, FldName)
-            StrErrCode = strgen.FNReadResource("V031", strlang, "MSG")
-            FldValue = clsXMLMessage.FnAssgnMsgParam(FldCaption, StrErrCode)
-            StrErrMsg = XmlMessage.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", FldValue, "")
+            StrErrText = strgen.FNReadResource("V031", strlang, "MSG")
+            FldMsg = clsXMLMessage.FnAssgnMsgParam(FldCaption, StrErrText)
+            StrErrMsg = XmlMessage.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", FldMsg, "")
             Ret(0) = "0"
             Ret(1) = StrErrMsg
         End If
@@ -65,16 +65,16 @@ Public Class BL_ReportGeneration_Add
         Dim XmlMessage As New clsXMLMessage
         Dim Ret(2) As String
         Dim strgen As New StrManip
-        Dim StrSuccMsg, StrErrCode As String
-        Dim FldName, FldValue, CaptionFile, MethName, Compname, FldCaption As String
+        Dim StrSuccMsg, StrErrText As String
+        Dim FldName, FldMsg, CaptionFile, MethName, Compname, FldCaption As String
         If ObjDAL.IsValidRptCode(UniqueId, RoutineRptCode, RptCode) Then
             Compname = "FRW_tSchldRpts"
             FldName = "RptCode"
             MethName = Compname + "|" + CaptionFile
             FldCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, MethName, FldName)
-            StrErrCode = strgen.FNReadResource("V023", strlang, "MSG")
-            FldValue = clsXMLMessage.FnAssgnMsgParam(FldCaption, StrErrCode)
-            StrErrMsg = XmlMessage.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", FldValue, "")
+            StrErrText = strgen.FNReadResource("V023", strlang, "MSG")
+            FldMsg = clsXMLMessage.FnAssgnMsgParam(FldCaption, StrErrText)
+            StrErrMsg = XmlMessage.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", FldMsg, "")
             Ret(0) = "-1"
             Ret(1) = StrErrMsg
         Else
@@ -82,9 +82,9 @@ Public Class BL_ReportGeneration_Add
             FldName = "RptCode"
             MethName = Compname + "|" + CaptionFile
             FldCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, MethName, FldName)
-            StrErrCode = strgen.FNReadResource("V031", strlang, "MSG")
-            FldValue = clsXMLMessage.FnAssgnMsgParam(FldCaption, StrErrCode)
-            StrErrMsg = XmlMessage.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", FldValue, "")
+            StrErrText = strgen.FNReadResource("V031", strlang, "MSG")
+            FldMsg = clsXMLMessage.FnAssgnMsgParam(FldCaption, StrErrText)
+            StrErrMsg = XmlMessage.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", FldMsg, "")
             Ret(0) = "0"
             Ret(1) = StrErrMsg
         End If
@@ -99,24 +99,24 @@ Public Class BL_ReportGeneration_Add
         Dim XmlMessage As New clsXMLMessage
         Dim Ret(2) As String
         Dim strgen As New StrManip
-        Dim StrErrCode As String
-        Dim FldName, FldValue, Compname, FldCaption As String
+        Dim StrErrText As String
+        Dim FldName, FldMsg, Compname, FldCaption As String
         If ObjDAL.IsPrdChrgID(UniqueId, CallerTypeId) Then
             Compname = "FRW_tBRuleLnk"
             FldName = "CallerTypeId"
             FldCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, Compname, FldName)
-            StrErrCode = strgen.FNReadResource("V023", strlang, "MSG")
-            FldValue = clsXMLMessage.FnAssgnMsgParam(FldCaption, StrErrCode)
-            StrErrMsg = XmlMessage.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", FldValue, "")
+            StrErrText = strgen.FNReadResource("V023", strlang, "MSG")
+            FldMsg = clsXMLMessage.FnAssgnMsgParam(FldCaption, StrErrText)
+            StrErrMsg = XmlMessage.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", FldMsg, "")
             Ret(0) = "-1"
             Ret(1) = StrErrMsg
         Else
             Compname = "FRW_tBRuleLnk"
             FldName = "CallerTypeId"
             FldCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, Compname, FldName)
-            StrErrCode = strgen.FNReadResource("V031", strlang, "MSG")
-            FldValue = clsXMLMessage.FnAssgnMsgParam(FldCaption, StrErrCode)
-            StrErrMsg = XmlMessage.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", FldValue, "")
+            StrErrText = strgen.FNReadResource("V031", strlang, "MSG")
+            FldMsg = clsXMLMessage.FnAssgnMsgParam(FldCaption, StrErrText)
+            StrErrMsg = XmlMessage.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", FldMsg, "")
             Ret(0) = "0"
             Ret(1) = StrErrMsg
         End If
@@ -132,8 +132,8 @@ Public Class BL_ReportGeneration_Add
         Dim xmlMessage As New clsXMLMessage
         Dim Ret(2) As String
         Dim strgen As New StrManip
-        Dim StrErrCode As String
-        Dim FldName, FldValue, Compname, FldCaption As String
+        Dim StrErrText As String
+        Dim FldName, FldMsg, Compname, FldCaption As String
         Dim IsValidItems As Boolean
         IsValidItems = True
         ' The Integer -1 is stored as the string "-1". It stays the result when every row passes,
@@ -153,9 +153,9 @@ Public Class BL_ReportGeneration_Add
                 Compname = "FRW_tReportMain"
                 FldName = "ReportCode"
                 FldCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, Compname, FldName)
-                StrErrCode = strgen.FNReadResource("V031", strlang, "MSG")
-                FldValue = clsXMLMessage.FnAssgnMsgParam(FldCaption, StrErrCode)
-                StrErrMsg = xmlMessage.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", FldValue, "")
+                StrErrText = strgen.FNReadResource("V031", strlang, "MSG")
+                FldMsg = clsXMLMessage.FnAssgnMsgParam(FldCaption, StrErrText)
+                StrErrMsg = xmlMessage.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", FldMsg, "")
                 Ret(0) = 0
                 Ret(1) = StrErrMsg
                 ' Stops at the first code FnValidHeadCode rejects, so at most one message is added
@@ -176,24 +176,24 @@ Public Class BL_ReportGeneration_Add
         Dim XmlMessage As New clsXMLMessage
         Dim Ret(2) As String
         Dim strgen As New StrManip
-        Dim StrSuccMsg, StrErrCode As String
-        Dim FldName, FldValue, CaptionFile, MethName, Compname, FldCaption As String
+        Dim StrSuccMsg, StrErrText As String
+        Dim FldName, FldMsg, CaptionFile, MethName, Compname, FldCaption As String
         If ObjDAL.Isoperation(UniqueId, OprtnID) Then
             Compname = "SAM_tBusnsAcctTrfmapng"
             FldName = "OprtnID"
             FldCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, Compname, FldName)
-            StrErrCode = strgen.FNReadResource("V023", strlang, "MSG")
-            FldValue = clsXMLMessage.FnAssgnMsgParam(FldCaption, StrErrCode)
-            StrErrMsg = XmlMessage.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", FldValue, "")
+            StrErrText = strgen.FNReadResource("V023", strlang, "MSG")
+            FldMsg = clsXMLMessage.FnAssgnMsgParam(FldCaption, StrErrText)
+            StrErrMsg = XmlMessage.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", FldMsg, "")
             Ret(0) = "-1"
             Ret(1) = StrErrMsg
         Else
             Compname = "SAM_tBusnsAcctTrfmapng"
             FldName = "OprtnID"
             FldCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, Compname, FldName)
-            StrErrCode = strgen.FNReadResource("V031", strlang, "MSG")
-            FldValue = clsXMLMessage.FnAssgnMsgParam(FldCaption, StrErrCode)
-            StrErrMsg = XmlMessage.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", FldValue, "")
+            StrErrText = strgen.FNReadResource("V031", strlang, "MSG")
+            FldMsg = clsXMLMessage.FnAssgnMsgParam(FldCaption, StrErrText)
+            StrErrMsg = XmlMessage.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", FldMsg, "")
             Ret(0) = "0"
             Ret(1) = StrErrMsg
         End If
@@ -209,24 +209,24 @@ Public Class BL_ReportGeneration_Add
         Dim XmlMessage As New clsXMLMessage
         Dim Ret(2) As String
         Dim strgen As New StrManip
-        Dim StrSuccMsg, StrErrCode As String
-        Dim FldName, FldValue, CaptionFile, MethName, Compname, FldCaption As String
+        Dim StrSuccMsg, StrErrText As String
+        Dim FldName, FldMsg, CaptionFile, MethName, Compname, FldCaption As String
         If ObjDAL.IsoperationIDExists(UniqueId, OprtnID) Then
             Compname = "SAM_tBusnsAcctTrfmapng"
             FldName = "OprtnID"
             FldCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, Compname, FldName)
-            StrErrCode = strgen.FNReadResource("V023", strlang, "MSG")
-            FldValue = clsXMLMessage.FnAssgnMsgParam(FldCaption, StrErrCode)
-            StrErrMsg = XmlMessage.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", FldValue, "")
+            StrErrText = strgen.FNReadResource("V023", strlang, "MSG")
+            FldMsg = clsXMLMessage.FnAssgnMsgParam(FldCaption, StrErrText)
+            StrErrMsg = XmlMessage.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", FldMsg, "")
             Ret(0) = "-1"
             Ret(1) = StrErrMsg
         Else
             Compname = "SAM_tBusnsAcctTrfmapng"
             FldName = "OprtnID"
             FldCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, Compname, FldName)
-            StrErrCode = strgen.FNReadResource("V031", strlang, "MSG")
-            FldValue = clsXMLMessage.FnAssgnMsgParam(FldCaption, StrErrCode)
-            StrErrMsg = XmlMessage.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", FldValue, "")
+            StrErrText = strgen.FNReadResource("V031", strlang, "MSG")
+            FldMsg = clsXMLMessage.FnAssgnMsgParam(FldCaption, StrErrText)
+            StrErrMsg = XmlMessage.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", FldMsg, "")
             Ret(0) = "0"
             Ret(1) = StrErrMsg
         End If
@@ -238,24 +238,24 @@ Public Class BL_ReportGeneration_Add
         Dim XmlMessage As New clsXMLMessage
         Dim Ret(2) As String
         Dim strgen As New StrManip
-        Dim StrSuccMsg, StrErrCode As String
-        Dim FldName, FldValue, CaptionFile, MethName, Compname, FldCaption As String
+        Dim StrSuccMsg, StrErrText As String
+        Dim FldName, FldMsg, CaptionFile, MethName, Compname, FldCaption As String
         If ObjDAL.IsOperationCheck(UniqueId, OprtnID) Then
             Compname = "SAM_tBusnsAcctTrfmapng"
             FldName = "OprtnID"
             FldCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, Compname, FldName)
-            StrErrCode = strgen.FNReadResource("V023", strlang, "MSG")
-            FldValue = clsXMLMessage.FnAssgnMsgParam(FldCaption, StrErrCode)
-            StrErrMsg = XmlMessage.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", FldValue, "")
+            StrErrText = strgen.FNReadResource("V023", strlang, "MSG")
+            FldMsg = clsXMLMessage.FnAssgnMsgParam(FldCaption, StrErrText)
+            StrErrMsg = XmlMessage.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", FldMsg, "")
             Ret(0) = "-1"
             Ret(1) = StrErrMsg
         Else
             Compname = "SAM_tBusnsAcctTrfmapng"
             FldName = "OprtnID"
             FldCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, Compname, FldName)
-            StrErrCode = strgen.FNReadResource("V031", strlang, "MSG")
-            FldValue = clsXMLMessage.FnAssgnMsgParam(FldCaption, StrErrCode)
-            StrErrMsg = XmlMessage.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", FldValue, "")
+            StrErrText = strgen.FNReadResource("V031", strlang, "MSG")
+            FldMsg = clsXMLMessage.FnAssgnMsgParam(FldCaption, StrErrText)
+            StrErrMsg = XmlMessage.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", FldMsg, "")
             Ret(0) = "0"
             Ret(1) = StrErrMsg
         End If
