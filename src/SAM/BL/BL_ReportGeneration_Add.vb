@@ -134,8 +134,6 @@ Public Class BL_ReportGeneration_Add
         Dim strgen As New StrManip
         Dim StrErrText As String
         Dim FldName, FldMsg, Compname, FldCaption As String
-        Dim IsValidItems As Boolean
-        IsValidItems = True
         ' The Integer -1 is stored as the string "-1". It stays the result when every row passes,
         ' including an empty grid, and Ret(1) is then Nothing rather than a message.
         Ret(0) = -1
