@@ -134,9 +134,9 @@ Public Class BL_ReportGeneration_Add
         Dim strgen As New StrManip
         Dim StrErrText As String
         Dim FldName, FldMsg, Compname, FldCaption As String
-        ' The Integer -1 is stored as the string "-1". It stays the result when every row passes,
-        ' including an empty grid, and Ret(1) is then Nothing rather than a message.
-        Ret(0) = -1
+        ' Stays "-1" when every row passes, including an empty grid, and Ret(1) is then Nothing
+        ' rather than a message.
+        Ret(0) = "-1"
         Ds = strgen.FnXMLToDS(DataXml, "")
         ' DataXml wraps the grid: the first row of its TBLCONTROL table carries the grid rows as
         ' an XML string in RPTGRD_GrdXml, which is parsed a second time here. A DataXml without
@@ -154,7 +154,7 @@ Public Class BL_ReportGeneration_Add
                 StrErrText = strgen.FNReadResource("V031", strlang, "MSG")
                 FldMsg = clsXMLMessage.FnAssgnMsgParam(FldCaption, StrErrText)
                 StrErrMsg = xmlMessage.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", FldMsg, "")
-                Ret(0) = 0
+                Ret(0) = "0"
                 Ret(1) = StrErrMsg
                 ' Stops at the first code FnValidHeadCode rejects, so at most one message is added
                 ' however many rows fail.
