@@ -60,28 +60,26 @@ Public Class BL_A_CTransferMapping_Add
         Dim ArrErrMsg(0 To 2) As String
         Dim ObjBusinessLayer As New THEMEPROCBSFRW.FRW.TTDeveloper.StrManip
         Dim ObjTXMLMSg As New clsXMLMessage
-        Dim StrMsgParam, strcode, StrRet, Strgridname, strFieldName, StrMsgTag, StrFldName As String
+        Dim StrMsgText, strcode, StrRet, Strgridname, strFieldName, StrMsgTag, StrTblName As String
         If ObjDAL.IsoperationID(UniqueId, OprtnID) Then
 
-            StrFldName = "SAM_tBusnsAcctTrfmapng"
+            StrTblName = "SAM_tBusnsAcctTrfmapng"
             strFieldName = "OprtnID"
-            StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrFldName, strFieldName)
-            StrMsgParam = ObjBusinessLayer.FNReadResource("V023", strlang, "MSG")
-            Dim strMsg As String = clsXMLMessage.FnAssgnMsgParam(StrMsgTag, StrMsgParam)
+            StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTblName, strFieldName)
+            StrMsgText = ObjBusinessLayer.FNReadResource("V023", strlang, "MSG")
             ' StrErrMsg is passed by value, so the appended text reaches the caller only through
             ' slot 1.
-            StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", strMsg, "")
+            StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", clsXMLMessage.FnAssgnMsgParam(StrMsgTag, StrMsgText), "")
             ArrErrMsg(0) = "-1"
             ArrErrMsg(1) = StrErrMsg
 
         Else
 
-            StrFldName = "SAM_tBusnsAcctTrfmapng"
+            StrTblName = "SAM_tBusnsAcctTrfmapng"
             strFieldName = "OprtnID"
-            StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrFldName, strFieldName)
-            StrMsgParam = ObjBusinessLayer.FNReadResource("V031", strlang, "MSG")
-            Dim strMsg As String = clsXMLMessage.FnAssgnMsgParam(StrMsgTag, StrMsgParam)
-            StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", strMsg, "")
+            StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTblName, strFieldName)
+            StrMsgText = ObjBusinessLayer.FNReadResource("V031", strlang, "MSG")
+            StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", clsXMLMessage.FnAssgnMsgParam(StrMsgTag, StrMsgText), "")
             ArrErrMsg(0) = "0"
             ArrErrMsg(1) = StrErrMsg
 
@@ -99,26 +97,24 @@ Public Class BL_A_CTransferMapping_Add
         Dim ArrErrMsg(0 To 2) As String
         Dim ObjBusinessLayer As New THEMEPROCBSFRW.FRW.TTDeveloper.StrManip
         Dim ObjTXMLMSg As New clsXMLMessage
-        Dim StrMsgParam, strcode, StrRet, Strgridname, strFieldName, StrMsgTag, StrFldName As String
+        Dim StrMsgText, strcode, StrRet, Strgridname, strFieldName, StrMsgTag, StrTblName As String
         If ObjDAL.IsOpCOm(UniqueId, OprtnID) Then
 
-            StrFldName = "SAM_tBusnsAcctTrfmapng"
+            StrTblName = "SAM_tBusnsAcctTrfmapng"
             strFieldName = "OprtnID"
-            StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrFldName, strFieldName)
-            StrMsgParam = ObjBusinessLayer.FNReadResource("V023", strlang, "MSG")
-            Dim strMsg As String = clsXMLMessage.FnAssgnMsgParam(StrMsgTag, StrMsgParam)
-            StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", strMsg, "")
+            StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTblName, strFieldName)
+            StrMsgText = ObjBusinessLayer.FNReadResource("V023", strlang, "MSG")
+            StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", clsXMLMessage.FnAssgnMsgParam(StrMsgTag, StrMsgText), "")
             ArrErrMsg(0) = "-1"
             ArrErrMsg(1) = StrErrMsg
 
         Else
 
-            StrFldName = "SAM_tBusnsAcctTrfmapng"
+            StrTblName = "SAM_tBusnsAcctTrfmapng"
             strFieldName = "OprtnID"
-            StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrFldName, strFieldName)
-            StrMsgParam = ObjBusinessLayer.FNReadResource("V031", strlang, "MSG")
-            Dim strMsg As String = clsXMLMessage.FnAssgnMsgParam(StrMsgTag, StrMsgParam)
-            StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", strMsg, "")
+            StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTblName, strFieldName)
+            StrMsgText = ObjBusinessLayer.FNReadResource("V031", strlang, "MSG")
+            StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", clsXMLMessage.FnAssgnMsgParam(StrMsgTag, StrMsgText), "")
             ArrErrMsg(0) = "0"
             ArrErrMsg(1) = StrErrMsg
 
@@ -137,17 +133,16 @@ Public Class BL_A_CTransferMapping_Add
         Dim ObjTTdll As New THEMEPROCBSFRW.FRW.TTDeveloper.StrManip
         Dim strOprtnID As String
         Dim ObjTXMLMSg As New clsXMLMessage
-        Dim blnresult As Boolean = True
         Dim strobj As String
         Dim ds, ds1, ds2 As DataSet
         ds = New DataSet
-        ArrErrMsg(0) = CStr(-1)
+        ArrErrMsg(0) = "-1"
         ' DataXml is parsed twice, because the first row of its TBLCONTROL table carries the grid
         ' as XML in OPGRD_GrdXml. A missing TBLCONTROL table, or one with no rows, throws here.
         ds = ObjTTdll.FnXMLToDS(DataXml, "")
         ds = ObjTTdll.FnXMLToDS(ds.Tables("TBLCONTROL").Rows(0)("OPGRD_GrdXml"), "")
         ds.Tables(0).TableName = "SAM_tBusnsAcctTrfMapng"
-        Dim strMsgParam, strcode, strFieldName, strRet, Strgridname, StrMsgTag As String
+        Dim strMsgText, strcode, strFieldName, strRet, Strgridname, StrMsgTag As String
         For i As Integer = 0 To ds.Tables(0).Rows.Count - 1
             ' CStr throws on a DBNull cell, so every row needs an AllowedOprtnID value.
             strOprtnID = CStr(ds.Tables(0).Rows(i)("AllowedOprtnID"))
@@ -158,14 +153,13 @@ Public Class BL_A_CTransferMapping_Add
                 strcode = "V031"
 
 
-                Dim str As String = "SAM_tBusnsAcctTrfMapng"
+                Dim strTblName As String = "SAM_tBusnsAcctTrfMapng"
                 strFieldName = "AllowedOprtnID"
-                StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, str, strFieldName)
+                StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTblName, strFieldName)
 
-                strMsgParam = ObjTTdll.FNReadResource(strcode, strlang, "MSG")
-                Dim strMsg As String = clsXMLMessage.FnAssgnMsgParam(StrMsgTag, strMsgParam)
-                StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, strcode, "VALIDATION", strMsg, "")
-                ArrErrMsg(0) = CStr(0)
+                strMsgText = ObjTTdll.FNReadResource(strcode, strlang, "MSG")
+                StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, strcode, "VALIDATION", clsXMLMessage.FnAssgnMsgParam(StrMsgTag, strMsgText), "")
+                ArrErrMsg(0) = "0"
                 ArrErrMsg(1) = StrErrMsg
                 ' Stops at the first failing row, so each call appends at most one message and
                 ' later rows go unchecked.
@@ -180,14 +174,13 @@ Public Class BL_A_CTransferMapping_Add
 
                 ' The label comes from the operation master caption, so the message names the
                 ' header operation field rather than the grid column.
-                Dim str As String = "SAM_tBusnsOprtnMst"
+                Dim strTblName As String = "SAM_tBusnsOprtnMst"
                 strFieldName = "OprtnID"
-                StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, str, strFieldName)
+                StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTblName, strFieldName)
 
-                strMsgParam = ObjTTdll.FNReadResource(strcode, strlang, "MSG")
-                Dim strMsg As String = clsXMLMessage.FnAssgnMsgParam(StrMsgTag, strMsgParam)
-                StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, strcode, "VALIDATION", strMsg, "")
-                ArrErrMsg(0) = CStr(0)
+                strMsgText = ObjTTdll.FNReadResource(strcode, strlang, "MSG")
+                StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, strcode, "VALIDATION", clsXMLMessage.FnAssgnMsgParam(StrMsgTag, strMsgText), "")
+                ArrErrMsg(0) = "0"
                 ArrErrMsg(1) = StrErrMsg
                 Exit For
 
@@ -206,15 +199,14 @@ Public Class BL_A_CTransferMapping_Add
         Dim ObjTTdll As New THEMEPROCBSFRW.FRW.TTDeveloper.StrManip
         Dim strPrdId, strPrdchrgID As String
         Dim ObjTXMLMSg As New clsXMLMessage
-        Dim blnresult As Boolean = True
         Dim strobj As String
         Dim ds, ds1, ds2 As DataSet
         ds = New DataSet
-        ArrErrMsg(0) = CStr(-1)
+        ArrErrMsg(0) = "-1"
         ds = ObjTTdll.FnXMLToDS(DataXml, "")
         ds = ObjTTdll.FnXMLToDS(ds.Tables("TBLCONTROL").Rows(0)("ChrgDetls_GrdXml"), "")
         ds.Tables(0).TableName = "SAM_tChrgBOLnk"
-        Dim strMsgParam, strcode, strFieldName, strRet, Strgridname, StrMsgTag As String
+        Dim strMsgText, strcode, strFieldName, strRet, Strgridname, StrMsgTag As String
         For i As Integer = 0 To ds.Tables(0).Rows.Count - 1
             strPrdId = CStr(ds.Tables(0).Rows(i)("PrdID"))
             ' Both cells are read before either check runs. A DBNull in either column throws, even
@@ -225,14 +217,13 @@ Public Class BL_A_CTransferMapping_Add
                 strcode = "V031"
 
 
-                Dim str As String = "SAM_tChrgBOLnk"
+                Dim strTblName As String = "SAM_tChrgBOLnk"
                 strFieldName = "PrdID"
-                StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, str, strFieldName)
+                StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTblName, strFieldName)
 
-                strMsgParam = ObjTTdll.FNReadResource(strcode, strlang, "MSG")
-                Dim strMsg As String = clsXMLMessage.FnAssgnMsgParam(StrMsgTag, strMsgParam)
-                StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, strcode, "VALIDATION", strMsg, "")
-                ArrErrMsg(0) = CStr(0)
+                strMsgText = ObjTTdll.FNReadResource(strcode, strlang, "MSG")
+                StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, strcode, "VALIDATION", clsXMLMessage.FnAssgnMsgParam(StrMsgTag, strMsgText), "")
+                ArrErrMsg(0) = "0"
                 ArrErrMsg(1) = StrErrMsg
                 Exit For
 
@@ -242,14 +233,13 @@ Public Class BL_A_CTransferMapping_Add
                 strcode = "V031"
 
 
-                Dim str As String = "SAM_tPrdChrgHdr"
+                Dim strTblName As String = "SAM_tPrdChrgHdr"
                 strFieldName = "PrdChrgID"
-                StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, str, strFieldName)
+                StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, strTblName, strFieldName)
 
-                strMsgParam = ObjTTdll.FNReadResource(strcode, strlang, "MSG")
-                Dim strMsg As String = clsXMLMessage.FnAssgnMsgParam(StrMsgTag, strMsgParam)
-                StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, strcode, "VALIDATION", strMsg, "")
-                ArrErrMsg(0) = CStr(0)
+                strMsgText = ObjTTdll.FNReadResource(strcode, strlang, "MSG")
+                StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, strcode, "VALIDATION", clsXMLMessage.FnAssgnMsgParam(StrMsgTag, strMsgText), "")
+                ArrErrMsg(0) = "0"
                 ArrErrMsg(1) = StrErrMsg
                 Exit For
 
@@ -268,26 +258,24 @@ Public Class BL_A_CTransferMapping_Add
         Dim ArrErrMsg(0 To 2) As String
         Dim ObjBusinessLayer As New THEMEPROCBSFRW.FRW.TTDeveloper.StrManip
         Dim ObjTXMLMSg As New clsXMLMessage
-        Dim StrMsgParam, strcode, StrRet, Strgridname, strFieldName, StrMsgTag, StrFldName As String
+        Dim StrMsgText, strcode, StrRet, Strgridname, strFieldName, StrMsgTag, StrTblName As String
         If ObjDAL.Isoperation(UniqueId, OprtnID) Then
 
-            StrFldName = "SAM_tBusnsAcctTrfmapng"
+            StrTblName = "SAM_tBusnsAcctTrfmapng"
             strFieldName = "OprtnID"
-            StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrFldName, strFieldName)
-            StrMsgParam = ObjBusinessLayer.FNReadResource("V023", strlang, "MSG")
-            Dim strMsg As String = clsXMLMessage.FnAssgnMsgParam(StrMsgTag, StrMsgParam)
-            StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", strMsg, "")
+            StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTblName, strFieldName)
+            StrMsgText = ObjBusinessLayer.FNReadResource("V023", strlang, "MSG")
+            StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", clsXMLMessage.FnAssgnMsgParam(StrMsgTag, StrMsgText), "")
             ArrErrMsg(0) = "-1"
             ArrErrMsg(1) = StrErrMsg
 
         Else
 
-            StrFldName = "SAM_tBusnsAcctTrfmapng"
+            StrTblName = "SAM_tBusnsAcctTrfmapng"
             strFieldName = "OprtnID"
-            StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrFldName, strFieldName)
-            StrMsgParam = ObjBusinessLayer.FNReadResource("V031", strlang, "MSG")
-            Dim strMsg As String = clsXMLMessage.FnAssgnMsgParam(StrMsgTag, StrMsgParam)
-            StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", strMsg, "")
+            StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTblName, strFieldName)
+            StrMsgText = ObjBusinessLayer.FNReadResource("V031", strlang, "MSG")
+            StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", clsXMLMessage.FnAssgnMsgParam(StrMsgTag, StrMsgText), "")
             ArrErrMsg(0) = "0"
             ArrErrMsg(1) = StrErrMsg
 
@@ -302,26 +290,24 @@ Public Class BL_A_CTransferMapping_Add
         Dim ArrErrMsg(0 To 2) As String
         Dim ObjBusinessLayer As New THEMEPROCBSFRW.FRW.TTDeveloper.StrManip
         Dim ObjTXMLMSg As New clsXMLMessage
-        Dim StrMsgParam, strcode, StrRet, Strgridname, strFieldName, StrMsgTag, StrFldName As String
+        Dim StrMsgText, strcode, StrRet, Strgridname, strFieldName, StrMsgTag, StrTblName As String
         If ObjDAL.IsoperationIDExists(UniqueId, OprtnID) Then
 
-            StrFldName = "SAM_tBusnsAcctTrfmapng"
+            StrTblName = "SAM_tBusnsAcctTrfmapng"
             strFieldName = "OprtnID"
-            StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrFldName, strFieldName)
-            StrMsgParam = ObjBusinessLayer.FNReadResource("V023", strlang, "MSG")
-            Dim strMsg As String = clsXMLMessage.FnAssgnMsgParam(StrMsgTag, StrMsgParam)
-            StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", strMsg, "")
+            StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTblName, strFieldName)
+            StrMsgText = ObjBusinessLayer.FNReadResource("V023", strlang, "MSG")
+            StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", clsXMLMessage.FnAssgnMsgParam(StrMsgTag, StrMsgText), "")
             ArrErrMsg(0) = "-1"
             ArrErrMsg(1) = StrErrMsg
 
         Else
 
-            StrFldName = "SAM_tBusnsAcctTrfmapng"
+            StrTblName = "SAM_tBusnsAcctTrfmapng"
             strFieldName = "OprtnID"
-            StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrFldName, strFieldName)
-            StrMsgParam = ObjBusinessLayer.FNReadResource("V031", strlang, "MSG")
-            Dim strMsg As String = clsXMLMessage.FnAssgnMsgParam(StrMsgTag, StrMsgParam)
-            StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", strMsg, "")
+            StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTblName, strFieldName)
+            StrMsgText = ObjBusinessLayer.FNReadResource("V031", strlang, "MSG")
+            StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", clsXMLMessage.FnAssgnMsgParam(StrMsgTag, StrMsgText), "")
             ArrErrMsg(0) = "0"
             ArrErrMsg(1) = StrErrMsg
 
@@ -336,26 +322,24 @@ Public Class BL_A_CTransferMapping_Add
         Dim ArrErrMsg(0 To 2) As String
         Dim ObjBusinessLayer As New THEMEPROCBSFRW.FRW.TTDeveloper.StrManip
         Dim ObjTXMLMSg As New clsXMLMessage
-        Dim StrMsgParam, strcode, StrRet, Strgridname, strFieldName, StrMsgTag, StrFldName As String
+        Dim StrMsgText, strcode, StrRet, Strgridname, strFieldName, StrMsgTag, StrTblName As String
         If ObjDAL.IsOperationCheck(UniqueId, OprtnID) Then
 
-            StrFldName = "SAM_tBusnsAcctTrfmapng"
+            StrTblName = "SAM_tBusnsAcctTrfmapng"
             strFieldName = "OprtnID"
-            StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrFldName, strFieldName)
-            StrMsgParam = ObjBusinessLayer.FNReadResource("V023", strlang, "MSG")
-            Dim strMsg As String = clsXMLMessage.FnAssgnMsgParam(StrMsgTag, StrMsgParam)
-            StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", strMsg, "")
+            StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTblName, strFieldName)
+            StrMsgText = ObjBusinessLayer.FNReadResource("V023", strlang, "MSG")
+            StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", clsXMLMessage.FnAssgnMsgParam(StrMsgTag, StrMsgText), "")
             ArrErrMsg(0) = "-1"
             ArrErrMsg(1) = StrErrMsg
 
         Else
 
-            StrFldName = "SAM_tBusnsAcctTrfmapng"
+            StrTblName = "SAM_tBusnsAcctTrfmapng"
             strFieldName = "OprtnID"
-            StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrFldName, strFieldName)
-            StrMsgParam = ObjBusinessLayer.FNReadResource("V031", strlang, "MSG")
-            Dim strMsg As String = clsXMLMessage.FnAssgnMsgParam(StrMsgTag, StrMsgParam)
-            StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", strMsg, "")
+            StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTblName, strFieldName)
+            StrMsgText = ObjBusinessLayer.FNReadResource("V031", strlang, "MSG")
+            StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", clsXMLMessage.FnAssgnMsgParam(StrMsgTag, StrMsgText), "")
             ArrErrMsg(0) = "0"
             ArrErrMsg(1) = StrErrMsg
 
@@ -369,26 +353,24 @@ Public Class BL_A_CTransferMapping_Add
         Dim ArrErrMsg(0 To 2) As String
         Dim ObjBusinessLayer As New THEMEPROCBSFRW.FRW.TTDeveloper.StrManip
         Dim ObjTXMLMSg As New clsXMLMessage
-        Dim StrMsgParam, strcode, StrRet, Strgridname, strFieldName, StrMsgTag, StrFldName As String
+        Dim StrMsgText, strcode, StrRet, Strgridname, strFieldName, StrMsgTag, StrTblName As String
         If ObjDAL.IsoperationIDValid(UniqueId, OprtnID) Then
 
-            StrFldName = "SAM_tBusnsAcctTrfmapng"
+            StrTblName = "SAM_tBusnsAcctTrfmapng"
             strFieldName = "OprtnID"
-            StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrFldName, strFieldName)
-            StrMsgParam = ObjBusinessLayer.FNReadResource("V023", strlang, "MSG")
-            Dim strMsg As String = clsXMLMessage.FnAssgnMsgParam(StrMsgTag, StrMsgParam)
-            StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", strMsg, "")
+            StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTblName, strFieldName)
+            StrMsgText = ObjBusinessLayer.FNReadResource("V023", strlang, "MSG")
+            StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", clsXMLMessage.FnAssgnMsgParam(StrMsgTag, StrMsgText), "")
             ArrErrMsg(0) = "-1"
             ArrErrMsg(1) = StrErrMsg
 
         Else
 
-            StrFldName = "SAM_tBusnsAcctTrfmapng"
+            StrTblName = "SAM_tBusnsAcctTrfmapng"
             strFieldName = "OprtnID"
-            StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrFldName, strFieldName)
-            StrMsgParam = ObjBusinessLayer.FNReadResource("V031", strlang, "MSG")
-            Dim strMsg As String = clsXMLMessage.FnAssgnMsgParam(StrMsgTag, StrMsgParam)
-            StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", strMsg, "")
+            StrMsgTag = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTblName, strFieldName)
+            StrMsgText = ObjBusinessLayer.FNReadResource("V031", strlang, "MSG")
+            StrErrMsg = ObjTXMLMSg.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", clsXMLMessage.FnAssgnMsgParam(StrMsgTag, StrMsgText), "")
             ArrErrMsg(0) = "0"
             ArrErrMsg(1) = StrErrMsg
 

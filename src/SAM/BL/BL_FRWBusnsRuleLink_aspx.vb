@@ -58,13 +58,13 @@ Public Class BL_FRWBusnsRuleLink_aspx
         Dim ObjStr As New StrManip
         Dim ObjXMLUt As New clsXMLMessage
         Dim Result As Boolean
-        Dim StrCaption As String
-        Dim ObjScrCallerType As String
-        Dim ObjScrCallerTypeID As String
-        Dim ObjScrCallerTypeCap As String
-        Dim ObjScrCallerTypeIDCap As String
+        Dim StrErrText As String
+        Dim StrCallerTypeFld As String
+        Dim StrCallerTypeIdFld As String
+        Dim StrCallerTypeCaption As String
+        Dim StrCallerTypeIdCaption As String
         Dim StrMsg As String
-        Dim StrTemp As String
+        Dim StrFldMsg As String
         Dim StrTableName As String
         Dim StrColumnNames As String
         Dim StrColumnValues As String
@@ -74,26 +74,26 @@ Public Class BL_FRWBusnsRuleLink_aspx
         Result = ObjDAL.IsCallerType(UniqueId, CallerType, CallerTypeId)
         If Result = True Then
             StrTableName = "FRW_tBRuleLnk"
-            ObjScrCallerType = "CallerType"
-            ObjScrCallerTypeID = "CallerTypeId"
-            ObjScrCallerTypeCap = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTableName, ObjScrCallerType)
-            ObjScrCallerTypeIDCap = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTableName, ObjScrCallerTypeID)
+            StrCallerTypeFld = "CallerType"
+            StrCallerTypeIdFld = "CallerTypeId"
+            StrCallerTypeCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTableName, StrCallerTypeFld)
+            StrCallerTypeIdCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTableName, StrCallerTypeIdFld)
             ' The resource text is read in the caller's language, and the caller-type caption is
             ' then filled in as its message parameter.
-            StrCaption = ObjStr.FNReadResource("V023", strlang, "MSG")
-            StrTemp = clsXMLMessage.FnAssgnMsgParam(ObjScrCallerTypeCap, StrCaption)
-            StrErrMsg = ObjXMLUt.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", StrTemp)
+            StrErrText = ObjStr.FNReadResource("V023", strlang, "MSG")
+            StrFldMsg = clsXMLMessage.FnAssgnMsgParam(StrCallerTypeCaption, StrErrText)
+            StrErrMsg = ObjXMLUt.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", StrFldMsg)
             strArrRet(0) = "-1"
             strArrRet(1) = StrErrMsg
         Else
             StrTableName = "FRW_tBRuleLnk"
-            ObjScrCallerType = "CallerType"
-            ObjScrCallerTypeID = "CallerTypeId"
-            ObjScrCallerTypeCap = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTableName, ObjScrCallerType)
-            ObjScrCallerTypeIDCap = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTableName, ObjScrCallerTypeID)
-            StrCaption = ObjStr.FNReadResource("V031", strlang, "MSG")
-            StrTemp = clsXMLMessage.FnAssgnMsgParam(ObjScrCallerTypeCap, StrCaption)
-            StrErrMsg = ObjXMLUt.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", StrTemp)
+            StrCallerTypeFld = "CallerType"
+            StrCallerTypeIdFld = "CallerTypeId"
+            StrCallerTypeCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTableName, StrCallerTypeFld)
+            StrCallerTypeIdCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTableName, StrCallerTypeIdFld)
+            StrErrText = ObjStr.FNReadResource("V031", strlang, "MSG")
+            StrFldMsg = clsXMLMessage.FnAssgnMsgParam(StrCallerTypeCaption, StrErrText)
+            StrErrMsg = ObjXMLUt.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", StrFldMsg)
             strArrRet(0) = "0"
             strArrRet(1) = StrErrMsg
         End If
@@ -108,13 +108,13 @@ Public Class BL_FRWBusnsRuleLink_aspx
         Dim ObjStr As New StrManip
         Dim ObjXMLUt As New clsXMLMessage
         Dim Result As Boolean
-        Dim StrCaption As String
-        Dim ObjScrCallerType As String
-        Dim ObjScrCallerTypeID As String
-        Dim ObjScrCallerTypeCap As String
-        Dim ObjScrCallerTypeIDCap As String
+        Dim StrErrText As String
+        Dim StrCallerTypeFld As String
+        Dim StrCallerTypeIdFld As String
+        Dim StrCallerTypeCaption As String
+        Dim StrCallerTypeIdCaption As String
         Dim StrMsg As String
-        Dim StrTemp As String
+        Dim StrFldMsg As String
         Dim StrTableName As String
         Dim StrColumnNames As String
         Dim StrColumnValues As String
@@ -125,22 +125,22 @@ Public Class BL_FRWBusnsRuleLink_aspx
         Result = ObjDAL.IsValidCallerTypeID(UniqueId, CallerType, CallerTypeId)
         If Result = True Then
             StrTableName = "FRW_tBRuleLnk"
-            ObjScrCallerType = "CallerType"
-            ObjScrCallerTypeCap = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTableName, ObjScrCallerType)
-            StrCaption = ObjStr.FNReadResource("V023", strlang, "MSG")
-            StrTemp = clsXMLMessage.FnAssgnMsgParam(ObjScrCallerTypeCap, StrCaption)
-            StrErrMsg = ObjXMLUt.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", StrTemp)
+            StrCallerTypeFld = "CallerType"
+            StrCallerTypeCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTableName, StrCallerTypeFld)
+            StrErrText = ObjStr.FNReadResource("V023", strlang, "MSG")
+            StrFldMsg = clsXMLMessage.FnAssgnMsgParam(StrCallerTypeCaption, StrErrText)
+            StrErrMsg = ObjXMLUt.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", StrFldMsg)
             strArrRet(0) = "-1"
             strArrRet(1) = StrErrMsg
         Else
             StrTableName = "FRW_tBRuleLnk"
-            ObjScrCallerType = "CallerType"
-            ObjScrCallerTypeID = "CallerTypeId"
-            ObjScrCallerTypeCap = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTableName, ObjScrCallerType)
-            ObjScrCallerTypeIDCap = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTableName, ObjScrCallerTypeID)
-            StrCaption = ObjStr.FNReadResource("V031", strlang, "MSG")
-            StrTemp = clsXMLMessage.FnAssgnMsgParam(ObjScrCallerTypeCap, StrCaption)
-            StrErrMsg = ObjXMLUt.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", StrTemp)
+            StrCallerTypeFld = "CallerType"
+            StrCallerTypeIdFld = "CallerTypeId"
+            StrCallerTypeCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTableName, StrCallerTypeFld)
+            StrCallerTypeIdCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTableName, StrCallerTypeIdFld)
+            StrErrText = ObjStr.FNReadResource("V031", strlang, "MSG")
+            StrFldMsg = clsXMLMessage.FnAssgnMsgParam(StrCallerTypeCaption, StrErrText)
+            StrErrMsg = ObjXMLUt.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", StrFldMsg)
             strArrRet(0) = "0"
             strArrRet(1) = StrErrMsg
         End If
@@ -155,11 +155,11 @@ Public Class BL_FRWBusnsRuleLink_aspx
         Dim ObjStr As New StrManip
         Dim ObjXMLUt As New clsXMLMessage
         Dim ISPrdChrgID As Boolean
-        Dim StrCaption As String
-        Dim ObjScrCallerTypeID As String
-        Dim ObjScrCallerTypeIDCap As String
+        Dim StrErrText As String
+        Dim StrCallerTypeIdFld As String
+        Dim StrCallerTypeIdCaption As String
         Dim StrMsg As String
-        Dim StrTemp As String
+        Dim StrFldMsg As String
         Dim StrTableName As String
         Dim StrColumnNames As String
         Dim StrColumnValues As String
@@ -170,20 +170,20 @@ Public Class BL_FRWBusnsRuleLink_aspx
         ISPrdChrgID = ObjDAL.IsPrdChrgID(UniqueId, CallerTypeId)
         If ISPrdChrgID = True Then
             StrTableName = "FRW_tBRuleLnk"
-            ObjScrCallerTypeID = "CallerTypeId"
-            ObjScrCallerTypeIDCap = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTableName, ObjScrCallerTypeID)
-            StrCaption = ObjStr.FNReadResource("V023", strlang, "MSG")
-            StrTemp = clsXMLMessage.FnAssgnMsgParam(ObjScrCallerTypeIDCap, StrCaption)
-            StrErrMsg = ObjXMLUt.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", StrTemp)
+            StrCallerTypeIdFld = "CallerTypeId"
+            StrCallerTypeIdCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTableName, StrCallerTypeIdFld)
+            StrErrText = ObjStr.FNReadResource("V023", strlang, "MSG")
+            StrFldMsg = clsXMLMessage.FnAssgnMsgParam(StrCallerTypeIdCaption, StrErrText)
+            StrErrMsg = ObjXMLUt.FuncAppendMessage(StrErrMsg, "V023", "VALIDATION", StrFldMsg)
             strArrRet(0) = "-1"
             strArrRet(1) = StrErrMsg
         Else
             StrTableName = "FRW_tBRuleLnk"
-            ObjScrCallerTypeID = "CallerTypeId"
-            ObjScrCallerTypeIDCap = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTableName, ObjScrCallerTypeID)
-            StrCaption = ObjStr.FNReadResource("V031", strlang, "MSG")
-            StrTemp = clsXMLMessage.FnAssgnMsgParam(ObjScrCallerTypeIDCap, StrCaption)
-            StrErrMsg = ObjXMLUt.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", StrTemp)
+            StrCallerTypeIdFld = "CallerTypeId"
+            StrCallerTypeIdCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTableName, StrCallerTypeIdFld)
+            StrErrText = ObjStr.FNReadResource("V031", strlang, "MSG")
+            StrFldMsg = clsXMLMessage.FnAssgnMsgParam(StrCallerTypeIdCaption, StrErrText)
+            StrErrMsg = ObjXMLUt.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", StrFldMsg)
             strArrRet(0) = "0"
             strArrRet(1) = StrErrMsg
         End If
@@ -202,21 +202,18 @@ Public Class BL_FRWBusnsRuleLink_aspx
         Dim NRow As Integer
         Dim Strfields As String
         Dim DsCheck As New DataSet
-        Dim NErrorFound As Boolean = True
         Dim StrValue As String
         Dim [CType] As String
         Dim TFields As String
         Dim CTypeId As String
-        Dim ObjScrnName As String
-        Dim ObjFldName As String
-        Dim ObjScrnNameCap As String
-        Dim ObjFldNameCap As String
-        Dim StrCaption As String
-        Dim StrTemp As String
+        Dim StrTableName As String
+        Dim StrFldName As String
+        Dim StrTableCaption As String
+        Dim StrFldCaption As String
+        Dim StrErrText As String
+        Dim StrFldMsg As String
 
-        ' Assigning the Integer -1 to a String slot stores "-1" through implicit conversion, which
-        ' matches the codes the other checks return.
-        strArrRet(0) = -1
+        strArrRet(0) = "-1"
 
         ' The posted XML is parsed twice. The outer document carries a TBLCONTROL table whose
         ' first row holds the grid XML as a string, and that string is parsed into the rows
@@ -232,13 +229,13 @@ Public Class BL_FRWBusnsRuleLink_aspx
             StrValue = DsCheck.Tables(0).Rows(NRow).Item("BruleId")
 
             If ObjDAL.FnValidHeadCode(UniqueId, StrValue) = False Then
-                ObjScrnName = "FRW_tBRuleLnk"
-                ObjFldName = "BruleId"
-                ObjFldNameCap = clsXMLMessage.FnReadCaption(_ScrXmlCaption, ObjScrnName, ObjFldName)
-                StrCaption = ObjStr.FNReadResource("V031", strlang, "MSG")
-                StrTemp = clsXMLMessage.FnAssgnMsgParam(ObjFldNameCap, StrCaption)
-                StrErrMsg = ObjXMLUt.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", StrTemp)
-                strArrRet(0) = 0
+                StrTableName = "FRW_tBRuleLnk"
+                StrFldName = "BruleId"
+                StrFldCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTableName, StrFldName)
+                StrErrText = ObjStr.FNReadResource("V031", strlang, "MSG")
+                StrFldMsg = clsXMLMessage.FnAssgnMsgParam(StrFldCaption, StrErrText)
+                StrErrMsg = ObjXMLUt.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", StrFldMsg)
+                strArrRet(0) = "0"
                 strArrRet(1) = StrErrMsg
                 Exit For
             End If
@@ -258,20 +255,19 @@ Public Class BL_FRWBusnsRuleLink_aspx
         Dim NRow As Integer
         Dim Strfields As String
         Dim DsCheck As New DataSet
-        Dim NErrorFound As Boolean = True
         Dim StrValue As String
         Dim [CType] As String
         Dim TFields As String
         Dim CTypeId As String
-        Dim ObjScrnName As String
-        Dim ObjFldName As String
-        Dim ObjScrnNameCap As String
-        Dim ObjFldNameCap As String
-        Dim StrCaption As String
-        Dim StrTemp As String
+        Dim StrTableName As String
+        Dim StrFldName As String
+        Dim StrTableCaption As String
+        Dim StrFldCaption As String
+        Dim StrErrText As String
+        Dim StrFldMsg As String
         Dim PrdChrgID As String
 
-        strArrRet(0) = -1
+        strArrRet(0) = "-1"
 
         DsCheck = ObjStr.FnXMLToDS(DataXml, "")
         DsCheck = ObjStr.FnXMLToDS(DsCheck.Tables("TBLCONTROL").Rows(0).Item("ChrgDetls_GrdXml"))
@@ -281,26 +277,26 @@ Public Class BL_FRWBusnsRuleLink_aspx
             StrValue = DsCheck.Tables(0).Rows(NRow).Item("PrdID")
             PrdChrgID = DsCheck.Tables(0).Rows(NRow).Item("PrdChrgID")
             If ObjDAL.FnValidPrdID(UniqueId, StrValue) = False Then
-                ObjScrnName = "SAM_tChrgBOLnk"
-                ObjFldName = "PrdID"
-                ObjFldNameCap = clsXMLMessage.FnReadCaption(_ScrXmlCaption, ObjScrnName, ObjFldName)
-                StrCaption = ObjStr.FNReadResource("V031", strlang, "MSG")
-                StrTemp = clsXMLMessage.FnAssgnMsgParam(ObjFldNameCap, StrCaption)
-                StrErrMsg = ObjXMLUt.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", StrTemp)
-                strArrRet(0) = 0
+                StrTableName = "SAM_tChrgBOLnk"
+                StrFldName = "PrdID"
+                StrFldCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTableName, StrFldName)
+                StrErrText = ObjStr.FNReadResource("V031", strlang, "MSG")
+                StrFldMsg = clsXMLMessage.FnAssgnMsgParam(StrFldCaption, StrErrText)
+                StrErrMsg = ObjXMLUt.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", StrFldMsg)
+                strArrRet(0) = "0"
                 strArrRet(1) = StrErrMsg
                 Exit For
             End If
             ' Reached only when the row's PrdID passed. The caption comes from the SAM_tPrdChrgHdr
             ' screen entry, so the message names the charge field.
             If ObjDAL.FnValidPrdChrgID(UniqueId, PrdChrgID) = False Then
-                ObjScrnName = "SAM_tPrdChrgHdr"
-                ObjFldName = "PrdChrgID"
-                ObjFldNameCap = clsXMLMessage.FnReadCaption(_ScrXmlCaption, ObjScrnName, ObjFldName)
-                StrCaption = ObjStr.FNReadResource("V031", strlang, "MSG")
-                StrTemp = clsXMLMessage.FnAssgnMsgParam(ObjFldNameCap, StrCaption)
-                StrErrMsg = ObjXMLUt.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", StrTemp)
-                strArrRet(0) = 0
+                StrTableName = "SAM_tPrdChrgHdr"
+                StrFldName = "PrdChrgID"
+                StrFldCaption = clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTableName, StrFldName)
+                StrErrText = ObjStr.FNReadResource("V031", strlang, "MSG")
+                StrFldMsg = clsXMLMessage.FnAssgnMsgParam(StrFldCaption, StrErrText)
+                StrErrMsg = ObjXMLUt.FuncAppendMessage(StrErrMsg, "V031", "VALIDATION", StrFldMsg)
+                strArrRet(0) = "0"
                 strArrRet(1) = StrErrMsg
                 Exit For
             End If

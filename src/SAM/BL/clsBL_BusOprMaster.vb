@@ -31,7 +31,7 @@ Public Class clsBL_BusOprMaster
     Dim strMnuId As String
     Dim mode As String
     Dim strlang As String
-    Dim strscreenxml As String
+    Dim strgridid As String
     Dim dsxml As DataSet
     Dim strid As String
     Dim intA As Integer
@@ -84,8 +84,7 @@ Public Class clsBL_BusOprMaster
 
                     StrMsgParam = objxml.FnReadCaption(_ScrXmlCaption, StrtblNm, StrFldNm)
                     strerrmsg1 = objttdev.FNReadResource("V002", strlang, "MSG")
-                    Dim strdesc As String = objxml.FnAssgnMsgParam(StrMsgParam, strerrmsg1)
-                    strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", strdesc, "")
+                    strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", objxml.FnAssgnMsgParam(StrMsgParam, strerrmsg1), "")
                     arrpar(1) = strerrmsg
                     arrpar(0) = "0"
                 End If
@@ -93,8 +92,7 @@ Public Class clsBL_BusOprMaster
                 If (arrpar(0) = "-1") Then
                     StrMsgParam = objxml.FnReadCaption(_ScrXmlCaption, StrtblNm, StrFldNm)
                     strerrmsg1 = objttdev.FNReadResource("V023", strlang, "MSG")
-                    Dim strdesc As String = objxml.FnAssgnMsgParam(StrMsgParam, strerrmsg1)
-                    strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V023", "VALIDATION", strdesc, "")
+                    strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V023", "VALIDATION", objxml.FnAssgnMsgParam(StrMsgParam, strerrmsg1), "")
                     arrpar(1) = strerrmsg
                     arrpar(0) = "0"
                     strarr(0) = "0"
@@ -159,8 +157,7 @@ Public Class clsBL_BusOprMaster
             If arrpar(0) = "0" Then
                 StrMsgParam = objxml.FnReadCaption(_ScrXmlCaption, StrtblNm, StrFldNm)
                 strerrmsg1 = objttdev.FNReadResource("V002", strlang, "MSG")
-                Dim strdesc As String = objxml.FnAssgnMsgParam(StrMsgParam, strerrmsg1)
-                strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", strdesc, "")
+                strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", objxml.FnAssgnMsgParam(StrMsgParam, strerrmsg1), "")
                 arrpar(1) = strerrmsg
                 arrpar(0) = "0"
             End If
@@ -268,8 +265,8 @@ Public Class clsBL_BusOprMaster
             strid = ds.Tables(1).Rows(0)("OperationDetails")
             dsxml = objTDll.FnXMLToDS(strid, "")
             For intA = 0 To dsxml.Tables(0).Rows.Count - 1
-                strscreenxml = dsxml.Tables(0).Rows(intA)("GLHeadId")
-                arrPar = objdalcom.Fn_sChkValidGLHead(struniqueid, strscreenxml)
+                strgridid = dsxml.Tables(0).Rows(intA)("GLHeadId")
+                arrPar = objdalcom.Fn_sChkValidGLHead(struniqueid, strgridid)
                 ' One V009 message is added per failing row, not one per call.
                 If arrPar(0) = "0" Then
                     _msg = objttdev.FNReadResource("V009", strlang, "MSG")
@@ -282,8 +279,8 @@ Public Class clsBL_BusOprMaster
             strid = ds.Tables(1).Rows(0)("OperationDetails")
             dsxml = objTDll.FnXMLToDS(strid, "")
             For intA = 0 To dsxml.Tables(0).Rows.Count - 1
-                strscreenxml = dsxml.Tables(0).Rows(intA)("OptnTypeId")
-                arrPar = objdalcom.Fn_sChkValidOptnTy(struniqueid, strscreenxml)
+                strgridid = dsxml.Tables(0).Rows(intA)("OptnTypeId")
+                arrPar = objdalcom.Fn_sChkValidOptnTy(struniqueid, strgridid)
                 If arrPar(0) = "0" Then
                     _msg = objttdev.FNReadResource("V010", strlang, "MSG")
                     strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V010", "VALIDATION", _msg, "")
@@ -295,8 +292,8 @@ Public Class clsBL_BusOprMaster
             strid = ds.Tables(1).Rows(0)("SettlementDetails")
             dsxml = objTDll.FnXMLToDS(strid, "")
             For intA = 0 To dsxml.Tables(0).Rows.Count - 1
-                strscreenxml = dsxml.Tables(0).Rows(intA)("SetlmntId")
-                arrPar = objdalcom.Fn_sChkValidSetlmntId(struniqueid, strscreenxml)
+                strgridid = dsxml.Tables(0).Rows(intA)("SetlmntId")
+                arrPar = objdalcom.Fn_sChkValidSetlmntId(struniqueid, strgridid)
                 If arrPar(0) = "0" Then
                     _msg = objttdev.FNReadResource("V011", strlang, "MSG")
                     strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V011", "VALIDATION", _msg, "")
@@ -362,8 +359,7 @@ Public Class clsBL_BusOprMaster
             If arrpar(0) = "0" Then
                 StrMsgParam = objxml.FnReadCaption(_ScrXmlCaption, StrtblNm, StrFldNm)
                 strerrmsg1 = objttdev.FNReadResource("V002", strlang, "MSG")
-                Dim strdesc As String = objxml.FnAssgnMsgParam(StrMsgParam, strerrmsg1)
-                strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", strdesc, "")
+                strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", objxml.FnAssgnMsgParam(StrMsgParam, strerrmsg1), "")
                 arrpar(1) = strerrmsg
                 arrpar(0) = "0"
             End If
@@ -381,21 +377,20 @@ Public Class clsBL_BusOprMaster
         End Try
     End Function
     ''' <summary>
-    ''' Assigning -1 stores "-1" through implicit conversion. DetailXML is parsed, so XML that
-    ''' cannot be parsed throws. Otherwise slot 0 is always "-1" and slot 1 stays Nothing.
+    ''' DetailXML is parsed, so XML that cannot be parsed throws. Otherwise slot 0 is always "-1"
+    ''' and slot 1 stays Nothing.
     ''' </summary>
     Public Function FnGridvalidation(ByVal UniqueId As String, ByVal DetailXML As String) As String()
         Dim strarr(2) As String
-        Dim tblmenu As DataSet
+        Dim dsdetail As DataSet
         Dim objmanip As New TTDeveloper.StrManip
         Dim objXMLMsg As New TTXMLMessage.clsXMLMessage
-        tblmenu = New DataSet()
-        Dim blnvalidate As Boolean = True
+        dsdetail = New DataSet()
         Dim intcount As Integer
-        strarr(0) = -1
+        strarr(0) = "-1"
         Try
-            tblmenu = objmanip.FnXMLToDS(DetailXML, "")
-            strarr(0) = -1
+            dsdetail = objmanip.FnXMLToDS(DetailXML, "")
+            strarr(0) = "-1"
             Return strarr
         Catch ex As Exception
             Throw

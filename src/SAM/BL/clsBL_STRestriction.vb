@@ -144,7 +144,7 @@ Public Class clsBL_STRestriction
         ' be appended in one call.
         Try
             Dim vcolcnxml As Collection(), dsxmlscr As New DataSet, strmsg() As String = New String(2) {}, strmsg1() As String = New String(2) {}, chkflg1 As String
-            Dim strfrmt1, strfrmt2, strfrmt3, strfrmt4 As Date, chkflg As String
+            Dim dtime1, dtime2, dtime3, dtime4 As Date, chkflg As String
             objxml.FuncGetXMLString(strxml, vcolcnxml, dsxmlscr, strerrmsg, _ScrXmlSchema)
             strlang = objWELNONOGEN.FnRtnEntColValue(vcolcnxml, "evUsrBrwLang")
             Dim stritem As String, stritem1 As String, stritem2 As String, stritem3 As String, stritem4 As String
@@ -179,20 +179,20 @@ Public Class clsBL_STRestriction
                         ' never across different pairs.
                         For intC = 0 To 12 Step 2
                             stritem1 = dsxml.Tables(0).Rows(intA).Item(intC)
-                            strfrmt1 = CDate(stritem1)
+                            dtime1 = CDate(stritem1)
 
                             stritem3 = dsxml.Tables(0).Rows(intA).Item(intC + 1)
-                            strfrmt2 = CDate(stritem3)
+                            dtime2 = CDate(stritem3)
 
                             stritem = dsxml.Tables(0).Rows(intB + 1).Item(intC)
-                            strfrmt3 = CDate(stritem)
+                            dtime3 = CDate(stritem)
                             stritem2 = dsxml.Tables(0).Rows(intB + 1).Item(intC + 1)
 
-                            strfrmt4 = CDate(stritem2)
+                            dtime4 = CDate(stritem2)
                             ' Flags when each period starts before the other ends, so equal or
                             ' enclosing periods clash. Periods that only touch, such as
                             ' 09:00–10:00 and 10:00–11:00, are accepted.
-                            If strfrmt1 < strfrmt4 And strfrmt3 < strfrmt2 Then
+                            If dtime1 < dtime4 And dtime3 < dtime2 Then
                                 chkflg = "Y"
                             End If
                         Next
@@ -211,10 +211,10 @@ Public Class clsBL_STRestriction
             For intA = 0 To dsxml.Tables(0).Rows.Count - 1
                 For intB = 0 To 12 Step 2
                     stritem1 = dsxml.Tables(0).Rows(intA).Item(intB)
-                    strfrmt1 = CDate(stritem1)
+                    dtime1 = CDate(stritem1)
                     stritem = dsxml.Tables(0).Rows(intA).Item(intB + 1)
-                    strfrmt2 = CDate(stritem)
-                    If strfrmt1 > strfrmt2 Then
+                    dtime2 = CDate(stritem)
+                    If dtime1 > dtime2 Then
                         chkflg1 = "Y"
                         Exit For
                     End If
@@ -248,29 +248,29 @@ Public Class clsBL_STRestriction
             ' when its result element 0 is "0": V002 for Fn_sIsValidMenuID and V084 for
             ' Fn_sMenuIDExists.
             Dim vcolcnxml As Collection(), dsxml As New DataSet, strmsg(2) As String, strmsg1(2) As String
-            Dim strverid, stritemcaption, stritemcaption1 As String
+            Dim strmsgtext, stritemcaption, stritemmsg As String
             Dim strMnuId As String
             objxml.FuncGetXMLString(strxml, vcolcnxml, dsxml, strerrmsg, _ScrXmlSchema)
             strlang = objWELNONOGEN.FnRtnEntColValue(vcolcnxml, "evUsrBrwLang")
             ' Only the first row of Tables(0) is validated.
             strMnuId = dsxml.Tables(0).Rows(0).Item("Menu_Id")
-            Dim stritem As String = "SAM_tScrTimeRstrct_h", itmfield = "Menu_Id"
+            Dim strtblnm As String = "SAM_tScrTimeRstrct_h", itmfield = "Menu_Id"
             strmsg1 = objDAL.Fn_sIsValidMenuID(struniqueid, strMnuId)
             If strmsg1(0) = "0" Then
-                stritemcaption = objxml.FnReadCaption(_ScrXmlCaption, stritem, itmfield)
-                strverid = objttdev.FNReadResource("V002", strlang, "MSG")
-                stritemcaption1 = objxml.FnAssgnMsgParam(stritemcaption, strverid)
-                strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", stritemcaption1, "")
+                stritemcaption = objxml.FnReadCaption(_ScrXmlCaption, strtblnm, itmfield)
+                strmsgtext = objttdev.FNReadResource("V002", strlang, "MSG")
+                stritemmsg = objxml.FnAssgnMsgParam(stritemcaption, strmsgtext)
+                strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", stritemmsg, "")
                 strmsg1(1) = strerrmsg
                 strmsg(0) = "0"
             End If
             strmsg1 = objDAL.Fn_sMenuIDExists(struniqueid, strMnuId)
             If strmsg1(0) = "0" Then
 
-                stritemcaption = objxml.FnReadCaption(_ScrXmlCaption, stritem, itmfield)
-                strverid = objttdev.FNReadResource("V084", strlang, "MSG")
-                stritemcaption1 = objxml.FnAssgnMsgParam(stritemcaption, strverid)
-                strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V084", "VALIDATION", stritemcaption1, "")
+                stritemcaption = objxml.FnReadCaption(_ScrXmlCaption, strtblnm, itmfield)
+                strmsgtext = objttdev.FNReadResource("V084", strlang, "MSG")
+                stritemmsg = objxml.FnAssgnMsgParam(stritemcaption, strmsgtext)
+                strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V084", "VALIDATION", stritemmsg, "")
                 strmsg1(1) = strerrmsg
                 strmsg(0) = "0"
             End If
@@ -296,13 +296,13 @@ Public Class clsBL_STRestriction
     Public Function FnChkValidMenuBLM(strxml As String, struniqueid As String) As String()
         ' CREATING DATASET 
         Try
-            Dim vcolcnxml As Collection(), dsxml As New DataSet, strmsg(2) As String, strverid, strmsg1(2) As String, strmsg2(2) As String
-            Dim stritemcaption, stritemcaption1 As String
+            Dim vcolcnxml As Collection(), dsxml As New DataSet, strmsg(2) As String, strmsgtext, strmsg1(2) As String, strmsg2(2) As String
+            Dim stritemcaption, stritemmsg As String
             Dim strmenutag As String, mnutype As String, strMnuId As String
 
             objxml.FuncGetXMLString(strxml, vcolcnxml, dsxml, strerrmsg, _ScrXmlSchema)
             strlang = objWELNONOGEN.FnRtnEntColValue(vcolcnxml, "evUsrBrwLang")
-            Dim stritem As String = "SAM_tScrTimeRstrct_h", itmfield = "Menu_Id"
+            Dim strtblnm As String = "SAM_tScrTimeRstrct_h", itmfield = "Menu_Id"
             strMnuId = dsxml.Tables(0).Rows(0).Item("Menu_Id")
             strmsg1 = objDAL.Fn_sIsValidMenuID(struniqueid, strMnuId)
             If strmsg1(0) = "0" Then
@@ -315,18 +315,18 @@ Public Class clsBL_STRestriction
             ' An unset strmenutag or mnutype is Nothing, which compares unequal to "S" and "M", so
             ' that branch is skipped.
             If strmenutag = "S" And mnutype = "M" Then
-                stritemcaption = objxml.FnReadCaption(_ScrXmlCaption, stritem, itmfield)
-                strverid = objttdev.FNReadResource("V002", strlang, "MSG")
-                stritemcaption1 = objxml.FnAssgnMsgParam(stritemcaption, strverid)
-                strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", stritemcaption1, "")
+                stritemcaption = objxml.FnReadCaption(_ScrXmlCaption, strtblnm, itmfield)
+                strmsgtext = objttdev.FNReadResource("V002", strlang, "MSG")
+                stritemmsg = objxml.FnAssgnMsgParam(stritemcaption, strmsgtext)
+                strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", stritemmsg, "")
                 strmsg1(1) = strerrmsg
                 strmsg(0) = "0"
 
             ElseIf strmenutag = "S" Then
-                stritemcaption = objxml.FnReadCaption(_ScrXmlCaption, stritem, itmfield)
-                strverid = objttdev.FNReadResource("V025", strlang, "MSG")
-                stritemcaption1 = objxml.FnAssgnMsgParam(stritemcaption, strverid)
-                strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V025", "VALIDATION", stritemcaption1, "")
+                stritemcaption = objxml.FnReadCaption(_ScrXmlCaption, strtblnm, itmfield)
+                strmsgtext = objttdev.FNReadResource("V025", strlang, "MSG")
+                stritemmsg = objxml.FnAssgnMsgParam(stritemcaption, strmsgtext)
+                strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V025", "VALIDATION", stritemmsg, "")
                 strmsg1(1) = strerrmsg
                 strmsg(0) = "0"
             End If
@@ -351,8 +351,8 @@ Public Class clsBL_STRestriction
     Public Function FnChkMnuIDExists(Menu_Id As String, strxml As String, struniqueid As String) As String()
         ' CREATING DATASET 
         Try
-            Dim vcolcnxml As Collection(), dsxml As New DataSet, strmsg(2) As String, strverid, strmsg2(2) As String
-            Dim stritemcaption, stritemcaption1 As String
+            Dim vcolcnxml As Collection(), dsxml As New DataSet, strmsg(2) As String, strmsgtext, strmsg2(2) As String
+            Dim stritemcaption, stritemmsg As String
             Dim strMnuId As String
 
             objxml.FuncGetXMLString(strxml, vcolcnxml, dsxml, strerrmsg, _ScrXmlSchema)
@@ -360,15 +360,15 @@ Public Class clsBL_STRestriction
 
             strMnuId = Menu_Id
 
-            Dim stritem As String = "SAM_tScrTimeRstrct_h", itmfield = "Menu_Id"
+            Dim strtblnm As String = "SAM_tScrTimeRstrct_h", itmfield = "Menu_Id"
             strmsg2 = objDAL.Fn_sMenuIDExists(struniqueid, strMnuId)
 
             If strmsg2(0) = "0" Then
 
-                stritemcaption = objxml.FnReadCaption(_ScrXmlCaption, stritem, itmfield)
-                strverid = objttdev.FNReadResource("V023", strlang, "MSG")
-                stritemcaption1 = objxml.FnAssgnMsgParam(stritemcaption, strverid)
-                strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V023", "VALIDATION", stritemcaption1, "")
+                stritemcaption = objxml.FnReadCaption(_ScrXmlCaption, strtblnm, itmfield)
+                strmsgtext = objttdev.FNReadResource("V023", strlang, "MSG")
+                stritemmsg = objxml.FnAssgnMsgParam(stritemcaption, strmsgtext)
+                strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V023", "VALIDATION", stritemmsg, "")
                 strmsg2(1) = strerrmsg
                 strmsg(0) = "0"
             End If
