@@ -51,13 +51,13 @@ Public Class ClsBL_RoleAdministration
     End Property
     Public Function FnGetRole(ByVal struniqueid As String, ByVal strxml As String) As String()
         Try
-            Dim StrTblName As String
-            Dim strdyn_MsgText As String
+            Dim StrLabelName As String
+            Dim strdyn_MsgParam As String
             Dim strdyn_ErrMsg As String
             Dim strMsgParam As String
             Dim strretval() As String
             Dim strErrText As String
-            Dim StrFldName As String
+            Dim StrValue As String
             Dim StrRole As String
             Dim COLn() As Collection
             Dim DsMM_RoleAdmin As New DataSet
@@ -85,11 +85,11 @@ Public Class ClsBL_RoleAdministration
 
             ' A "-1" search status is reported as V002, with the role caption as its parameter.
             If strRet(0) = "-1" Then
-                StrTblName = "Table"
-                StrFldName = "UsrRoleID"
-                strMsgParam = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTblName, StrFldName)
-                strdyn_MsgText = ObjTDll.FNReadResource("V002", strlang, "MSG")
-                strdyn_ErrMsg = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(strMsgParam, strdyn_MsgText)
+                StrLabelName = "Table"
+                StrValue = "UsrRoleID"
+                strMsgParam = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrLabelName, StrValue)
+                strdyn_MsgParam = ObjTDll.FNReadResource("V002", strlang, "MSG")
+                strdyn_ErrMsg = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(strMsgParam, strdyn_MsgParam)
                 strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V002", "VALIDATION", strdyn_ErrMsg)
                 strretval(1) = strerrmsg
                 strretval(0) = "1"
@@ -110,13 +110,13 @@ Public Class ClsBL_RoleAdministration
     End Function
     Public Function FnChkRole(ByVal struniqueid As String, ByVal strxml As String) As String()
         Try
-            Dim StrTblName As String
-            Dim strdyn_MsgText As String
+            Dim StrLabelName As String
+            Dim strdyn_MsgParam As String
             Dim strdyn_ErrMsg As String
             Dim strMsgParam As String
             Dim strretval() As String
             Dim strErrText As String
-            Dim StrFldName As String
+            Dim StrValue As String
             Dim StrRole As String
             Dim COLn() As Collection
             Dim DsMM_RoleAdmin As New DataSet
@@ -140,20 +140,20 @@ Public Class ClsBL_RoleAdministration
             ' This reads the same search the opposite way. "0" adds V023 and returns "0"; any
             ' other status adds V031 and returns "-1". A message is added on both paths.
             If (strRet(0) = "0") Then
-                StrTblName = "Table"
-                StrFldName = "UsrRoleID"
-                strMsgParam = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTblName, StrFldName)
-                strdyn_MsgText = ObjTDll.FNReadResource("V023", strlang, "MSG")
-                strdyn_ErrMsg = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(strMsgParam, strdyn_MsgText)
+                StrLabelName = "Table"
+                StrValue = "UsrRoleID"
+                strMsgParam = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrLabelName, StrValue)
+                strdyn_MsgParam = ObjTDll.FNReadResource("V023", strlang, "MSG")
+                strdyn_ErrMsg = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(strMsgParam, strdyn_MsgParam)
                 strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V023", "VALIDATION", strdyn_ErrMsg)
                 strretval(0) = "0"
                 strretval(1) = strerrmsg
             Else
-                StrTblName = "Table"
-                StrFldName = "UsrRoleID"
-                strMsgParam = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTblName, StrFldName)
-                strdyn_MsgText = ObjTDll.FNReadResource("V031", strlang, "MSG")
-                strdyn_ErrMsg = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(strMsgParam, strdyn_MsgText)
+                StrLabelName = "Table"
+                StrValue = "UsrRoleID"
+                strMsgParam = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrLabelName, StrValue)
+                strdyn_MsgParam = ObjTDll.FNReadResource("V031", strlang, "MSG")
+                strdyn_ErrMsg = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(strMsgParam, strdyn_MsgParam)
                 strerrmsg = objXMLMsg.FuncAppendMessage(strerrmsg, "V031", "VALIDATION", strdyn_ErrMsg)
                 strretval(0) = "-1"
                 strretval(1) = strerrmsg
@@ -173,10 +173,10 @@ Public Class ClsBL_RoleAdministration
         Try
             Dim strRet(3) As String
             Dim strMsgParam As String
-            Dim strdyn_MsgText As String
+            Dim strdyn_MsgParam As String
             Dim strdyn_ErrMsg As String
-            Dim StrFldName As String
-            Dim StrTblName As String
+            Dim StrValue As String
+            Dim StrLabelName As String
 
             strRet(0) = "-1"
 
@@ -186,11 +186,11 @@ Public Class ClsBL_RoleAdministration
             strRet = objDAL.Fn_SearchRole(UniqueId, RoleId)
 
             If strRet(0) = "-1" Then
-                StrTblName = "Table"
-                StrFldName = "UsrRoleID"
-                strMsgParam = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrTblName, StrFldName)
-                strdyn_MsgText = ObjTDll.FNReadResource("V002", StrLanguage, "MSG")
-                strdyn_ErrMsg = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(strMsgParam, strdyn_MsgText)
+                StrLabelName = "Table"
+                StrValue = "UsrRoleID"
+                strMsgParam = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrLabelName, StrValue)
+                strdyn_MsgParam = ObjTDll.FNReadResource("V002", StrLanguage, "MSG")
+                strdyn_ErrMsg = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(strMsgParam, strdyn_MsgParam)
                 ' Appends to the caller's message, keeping whatever was passed in.
                 strerrmsg = objXMLMsg.FuncAppendMessage(StrErrorMsg, "V002", "VALIDATION", strdyn_ErrMsg)
                 strRet(0) = "0"
